@@ -288,7 +288,7 @@ L0:
 	End Function
 
 
-	Public Function AfterUpdate(ByRef pParams As ISAFParams) As Object Implements ISAFObject.AfterUpdate
+	Public Function AfterUpdate(ByRef pParams As ISAFParams) As Object
 		Dim SAFTemp As ISAFObject
 
 		SAFTemp = mSAFConnect.Parent.InitObject(SAFType, , "ID=" & CInt(ParamsValue(pParams, "ID", "1")), , SAFRecordSetType.dbOpenDynaset)
@@ -297,7 +297,39 @@ L0:
 		SAFTemp = Nothing
 	End Function
 
-	Public Function UpdateTableStruc(ByRef pParams As ISAFParams) As Object Implements ISAFObject.UpdateTableStruc
+	''' <summary>
+	''' Fills each ...CODES text of the definition with the Codes of the records in its ...IDS list,
+	''' in the order of the list, and saves the definition. An empty list gives an empty text.
+	''' </summary>
+	Private Function FillCodes(ByVal pObj As ISAFObject) As Boolean
+		Dim Pairs(,) As String = {{"ERACTIVITYIDS", "ACTIVITYCODES", "ERActivity"}, {"GRARTICLEIDS", "ARTICLECODES", "GRArticle"},
+			{"ERDISABILITYIDS", "DISABILITYCODES", "ERDisability"}, {"ERDIVISIONIDS", "DIVISIONCODES", "ERDivision"},
+			{"ERDOCUMENTIDS", "DOCUMENTCODES", "ERDocument"}, {"WREDUCATIONIDS", "EDUCATIONCODES", "WREducation"},
+			{"EXTRAPACCOUNTIDS", "EXTRAPACCOUNTCODES", "ERPayAccount"}, {"WRPAYACCOUNTIDS", "PAYACCOUNTCODES", "ERPayAccount"},
+			{"WRPDEPENDENTIDS", "PDEPENDENTCODES", "WRPDependent"}, {"ERPOSITIONIDS", "POSITIONCODES", "ERPosition"},
+			{"ERSANCTIONIDS", "SANCTIONCODES", "ERSanction"}, {"SOCIALPACCOUNTIDS", "SOCIALPACCOUNTCODES", "ERPayAccount"},
+			{"ERTRAININGIDS", "TRAININGCODES", "ERTraining"}, {"ERWORKIDS", "WORKCODES", "ERWork"}}
+		If pObj.EOF Then Return False
+		For i As Integer = 0 To Pairs.GetUpperBound(0)
+			Dim Codes As String = ""
+			Dim IDs As String = Trim(CStr(pObj.Field(Pairs(i, 0))))
+			If IDs <> "" Then
+				Dim CodeOf As New Dictionary(Of Integer, String)
+				Dim Register As ISAFObject = mSAFConnect.Parent.InitObject(Pairs(i, 2), "", "", "", SAFRecordSetType.SAFForwardOnly)
+				Do While Not Register.EOF
+					CodeOf(CInt(Register.Field("ID"))) = CStr(Register.Field("CODE"))
+					Register.NextRec()
+				Loop
+				For Each ID As String In Split(IDs, ",")
+					If CodeOf.ContainsKey(CInt(Val(ID))) Then Codes = Codes & If(Codes = "", "", ",") & CodeOf(CInt(Val(ID)))
+				Next
+			End If
+			pObj.Field(Pairs(i, 1)) = Codes
+		Next
+		Return pObj.Update()
+	End Function
+
+	Public Function UpdateTableStruc(ByRef pParams As ISAFParams) As Object
 		mData.Execute("UpdateTableStruc", pParams)
 	End Function
 

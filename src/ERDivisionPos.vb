@@ -26,7 +26,7 @@ Public Class ERDivisionPos
 			If pID <> 0 Then ParamsValue(params, "ID", 1) = pID
 		End If
 		Dim s As String = name
-		Return mData.Execute(s, params, NOPERS)
+		Return mData.Execute(s, params, 0)
 	End Function
 	
 	Private Sub InitFields()

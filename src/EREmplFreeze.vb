@@ -41,7 +41,23 @@ Public Class EREmplFreeze
     End Property
 
     Private Function AggregateRecords(ByRef params As ISAFParams)
-        Return Nothing
+        Dim Result As Object = Nothing
+        Dim ID As Integer
+        Dim rs As ISAFObject
+        ' Each listed record is merged into TargetID; an ID of zero is skipped.
+        For Each Rec As ISAFParams In ParamsObject(params, "ID")
+            ID = CInt(ParamsValue(Rec, ""))
+            If ID <> 0 Then
+                If AggrRec(mData, ID, params) Then Result = True
+            End If
+        Next
+        ' The merge is logged against TargetID only when the audit level for this register is 4.
+        If mSAFConnect.GetAudit(0, "REGISTER", ISAFObject_SAFType, 0, 4) = 4 Then
+            rs = mSAFConnect.Parent.InitObject("SELECT Code FROM " & ISAFObject_SAFType & " WHERE ID=" & CInt(Val(CStr(ParamsValue(params, "TargetID")))), "", "", "", SAFRecordSetType.SAFForwardOnly)
+            If Not rs.EOF Then mSAFConnect.WriteLog(LogActionEnum.LogAction_Modify, ISAFObject_SAFType, ParamsValue(params, "TargetID"), ISAFObject_SAFType & " Aggregated/Updated", rs.Field("code"), 0)
+            rs = Nothing
+        End If
+        Return Result
     End Function
 
     Private Function ISAFObject_Execute(ByVal name As String, Optional ByRef params As ISAFParams = Nothing, Optional ByVal pID As Integer = Nothing) As Object Implements ISAFObject.Execute

@@ -41,15 +41,15 @@ Imports Mellaria.SAF.ServFunctions
         ' cleared, because x And (x Xor 256) keeps every other bit. For example, 300 gives 300 And
         ' 44 = 44, and 44 stays 44. CInt needs a non-null SYS_FLAGS, which the field layout
         ' declares not null.
-        If mData.Field_1("DXCode") = "" Then
-            mData.Field_1("DXCode") = SAFServFunctions.GetDXCode(mData, "")
+        If mData.Field("DXCode") = "" Then
+            mData.Field("DXCode") = SAFServFunctions.GetDXCode(mData, "")
         End If
 
         'LOGIC DEL TS
-        mData.Field_1("TS") = Now
+        mData.Field("TS") = Now
 
         'BUIDATGE DEL FLAG
-        mData.Field_1("SYS_FLAGS") = CInt(mData.Field_1("SYS_FLAGS")) And (CInt(mData.Field_1("SYS_FLAGS")) Xor 256)
+        mData.Field("SYS_FLAGS") = CInt(mData.Field("SYS_FLAGS")) And (CInt(mData.Field("SYS_FLAGS")) Xor 256)
 
 
         ' An empty string means no conflict. Any other text is the error message.
@@ -91,7 +91,7 @@ Imports Mellaria.SAF.ServFunctions
             ' OrElse makes the DBNull test run before the string comparison, so a null Code never
             ' reaches the "" test. The message is the translated field label followed by the
             ' translated rule text. No separator is added here.
-            If IsDBNull(mData.Field_1("Code")) OrElse mData.Field_1("Code") = "" Then
+            If IsDBNull(mData.Field("Code")) OrElse mData.Field("Code") = "" Then
                 mErrorDescription = mSAFConnect.Parent.Translate("Code", SAFLanguageEnum.SAFLangContext,
                                                                  SAFLanguageEnum.SAFLangDefault) &
                                     mSAFConnect.Parent.Translate("Err_MustHaveAValue", SAFLanguageEnum.SAFLangContext,
@@ -377,9 +377,9 @@ Imports Mellaria.SAF.ServFunctions
     End Property
 
     '.......... Field_1
-    Private Property S_Field_1(ByVal pIndex As String) As Object Implements ISAFObject.Field_1
+    Private Property S_Field_1(ByVal pIndex As String) As Object Implements ISAFObject.Field
         Get
-            S_Field_1 = mData.Field_1(pIndex)
+            S_Field_1 = mData.Field(pIndex)
         End Get
         Set (ByVal value As Object)
             Dim vValue As Object = value
@@ -388,7 +388,7 @@ Imports Mellaria.SAF.ServFunctions
             ' Object references other than strings go to mData as they are, and their names are
             ' never split on a dot. Strings count as values.
             If IsReference(vValue) AndAlso Not TypeOf (vValue) Is String Then
-                mData.Field_1(pIndex) = vValue
+                mData.Field(pIndex) = vValue
             Else
                 ' Only the first dot splits the name. "A.B.C" sets "B.C" on the object held in
                 ' field "A", which may split it again. The getter does not split dotted names.
@@ -397,10 +397,10 @@ Imports Mellaria.SAF.ServFunctions
                     ' switched off afterwards.
                     mData.let_Attributes(ISAFObjectAttributeEnum.autoCreate, True)
                     i = InStr(1, pIndex, ".")
-                    vObj = mData.Field_1(Left(pIndex, i - 1))
-                    vObj.Field_1(Mid(pIndex, i + 1)) = vValue
+                    vObj = mData.Field(Left(pIndex, i - 1))
+                    vObj.Field(Mid(pIndex, i + 1)) = vValue
                 Else
-                    mData.Field_1(pIndex) = vValue
+                    mData.Field(pIndex) = vValue
                 End If
             End If
         End Set

@@ -375,7 +375,7 @@ Public Class ERJob : Implements ISAFObject
         End Get
     End Property
 
-    Private Property ISAFObject_Item(ByVal pIndex As String) As Object Implements SAFTypeLibNET.ISAFObject.Item
+    Private Property ISAFObject_Item(ByVal pIndex As String) As Object Implements SAFTypeLibNET.ISAFObject.Field
         Get
             ISAFObject_Item = mData.Field(pIndex)
         End Get

@@ -43,7 +43,7 @@ Public Class ERLanguage
       End Get
    End Property
 
-   Public Function AggregateRecords(ByRef pParams As ISAFParams) As Object Implements ISAFObject.AggregateRecords
+   Public Function AggregateRecords(ByRef pParams As ISAFParams) As Object
       '- Use this method in order to aggregate two or more registry records
       '- Parameters should be set in order to identify records to be aggregated
       Dim id As Integer

@@ -52,7 +52,7 @@ Partial Public Class ERPayAccount
         ' update status is set to False, and the text is stored on the inner object. mData.Update
         ' is not reached.
         If s <> "" Then
-            ISAFObject_CancelUpdate()
+            CancelUpdate()
             mData.let_Attributes(ISAFObjectAttributeEnum.sfUpdateStatus, False)
             Update = False
             mData.let_Attributes(ISAFObjectAttributeEnum.sfErrorDescription, s)

@@ -362,13 +362,13 @@ Public Class ERPersonVacation
 				mData.Field(pIndex) = value
 			ElseIf InStr(1, pIndex, ".", CompareMethod.Binary) Then
 				' Turned on before writing through the linked object, and left on afterwards.
-				mData.LetAttributes(eObjectRequeryByRef) = True
+				mData.let_Attributes(eObjectRequeryByRef, True)
 				Dim i As Integer = InStr(1, pIndex, ".", CompareMethod.Binary)
 				With CType(mData.Field(Left(pIndex, i - 1)), ISAFObject)
 					.Field(Mid(pIndex, i + 1)) = value
 				End With
 			Else
-				mData.LetField(pIndex) = value
+				mData.let_Field(pIndex, value)
 			End If
 		End Set
 	End Property
@@ -486,7 +486,7 @@ Public Class ERPersonVacation
 			If IsReference(value) AndAlso (TypeOf value Is String = False) Then
 				mData.Attributes(index) = value
 			Else
-				mData.LetAttributes(index) = value
+				mData.let_Attributes(index, value)
 			End If
 		End Set
 	End Property

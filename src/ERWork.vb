@@ -39,6 +39,21 @@ Public Class ERWork
     End Property
     Function AggregateRecords(ByRef pParams As ISAFParams) As Object
         AggregateRecords = Nothing
+        Dim ID As Integer
+        Dim rs As ISAFObject
+        ' Each listed record is merged into TargetID; an ID of zero is skipped.
+        For Each pParam As ISAFParams In SAFServFunctions.ParamsObject(pParams, "ID")
+            ID = CInt(SAFServFunctions.ParamsValue(pParam, ""))
+            If ID Then
+                If SAFServFunctions.AggrRec(mData, ID, pParams) Then AggregateRecords = True
+            End If
+        Next pParam
+        ' The merge is logged against TargetID only when the audit level for this register is 4.
+        If mSAFConnect.GetAudit(0, "REGISTER", ISAFObject_SAFType, 0, 4) = 4 Then
+            rs = mSAFConnect.Parent.InitObject("SELECT Code FROM " & ISAFObject_SAFType & " WHERE ID=" & CInt(Val(CStr(SAFServFunctions.ParamsValue(pParams, "TargetID")))), "", "", "", SAFRecordSetType.SAFForwardOnly)
+            If Not rs.EOF Then mSAFConnect.WriteLog(LogActionEnum.LogAction_Modify, ISAFObject_SAFType, SAFServFunctions.ParamsValue(pParams, "TargetID"), ISAFObject_SAFType & " Aggregated/Updated", rs.Field("code"), 0)
+            rs = Nothing
+        End If
     End Function
     Private Function ISAFObject_Execute(ByVal name As String, Optional ByRef params As ISAFParams = Nothing, Optional ByVal pID As Integer = 0) As Object Implements ISAFObject.Execute
         ' params is ByRef, so the params object created here is handed back to the caller.
