@@ -1,11 +1,13 @@
 Imports Mellaria.SAF
+Imports Mellaria.SAF.SAFParamsTypeLib
 Imports Mellaria.SAF.SAFTypeLibNET
+Imports Mellaria.SAF.ServFunctions
 Imports Xunit
 
-Public Class HolidayTests
+Public Class RegisterTests
 
     <Fact>
-    Public Sub AddsReadsBackAndRefusesEmptyOrDuplicateCodes()
+    Public Sub HolidayAddsReadsBackAndRefusesEmptyOrDuplicateCodes()
         Using conn As SAFConnect = Host.Connect()
             Dim hol As ISAFObject = conn.Server.CreateObject("ERHoliday_NET.ERHoliday")
             Assert.Equal("", Host.Save(hol, "CODE", "NY", "NAME", "New Year", "SYS_FLAGS", 257))
@@ -14,7 +16,6 @@ Public Class HolidayTests
             Assert.Contains("CODE", Host.Save(hol, "CODE", "NY", "NAME", "again"))
 
             Dim rows = conn.Rows("SELECT * FROM ERHOLIDAY ORDER BY ID")
-            Assert.Equal(2, rows.Count)
             Assert.Equal({"NY", "XM"}, rows.Select(Function(r) CStr(r("CODE"))))
             Assert.Equal(1L, rows(0)("SYS_FLAGS"))
             Assert.NotEqual(rows(0)("DXCODE"), rows(1)("DXCODE"))
@@ -24,6 +25,136 @@ Public Class HolidayTests
             hol.Init()
             Assert.True(hol.Delete())
             Assert.Equal(1L, conn.Scalar("SELECT COUNT(*) FROM ERHOLIDAY"))
+        End Using
+    End Sub
+
+    ''' <summary>The save rules of the registers that stamp their records: DXCode generated, TS, bit 256
+    ''' of SYS_FLAGS cleared, a duplicate CODE refused with nothing written.</summary>
+    <Theory>
+    <InlineData("ERActivity")>
+    <InlineData("ERTraining")>
+    <InlineData("ERLanguage")>
+    <InlineData("ERDivision")>
+    <InlineData("ERPosition")>
+    <InlineData("ERJob")>
+    <InlineData("ERPayAccount")>
+    <InlineData("WREducation")>
+    <InlineData("ERWork")>
+    <InlineData("EREmplFreeze")>
+    Public Sub RegisterSaveRules(ByVal type As String)
+        Using conn As SAFConnect = Host.Connect()
+            Dim reg As ISAFObject = conn.Server.CreateObject(type)
+            Assert.Equal("CodeErr_MustHaveAValue", Host.Save(reg, "NAME", "no code"))
+            Assert.Equal("", Host.Save(reg, "CODE", "A", "NAME", "a", "SYS_FLAGS", 258))
+            Assert.Equal("", Host.Save(reg, "CODE", "B", "NAME", "b"))
+            Assert.Contains("CODE", Host.Save(reg, "CODE", "A", "NAME", "dup"))
+            Dim rows = conn.Rows("SELECT * FROM " & type & " ORDER BY ID")
+            Assert.Equal(2, rows.Count)
+            Assert.Equal(2L, rows(0)("SYS_FLAGS"))
+            Assert.NotEqual("", CStr(rows(0)("DXCODE")))
+            Assert.NotEqual(rows(0)("DXCODE"), rows(1)("DXCODE"))
+            Assert.StartsWith(Now.ToString("yyyy-MM-dd"), CStr(rows(0)("TS")))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub PayAccountGeneratesItsExportCode()
+        Using conn As SAFConnect = Host.Connect()
+            Dim reg As ISAFObject = conn.Server.CreateObject("ERPayAccount")
+            Assert.Equal("", Host.Save(reg, "CODE", "A", "NAME", "a", "EXPORTCODE", "X1"))
+            Assert.Equal("", Host.Save(reg, "CODE", "B", "NAME", "b"))
+            Dim rows = conn.Rows("SELECT EXPORTCODE FROM ERPAYACCOUNT ORDER BY ID")
+            Assert.Equal("X1", CStr(rows(0)("EXPORTCODE")))
+            Assert.NotEqual("", CStr(rows(1)("EXPORTCODE")))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub DisabilityKeepsCodeRulesWithoutStamping()
+        Using conn As SAFConnect = Host.Connect()
+            Dim reg As ISAFObject = conn.Server.CreateObject("ERDisability")
+            Assert.Equal("CodeErr_MustHaveAValue", Host.Save(reg, "NAME", "no code"))
+            Assert.Equal("", Host.Save(reg, "CODE", "A", "NAME", "a"))
+            Assert.Contains("CODE", Host.Save(reg, "CODE", "A", "NAME", "dup"))
+            Assert.Equal(1L, conn.Scalar("SELECT COUNT(*) FROM ERDISABILITY"))
+        End Using
+    End Sub
+
+    ''' <summary>With GDocument/UpdateRegisterXML on, a saved record's DXCode follows its Code; off, it stays.</summary>
+    <Theory>
+    <InlineData("ERActivity")>
+    <InlineData("ERDivision")>
+    <InlineData("EREmplFreeze")>
+    <InlineData("ERLanguage")>
+    <InlineData("ERPosition")>
+    <InlineData("ERTraining")>
+    <InlineData("ERWork")>
+    <InlineData("WREducation")>
+    Public Sub UpdateRegisterXmlCopiesCodeIntoDXCode(ByVal type As String)
+        Using conn As SAFConnect = Host.Connect()
+            Dim reg As ISAFObject = conn.Server.CreateObject(type)
+            Assert.Equal("", Host.Save(reg, "CODE", "A", "NAME", "a"))
+            Dim generated As String = CStr(reg.Field("DXCODE"))
+            reg.Field("CODE") = "A2"
+            Assert.True(reg.Update())
+            Assert.Equal(generated, CStr(conn.Scalar("SELECT DXCODE FROM " & type)))
+            conn.Options("GDocument/UpdateRegisterXML") = True
+            reg.Field("CODE") = "A3"
+            Assert.True(reg.Update())
+            Assert.Equal("A3", CStr(conn.Scalar("SELECT DXCODE FROM " & type)))
+        End Using
+    End Sub
+
+    ''' <summary>AggregateRecords: the listed record is merged into TargetID, the row that referred to it
+    ''' (the class's first referencing table) now refers to the target, and the merge is logged at audit level 4.</summary>
+    <Theory>
+    <InlineData("ERActivity")>
+    <InlineData("ERTraining")>
+    <InlineData("ERLanguage")>
+    <InlineData("ERDisability")>
+    <InlineData("ERDivision")>
+    <InlineData("ERPosition")>
+    <InlineData("ERJob")>
+    <InlineData("ERPayAccount")>
+    <InlineData("WREducation")>
+    <InlineData("ERWork")>
+    <InlineData("EREmplFreeze")>
+    Public Sub MergeMovesReferencesToTheTarget(ByVal type As String)
+        Using conn As SAFConnect = Host.Connect()
+            conn.AuditLevel = 4
+            Dim reg As ISAFObject = conn.Server.CreateObject(type)
+            Assert.Equal("", Host.Save(reg, "CODE", "A", "NAME", "a"))
+            Assert.Equal("", Host.Save(reg, "CODE", "B", "NAME", "b"))
+            Dim refs As Object(,) = CType(reg.Attributes(39), Object(,))
+            Dim table As String = CStr(refs(0, 0)), column As String = CStr(refs(0, 1))
+            conn.Execute("CREATE TABLE [" & table & "] (ID INTEGER PRIMARY KEY, [" & column & "] INTEGER)")
+            conn.Execute("INSERT INTO [" & table & "] ([" & column & "]) VALUES (2), (1)")
+
+            Dim params As ISAFParams = conn.Parent.newISAFParams()
+            ParamsValue(params, "ID", "1") = 2
+            ParamsValue(params, "TargetID") = 1
+            Assert.Equal(True, reg.Execute("AggregateRecords", params))
+
+            Assert.Equal({1L, 1L}, conn.Rows("SELECT [" & column & "] AS C FROM [" & table & "]").Select(Function(r) r("C")))
+            Assert.Equal({"A"}, conn.Rows("SELECT CODE FROM " & type).Select(Function(r) CStr(r("CODE"))))
+            Dim log = conn.Rows("SELECT * FROM SAFLOG")
+            Assert.Equal("A", CStr(Assert.Single(log)("CODE")))
+            Assert.Equal(type & " Aggregated/Updated", CStr(log(0)("TEXT")))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub MergeWritesNoLogBelowAuditLevelFour()
+        Using conn As SAFConnect = Host.Connect()
+            Dim reg As ISAFObject = conn.Server.CreateObject("ERWork")
+            Assert.Equal("", Host.Save(reg, "CODE", "A", "NAME", "a"))
+            Assert.Equal("", Host.Save(reg, "CODE", "B", "NAME", "b"))
+            Dim params As ISAFParams = conn.Parent.newISAFParams()
+            ParamsValue(params, "ID", "1") = 2
+            ParamsValue(params, "TargetID") = 1
+            Assert.Equal(True, reg.Execute("AggregateRecords", params))
+            Assert.Equal(1L, conn.Scalar("SELECT COUNT(*) FROM ERWORK"))
+            Assert.False(conn.TableExists("SAFLOG"))
         End Using
     End Sub
 
