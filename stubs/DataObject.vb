@@ -304,8 +304,14 @@ Namespace Mellaria.SAF
             Dim entry As LinkEntry = Nothing
             If mLinks.TryGetValue(f.Name, entry) AndAlso (Equals(entry.Key, key) OrElse Engine(entry.Obj).Pending) Then Return entry.Obj
             Dim obj As ISAFObject = mConnect.Server.CreateObject(f.LinkObject)
+            Dim target As SAFDataObject = Engine(obj)
+            If target.mFields.Count = 0 Then
+                ' A plain table gets the key column that the link looks it up by.
+                target.EnsureTable()
+                target.AddMissingColumns({CStr(f.LinkProperty.Name)})
+            End If
             obj.Filter = f.LinkQuery.Replace("<?>", "@p0")
-            Engine(obj).mFilterValues = {Mellaria.SAF.SAFConnect.ToDb(key)}
+            target.mFilterValues = {Mellaria.SAF.SAFConnect.ToDb(key)}
             obj.Init()
             If obj.EOF AndAlso CBool(If(Attributes(AttrSubProperty), False)) Then
                 obj.AddNew()
@@ -367,8 +373,9 @@ Namespace Mellaria.SAF
             End Try
         End Function
 
+        ''' <summary>Saves a linked record the way the host saves one: its own checks first, then its Update.</summary>
         Private Shared Sub SaveLink(ByVal obj As ISAFObject)
-            If Not obj.Update() Then
+            If Not obj.IsValid OrElse Not obj.Update() Then
                 Throw New InvalidOperationException(obj.SAFType & ": " & CStr(If(Engine(obj).Attributes(AttrError), obj.Attributes(AttrError))))
             End If
         End Sub
