@@ -62,6 +62,7 @@ Module Program
                     Console.WriteLine(String.Join(" ", SAFDataObject.Engine(obj).FieldNames.Select(Function(n) n & "=" & Convert.ToString(obj.Field(n)))))
                     obj.NextRec()
                 Loop
+                Console.WriteLine(obj.Count & " row(s)")
                 Return True
             Case "add", "edit", "delete"
                 If command <> "add" Then
