@@ -7,16 +7,18 @@ Imports Mellaria.SAF.SAFParamsTypeLib
 Imports Mellaria.SAF.SAFTypeLibNET
 Imports Mellaria.SAF.ServFunctions
 
-Module Program
+Public Module Program
 
     Private Class ConsoleCallback
         Implements ISAFCallback
+        Public Shown As Boolean
         Public Function Notify(ByVal id As Integer, ByVal kind As enuSAFNotifies, ByVal text As String, ByVal value As Object) As Boolean Implements ISAFCallback.Notify
             Console.WriteLine("Notify " & CInt(kind) & " " & text & " " & CStr(value))
             Return True
         End Function
         Public Function MsgBox(ByVal id As Integer, ByVal text As String, ByVal style As SAFMsgBoxStyle, ByVal title As String, ByVal helpFile As String, ByVal helpContext As Integer) As Object Implements ISAFCallback.MsgBox
             Console.WriteLine("MsgBox: " & text)
+            Shown = True
             Return Nothing
         End Function
     End Class
@@ -95,7 +97,8 @@ Module Program
                 Return True
             Case "exec"
                 Dim params As ISAFParams = conn.Parent.newISAFParams()
-                ParamsValue(params, "CallBack") = New ConsoleCallback
+                Dim callback As New ConsoleCallback
+                ParamsValue(params, "CallBack") = callback
                 For Each pair As String In rest.Skip(1)
                     Dim key As String = pair.Substring(0, pair.IndexOf("="c)), value As String = pair.Substring(pair.IndexOf("="c) + 1)
                     If key = "ID" Then
@@ -112,7 +115,8 @@ Module Program
                 For Each key As String In {"ReturnID", "ErrorMessage", "Cancelled"}
                     If params.Exists(key) Then Console.WriteLine(key & ": " & Convert.ToString(ParamsValue(params, key)))
                 Next
-                Return True
+                ' The reports show their failures, the licence refusal among them, as a message box.
+                Return Not callback.Shown AndAlso Not Equals(result, False)
         End Select
         Console.WriteLine("Unknown command: " & command)
         Return False
