@@ -67,16 +67,17 @@ Public Module Program
                 Console.WriteLine(obj.Count & " row(s)")
                 Return True
             Case "add", "edit", "delete"
-                If command <> "add" Then
-                    obj.Filter = "ID=" & CInt(rest(0))
-                    rest.RemoveAt(0)
-                End If
                 obj.Init()
                 If command = "add" Then
                     obj.AddNew()
-                ElseIf obj.EOF Then
-                    Console.WriteLine("No record with that ID")
-                    Return False
+                Else
+                    ' The stand-in's bookmark is the record's ID.
+                    obj.Bookmark = CInt(rest(0))
+                    If obj.EOF OrElse CInt(obj.Field("ID")) <> CInt(rest(0)) Then
+                        Console.WriteLine("No record with that ID")
+                        Return False
+                    End If
+                    rest.RemoveAt(0)
                 End If
                 If command = "delete" Then
                     Console.WriteLine("Deleted: " & obj.Delete())

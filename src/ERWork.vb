@@ -50,7 +50,11 @@ Public Class ERWork
         Next pParam
         ' The merge is logged against TargetID only when the audit level for this register is 4.
         If mSAFConnect.GetAudit(0, "REGISTER", ISAFObject_SAFType, 0, 4) = 4 Then
-            rs = mSAFConnect.Parent.InitObject("SELECT Code FROM " & ISAFObject_SAFType & " WHERE ID=" & CInt(Val(CStr(SAFServFunctions.ParamsValue(pParams, "TargetID")))), "", "", "", SAFRecordSetType.SAFForwardOnly)
+            ' The target is found by walking the register, so no value goes into the SQL.
+            rs = mSAFConnect.Parent.InitObject(ISAFObject_SAFType, "", "", "", SAFRecordSetType.SAFForwardOnly)
+            Do While Not rs.EOF AndAlso CInt(rs.Field("ID")) <> CInt(Val(CStr(SAFServFunctions.ParamsValue(pParams, "TargetID"))))
+                rs.NextRec()
+            Loop
             If Not rs.EOF Then mSAFConnect.WriteLog(LogActionEnum.LogAction_Modify, ISAFObject_SAFType, SAFServFunctions.ParamsValue(pParams, "TargetID"), ISAFObject_SAFType & " Aggregated/Updated", rs.Field("code"), 0)
             rs = Nothing
         End If

@@ -68,13 +68,13 @@ Public Class PersonTests
             Dim rec As ISAFObject = conn.Server.CreateObject(type)
             Assert.Equal("", Host.Save(rec, "WRPERSON.NAME", "Ann"))
             Dim personID As Integer = CInt(rec.Field("IDWRPERSON"))
-            Assert.NotEqual(0, personID)
+            Assert.Equal(1, personID)
             rec.Field("WRPERSON.NAME") = "Anna"
             Assert.True(rec.Update())
             Assert.Equal("", Host.Save(rec, "IDWRPERSON", personID))
             Assert.Equal({"Anna"}, conn.Rows("SELECT NAME FROM WRPERSON").Select(Function(r) CStr(r("NAME"))))
 
-            rec.Filter = "IDWRPERSON=" & personID
+            rec.Filter = "IDWRPERSON=1"
             rec.Init()
             Assert.Equal(2, rec.Count)
             Assert.Equal("Anna", CStr(CType(rec.Field("WRPERSON"), ISAFObject).Field("NAME")))
