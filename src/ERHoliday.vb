@@ -5,7 +5,7 @@ Imports Mellaria.SAF.ServFunctions
 
 ''' <summary>
 ''' COM clients see only ISAFObject, because no class interface is generated. Almost every member
-''' passes straight to mData. Only Update, IsValid, Execute, Field_1 set, some Attributes and
+''' passes straight to mData. Only Update, IsValid, Execute, Field set, some Attributes and
 ''' SAFConnect add logic of their own.
 ''' </summary>
 <System.Runtime.InteropServices.ComVisible(True), _
@@ -376,7 +376,7 @@ Imports Mellaria.SAF.ServFunctions
         End Get
     End Property
 
-    '.......... Field_1
+    '.......... Field
     Private Property S_Field_1(ByVal pIndex As String) As Object Implements ISAFObject.Field
         Get
             S_Field_1 = mData.Field(pIndex)
@@ -504,7 +504,7 @@ Imports Mellaria.SAF.ServFunctions
             End Select
         End Get
         Set (ByVal value As Object)
-            ' Mirrors the Field_1 setter: references are assigned as objects, while strings and
+            ' Mirrors the Field setter: references are assigned as objects, while strings and
             ' plain values go through let_Attributes.
             If IsReference(value) AndAlso Not TypeOf (value) Is String Then
                 mData.Attributes(index) = value

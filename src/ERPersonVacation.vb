@@ -357,7 +357,7 @@ Public Class ERPersonVacation
 		Set(ByVal value As Object)
 			' A non-string object is assigned by reference. A dotted name such as "WRPERSON.NAME"
 			' (first dot at 9) sets "NAME" on the linked object returned by field "WRPERSON", with
-			' any further dots left to that object. All other values go through LetField.
+			' any further dots left to that object. All other values go through let_Field.
 			If IsReference(value) AndAlso (TypeOf value Is String = False) Then
 				mData.Field(pIndex) = value
 			ElseIf InStr(1, pIndex, ".", CompareMethod.Binary) Then
@@ -482,7 +482,7 @@ Public Class ERPersonVacation
 		End Get
 		Set(ByVal value As Object)
 			' Objects other than strings are assigned by reference, everything else by value
-			' through LetAttributes.
+			' through let_Attributes.
 			If IsReference(value) AndAlso (TypeOf value Is String = False) Then
 				mData.Attributes(index) = value
 			Else
