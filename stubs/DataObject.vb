@@ -321,10 +321,6 @@ Namespace Mellaria.SAF
             Return obj
         End Function
 
-        Private Function LinkField(ByVal name As String) As ISAFField
-            Return Layout.FindField(name)
-        End Function
-
         ' ---- writing ----
 
         Public Function AddNew() As Boolean Implements ISAFObject.AddNew
@@ -346,7 +342,7 @@ Namespace Mellaria.SAF
                 If mRawSql IsNot Nothing Then Throw New InvalidOperationException("The object is read-only")
                 ' Linked records this row points at are saved first, so that their new IDs can be stored here.
                 For Each name As String In mLinks.Keys.ToList()
-                    Dim f As ISAFField = LinkField(name), entry As LinkEntry = mLinks(name)
+                    Dim f As ISAFField = Layout.FindField(name), entry As LinkEntry = mLinks(name)
                     If CStr(f.LinkProperty.Name).Equals("ID", StringComparison.OrdinalIgnoreCase) AndAlso Engine(entry.Obj).Pending Then
                         SaveLink(entry.Obj)
                         Field(CStr(f.LinkProperty.Value)) = entry.Obj.Field("ID")
@@ -358,7 +354,7 @@ Namespace Mellaria.SAF
                 End If
                 ' Linked records that point at this row are saved after it.
                 For Each name As String In mLinks.Keys.ToList()
-                    Dim f As ISAFField = LinkField(name), entry As LinkEntry = mLinks(name)
+                    Dim f As ISAFField = Layout.FindField(name), entry As LinkEntry = mLinks(name)
                     If Engine(entry.Obj).Pending Then
                         If Not CStr(f.LinkProperty.Name).Equals("ID", StringComparison.OrdinalIgnoreCase) Then entry.Obj.Field(CStr(f.LinkProperty.Name)) = Field(CStr(f.LinkProperty.Value))
                         SaveLink(entry.Obj)

@@ -9,7 +9,7 @@ Module Host
         Return New SAFConnect(":memory:", GetType(Mellaria.SAF.SAFPersonnel.ERHoliday).Assembly)
     End Function
 
-    ''' <summary>AddNew (or the current row when id is given), the fields, IsValid, Update; "" or the error text.</summary>
+    ''' <summary>AddNew, the fields, IsValid, Update: "" or the error text, as the host shows it.</summary>
     Public Function Save(ByVal obj As ISAFObject, ByVal ParamArray pairs() As Object) As String
         obj.Init()
         obj.AddNew()
@@ -19,10 +19,6 @@ Module Host
         If Not obj.IsValid Then Return CStr(obj.Attributes(37))
         If Not obj.Update() Then Return If(obj.IsValid, "Update failed", CStr(obj.Attributes(37)))
         Return ""
-    End Function
-
-    Public Function Rows(ByVal conn As SAFConnect, ByVal sql As String) As List(Of Dictionary(Of String, Object))
-        Return conn.Rows(sql)
     End Function
 
 End Module
