@@ -76,7 +76,9 @@ Public Class RegisterTests
             Assert.Equal("CodeErr_MustHaveAValue", Host.Save(reg, "NAME", "no code"))
             Assert.Equal("", Host.Save(reg, "CODE", "A", "NAME", "a"))
             Assert.Contains("CODE", Host.Save(reg, "CODE", "A", "NAME", "dup"))
-            Assert.Equal(1L, conn.Scalar("SELECT COUNT(*) FROM ERDISABILITY"))
+            Dim row = conn.Rows("SELECT DXCODE, TS FROM ERDISABILITY").Single()
+            Assert.Equal("", CStr(row("DXCODE")))
+            Assert.Equal("1899-12-30T00:00:00", CStr(row("TS")))
         End Using
     End Sub
 

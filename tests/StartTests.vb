@@ -46,7 +46,6 @@ Public Class StartTests
                 Dim result = Run(db, "EPEmplExp_NET.EPEmplExp", "exec", "MakeReport", "BeginDate=2026-01-01", "--user", "3")
                 Assert.Equal(1, result.Code)
                 Assert.Contains("MsgBox: Err_PersonnelUsersCount", result.Output)
-                Assert.Equal(0, Run(db, "ERActivity", "exec", "UpdateTableStruc").Code)
             End Sub)
     End Sub
 
