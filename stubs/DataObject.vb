@@ -298,7 +298,8 @@ Namespace Mellaria.SAF
         End Property
 
         ''' <summary>The object a link field names, opened on the rows whose LinkProperty.Name column holds this
-        ''' row's LinkProperty.Value field. With the sub-property flag (7) set, a missing record is started.</summary>
+        ''' row's LinkProperty.Value field; a key of 0 or empty selects no row. With the sub-property flag (7)
+        ''' set, a missing record is started.</summary>
         Private Function Link(ByVal f As ISAFField) As ISAFObject
             Dim key As Object = Field(CStr(f.LinkProperty.Value))
             Dim entry As LinkEntry = Nothing
@@ -310,8 +311,12 @@ Namespace Mellaria.SAF
                 target.EnsureTable()
                 target.AddMissingColumns({CStr(f.LinkProperty.Name)})
             End If
-            obj.Filter = f.LinkQuery.Replace("<?>", "@p0")
-            target.mFilterValues = {Mellaria.SAF.SAFConnect.ToDb(key)}
+            If key Is Nothing OrElse IsDBNull(key) OrElse CStr(key) = "" OrElse CStr(key) = "0" Then
+                obj.Filter = "0=1"
+            Else
+                obj.Filter = f.LinkQuery.Replace("<?>", "@p0")
+                target.mFilterValues = {Mellaria.SAF.SAFConnect.ToDb(key)}
+            End If
             obj.Init()
             If obj.EOF AndAlso CBool(If(Attributes(AttrSubProperty), False)) Then
                 obj.AddNew()
@@ -415,6 +420,15 @@ Namespace Mellaria.SAF
             EnsureOpen()
             If mIsNew Then Return CancelUpdate()
             If Current Is Nothing OrElse mRawSql IsNot Nothing Then Return False
+            ' The rows that a deleting link (samDelete) selects go with this row.
+            For Each f As ISAFField In mFields
+                If f.FType = LinkType AndAlso (f.LinkAttributes And LinkAttributeEnum.samDelete) <> 0 Then
+                    Dim rows As ISAFObject = Link(f)
+                    Do While rows.FirstRec()
+                        If Not rows.Delete() Then Return False
+                    Loop
+                End If
+            Next
             mConnect.Execute("DELETE FROM " & Column(TableName) & " WHERE ID = @p0", Current("ID"))
             mRows.RemoveAt(mPos)
             Reset()

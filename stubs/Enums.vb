@@ -617,7 +617,7 @@ Namespace Mellaria.SAF.SAFTypeLibNET
         LinkAttr_LinkOnFlds = 0
         lnkAttrIsCollection = 0
         SAFLinkCopy = 0
-        samDelete = 0
+        samDelete = 32
         sfComplexLink = 0
         sfUpdateExternal = 0
         LinkAttr_OneWay = 2

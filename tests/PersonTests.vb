@@ -97,6 +97,20 @@ Public Class PersonTests
         End Using
     End Sub
 
+    ''' <summary>A NEXT write on a new period record starts a new record that points back at it; the
+    ''' records already there stay as they were.</summary>
+    <Fact>
+    Public Sub NextWriteOnANewPeriodMakesANewRecord()
+        Using conn As SAFConnect = Host.Connect()
+            Dim work As ISAFObject = conn.Server.CreateObject("WRPersonWork")
+            Assert.Equal("", Host.Save(work, "OCCUPATION", "Senior"))
+            Assert.Equal("", Host.Save(work, "OCCUPATION", "Head", "NEXT.OCCUPATION", "Follower"))
+            Dim rows = conn.Rows("SELECT OCCUPATION, IDFIRST FROM WRPERSONWORK ORDER BY ID")
+            Assert.Equal({"Senior", "Head", "Follower"}, rows.Select(Function(r) CStr(r("OCCUPATION"))))
+            Assert.Equal({0L, 0L, 2L}, rows.Select(Function(r) r("IDFIRST")))
+        End Using
+    End Sub
+
     <Fact>
     Public Sub PersonWorkUpdateTableStrucAddsTheMissingColumns()
         Using conn As SAFConnect = Host.Connect()

@@ -83,18 +83,30 @@ Public Class ReportTests
         End Using
     End Sub
 
-    ''' <summary>The result tables open and list the rows a report run leaves in them.</summary>
+    ''' <summary>The result tables list a definition's rows; deleting the definition deletes its rows of the
+    ''' three result kinds (links with samDelete) and leaves another definition's rows.</summary>
     <Fact>
-    Public Sub ResultTableListsItsRows()
+    Public Sub DeletingADefinitionDeletesItsResultRows()
         Using conn As SAFConnect = Host.Connect()
-            Const key As String = "IDEPPERSON"
-            Dim result As ISAFObject = conn.Server.CreateObject("EPPersonRow")
-            Assert.Equal("", Host.Save(result, key, 7))
-            Assert.Equal("", Host.Save(result, key, 8))
-            result.Filter = key & ">7"
-            result.Init()
-            Assert.Equal(1, result.Count)
-            Assert.Equal(8, result.Field(key))
+            Dim def As ISAFObject = conn.Server.CreateObject("EPPerson")
+            Assert.Equal("", Host.Save(def, "ERDIVISIONIDS", "1"))
+            Assert.Equal("", Host.Save(def, "ERDIVISIONIDS", "2"))
+            Dim kinds As String() = {"EPPersonRow", "EPPersonVacation", "EPPersonVYear"}
+            For Each kind As String In kinds
+                Dim rows As ISAFObject = conn.Server.CreateObject(kind)
+                For Each id As Integer In {1, 1, 2}
+                    Assert.Equal("", Host.Save(rows, "IDEPPERSON", id))
+                Next
+                rows.Filter = "IDEPPERSON=1"
+                rows.Init()
+                Assert.Equal(2, rows.Count)
+            Next
+            def.Filter = "ID=1"
+            def.Init()
+            Assert.True(def.Delete())
+            For Each kind As String In kinds
+                Assert.Equal({2L}, conn.Rows("SELECT IDEPPERSON FROM " & kind).Select(Function(r) r("IDEPPERSON")))
+            Next
         End Using
     End Sub
 
