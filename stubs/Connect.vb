@@ -193,25 +193,44 @@ Namespace Mellaria.SAF
             Return obj
         End Function
 
-        ''' <summary>The registry: the project class whose ProgId or name fits, with its SAFConnect set;
-        ''' a type the project does not serve gets a plain data object over the table of that name.</summary>
+        ''' <summary>The registry: the project class whose ProgId or name fits, with its SAFConnect set; a name that
+        ''' fits none resolves to the class whose storage query (object attribute 21) names that table, and only a
+        ''' name that fits no class gets a plain data object over the table of that name.</summary>
         Public Function CreateObject(ByVal progIdOrType As String) As ISAFObject
             Dim name As String = progIdOrType.Split("."c).Last()
-            For Each t As Type In mProject.GetTypes()
-                If t.IsClass AndAlso Not t.IsAbstract AndAlso GetType(ISAFObject).IsAssignableFrom(t) Then
-                    Dim progId As Runtime.InteropServices.ProgIdAttribute = t.GetCustomAttribute(Of Runtime.InteropServices.ProgIdAttribute)()
-                    If (progId IsNot Nothing AndAlso String.Equals(progId.Value, progIdOrType, StringComparison.OrdinalIgnoreCase)) OrElse
-                       String.Equals(t.Name, name, StringComparison.OrdinalIgnoreCase) Then
-                        Dim obj As ISAFObject = CType(Activator.CreateInstance(t), ISAFObject)
-                        obj.SAFConnect = mConnect
-                        Return obj
-                    End If
-                End If
-            Next
+            Dim found As Type = ProjectClasses().FirstOrDefault(
+                Function(t) String.Equals(t.GetCustomAttribute(Of Runtime.InteropServices.ProgIdAttribute)()?.Value, progIdOrType, StringComparison.OrdinalIgnoreCase) OrElse
+                            String.Equals(t.Name, name, StringComparison.OrdinalIgnoreCase))
+            If found Is Nothing Then StorageClasses().TryGetValue(name, found)
+            If found IsNot Nothing Then
+                Dim obj As ISAFObject = CType(Activator.CreateInstance(found), ISAFObject)
+                obj.SAFConnect = mConnect
+                Return obj
+            End If
             If Not Regex.IsMatch(name, "^\w+$") Then Throw New ArgumentException("Unknown object type: " & progIdOrType)
             Dim plain As New SAFDataObject(mConnect)
             plain.Query = "SELECT * FROM " & name
             Return plain
+        End Function
+
+        Private Function ProjectClasses() As IEnumerable(Of Type)
+            Return mProject.GetTypes().Where(Function(t) t.IsClass AndAlso Not t.IsAbstract AndAlso GetType(ISAFObject).IsAssignableFrom(t))
+        End Function
+
+        Private mStorage As Dictionary(Of String, Type)
+
+        ''' <summary>Each table that a class's storage query (object attribute 21) names, mapped to that class.</summary>
+        Private Function StorageClasses() As Dictionary(Of String, Type)
+            If mStorage Is Nothing Then
+                mStorage = New Dictionary(Of String, Type)(StringComparer.OrdinalIgnoreCase)
+                For Each t As Type In ProjectClasses()
+                    Dim obj As ISAFObject = CType(Activator.CreateInstance(t), ISAFObject)
+                    obj.SAFConnect = mConnect
+                    Dim m As Match = Regex.Match(If(TryCast(SAFDataObject.Engine(obj).Attributes(21), String), ""), "\bFROM\s+(\w+)", RegexOptions.IgnoreCase)
+                    If m.Success Then mStorage(m.Groups(1).Value) = t
+                Next
+            End If
+            Return mStorage
         End Function
     End Class
 

@@ -47,7 +47,8 @@ Namespace Mellaria.SAF.ServFunctions
             Return CStr(n)
         End Function
 
-        ''' <summary>"" when no other row holds the value of a unique key of the wrapper's key list (attribute 55), else a message naming the field.</summary>
+        ''' <summary>"" when no other row holds the value of a unique key of the wrapper's key list (attribute 55),
+        ''' compared without regard to case, else a message naming the field.</summary>
         Public Function CheckUniqueFields(ByVal obj As ISAFObject) As String
             Dim data As SAFDataObject = SAFDataObject.Engine(obj)
             Dim keys As ISAFParams = TryCast(obj.Parent.Attributes(55), ISAFParams)
@@ -57,7 +58,9 @@ Namespace Mellaria.SAF.ServFunctions
                     Dim column As String = CStr(ParamsValue(key, "Field_1"))
                     Dim value As Object = obj.Field(column)
                     If value Is Nothing OrElse IsDBNull(value) OrElse CStr(value) = "" Then Continue For
-                    If CLng(data.Connect.Scalar("SELECT COUNT(*) FROM [" & data.TableName & "] WHERE [" & column & "] = @p0 AND ID <> @p1", value, obj.Field("ID"))) > 0 Then
+                    ' The files compare under Option Compare Text: 'en' and 'EN' are one code.
+                    If data.Connect.Rows("SELECT [" & column & "] AS V FROM [" & data.TableName & "] WHERE ID <> @p0", obj.Field("ID")).
+                            Any(Function(r) r("V") IsNot Nothing AndAlso StrComp(CStr(r("V")), CStr(value), CompareMethod.Text) = 0) Then
                         Return "The value '" & CStr(value) & "' of field " & column & " is already used."
                     End If
                 End If
@@ -66,22 +69,24 @@ Namespace Mellaria.SAF.ServFunctions
         End Function
 
         ''' <summary>Merges record sourceID into ParamsValue(params, "TargetID"): every column of the wrapper's referencing
-        ''' tables (attribute 39) is pointed at the target, and the source record is deleted.</summary>
+        ''' array (attribute 39; each object reached through the registry to its table) is pointed at the target, and the
+        ''' source record is deleted. When either record does not exist nothing changes and the result is False.</summary>
         Public Function AggrRec(ByVal obj As ISAFObject, ByVal sourceID As Integer, ByVal params As ISAFParams) As Boolean
             Dim data As SAFDataObject = SAFDataObject.Engine(obj)
+            Dim conn As SAFConnect = data.Connect
             Dim targetID As Integer = CInt(Val(ParamsValue(params, "TargetID")))
-            If targetID = 0 OrElse targetID = sourceID Then Return False
+            If targetID = sourceID OrElse CLng(conn.Scalar("SELECT COUNT(*) FROM [" & data.TableName & "] WHERE ID IN (@p0, @p1)", sourceID, targetID)) < 2 Then Return False
             Dim refs As Array = TryCast(obj.Parent.Attributes(39), Array)
             If refs IsNot Nothing Then
                 For i As Integer = refs.GetLowerBound(0) To refs.GetUpperBound(0)
-                    Dim table As String = CStr(refs.GetValue(i, refs.GetLowerBound(1)))
+                    Dim table As String = SAFDataObject.Engine(conn.Server.CreateObject(CStr(refs.GetValue(i, refs.GetLowerBound(1))))).TableName
                     Dim column As String = CStr(refs.GetValue(i, refs.GetLowerBound(1) + 1))
-                    If data.Connect.TableExists(table) AndAlso data.Connect.ColumnExists(table, column) Then
-                        data.Connect.Execute("UPDATE [" & table & "] SET [" & column & "] = @p0 WHERE [" & column & "] = @p1", targetID, sourceID)
+                    If conn.TableExists(table) AndAlso conn.ColumnExists(table, column) Then
+                        conn.Execute("UPDATE [" & table & "] SET [" & column & "] = @p0 WHERE [" & column & "] = @p1", targetID, sourceID)
                     End If
                 Next
             End If
-            data.Connect.Execute("DELETE FROM [" & data.TableName & "] WHERE ID = @p0", sourceID)
+            conn.Execute("DELETE FROM [" & data.TableName & "] WHERE ID = @p0", sourceID)
             Return True
         End Function
 

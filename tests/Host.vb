@@ -17,7 +17,7 @@ Module Host
             obj.Field(CStr(pairs(i))) = pairs(i + 1)
         Next
         If Not obj.IsValid Then Return CStr(obj.Attributes(37))
-        If Not obj.Update() Then Return If(obj.IsValid, "Update failed", CStr(obj.Attributes(37)))
+        If Not obj.Update() Then Return CStr(If(obj.IsValid, SAFDataObject.Engine(obj).Attributes(37), obj.Attributes(37)))
         Return ""
     End Function
 

@@ -48,8 +48,9 @@ Public Class PersonTests
         End Using
     End Sub
 
-    ''' <summary>Each person record: a dotted-name write creates the linked person and stores its ID, a second
-    ''' write renames it in place, and records are listed by person and deleted.</summary>
+    ''' <summary>Each person record: a dotted-name write through WRPERSON (ERPerson, by its storage query) meets
+    ''' ERPerson's rules (Code required, the licence check for a non-archived person), creates the person and
+    ''' stores its ID, a second write changes it in place, and records are listed by person and deleted.</summary>
     <Theory>
     <InlineData("WRPersonWork")>
     <InlineData("ERPersonSupplies")>
@@ -66,18 +67,20 @@ Public Class PersonTests
     Public Sub PersonRecordWritesThroughItsPersonLink(ByVal type As String)
         Using conn As SAFConnect = Host.Connect()
             Dim rec As ISAFObject = conn.Server.CreateObject(type)
-            Assert.Equal("", Host.Save(rec, "WRPERSON.NAME", "Ann"))
+            Assert.EndsWith("CodeErr_MustHaveAValue", Host.Save(rec, "WRPERSON.ERECORD_STATE", "A"))
+            Assert.EndsWith("Err_PersonnelUsersCount", Host.Save(rec, "WRPERSON.CODE", "P0"))
+            Assert.Equal("", Host.Save(rec, "WRPERSON.CODE", "P5", "WRPERSON.ERECORD_STATE", "A"))
             Dim personID As Integer = CInt(rec.Field("IDWRPERSON"))
             Assert.Equal(1, personID)
-            rec.Field("WRPERSON.NAME") = "Anna"
+            rec.Field("WRPERSON.CODE") = "P6"
             Assert.True(rec.Update())
             Assert.Equal("", Host.Save(rec, "IDWRPERSON", personID))
-            Assert.Equal({"Anna"}, conn.Rows("SELECT NAME FROM WRPERSON").Select(Function(r) CStr(r("NAME"))))
+            Assert.Equal({"P6"}, conn.Rows("SELECT CODE FROM ERPERSON").Select(Function(r) CStr(r("CODE"))))
 
             rec.Filter = "IDWRPERSON=1"
             rec.Init()
             Assert.Equal(2, rec.Count)
-            Assert.Equal("Anna", CStr(CType(rec.Field("WRPERSON"), ISAFObject).Field("NAME")))
+            Assert.Equal("P6", CStr(CType(rec.Field("WRPERSON"), ISAFObject).Field("CODE")))
             Assert.True(rec.Delete())
             Assert.Equal(1L, conn.Scalar("SELECT COUNT(*) FROM " & type))
         End Using

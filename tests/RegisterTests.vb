@@ -29,7 +29,7 @@ Public Class RegisterTests
     End Sub
 
     ''' <summary>The save rules of the registers that stamp their records: DXCode generated, TS, bit 256
-    ''' of SYS_FLAGS cleared, a duplicate CODE refused with nothing written.</summary>
+    ''' of SYS_FLAGS cleared, a duplicate CODE (in any case) refused with nothing written.</summary>
     <Theory>
     <InlineData("ERActivity")>
     <InlineData("ERTraining")>
@@ -47,7 +47,7 @@ Public Class RegisterTests
             Assert.Equal("CodeErr_MustHaveAValue", Host.Save(reg, "NAME", "no code"))
             Assert.Equal("", Host.Save(reg, "CODE", "A", "NAME", "a", "SYS_FLAGS", 258))
             Assert.Equal("", Host.Save(reg, "CODE", "B", "NAME", "b"))
-            Assert.Contains("CODE", Host.Save(reg, "CODE", "A", "NAME", "dup"))
+            Assert.Contains("CODE", Host.Save(reg, "CODE", "a", "NAME", "dup"))
             Dim rows = conn.Rows("SELECT * FROM " & type & " ORDER BY ID")
             Assert.Equal(2, rows.Count)
             Assert.Equal(2L, rows(0)("SYS_FLAGS"))
@@ -107,41 +107,64 @@ Public Class RegisterTests
         End Using
     End Sub
 
-    ''' <summary>AggregateRecords: the listed record is merged into TargetID, the row that referred to it
-    ''' (the class's first referencing table) now refers to the target, and the merge is logged at audit level 4.</summary>
+    ''' <summary>AggregateRecords: the listed record is merged into TargetID; a row of the class's referencing array,
+    ''' saved through the class whose table its object name reaches (WRPerson is ERPerson, WRPersonVacation is
+    ''' ERPersonVacation, ...), now refers to the target; the merge is logged at audit level 4.</summary>
     <Theory>
-    <InlineData("ERActivity")>
-    <InlineData("ERTraining")>
-    <InlineData("ERLanguage")>
-    <InlineData("ERDisability")>
-    <InlineData("ERDivision")>
-    <InlineData("ERPosition")>
-    <InlineData("ERJob")>
-    <InlineData("ERPayAccount")>
-    <InlineData("WREducation")>
-    <InlineData("ERWork")>
-    <InlineData("EREmplFreeze")>
-    Public Sub MergeMovesReferencesToTheTarget(ByVal type As String)
+    <InlineData("ERActivity", 0, "ERPersonActivity")>
+    <InlineData("ERTraining", 0, "ERPersonTraining")>
+    <InlineData("ERLanguage", 0, "ERPersonLanguage")>
+    <InlineData("ERDisability", 1, "ERPersonDisability")>
+    <InlineData("ERDivision", 0, "ERPerson", "CODE", "P1", "ERECORD_STATE", "A")>
+    <InlineData("ERPosition", 0, "ERPerson", "CODE", "P1", "ERECORD_STATE", "A")>
+    <InlineData("ERJob", 1, "WRPersonWork")>
+    <InlineData("ERPayAccount", 4, "ERPersonVacation")>
+    <InlineData("WREducation", 0, "WRPersonEducation")>
+    <InlineData("ERWork", 0, "WRPersonWork")>
+    <InlineData("EREmplFreeze", 0, "EPEmplExp")>
+    Public Sub MergeMovesReferencesToTheTarget(ByVal type As String, ByVal refRow As Integer, ByVal through As String, ByVal ParamArray fields() As Object)
         Using conn As SAFConnect = Host.Connect()
             conn.AuditLevel = 4
             Dim reg As ISAFObject = conn.Server.CreateObject(type)
             Assert.Equal("", Host.Save(reg, "CODE", "A", "NAME", "a"))
             Assert.Equal("", Host.Save(reg, "CODE", "B", "NAME", "b"))
             Dim refs As Object(,) = CType(reg.Attributes(39), Object(,))
-            Dim table As String = CStr(refs(0, 0)), column As String = CStr(refs(0, 1))
-            conn.Execute("CREATE TABLE [" & table & "] (ID INTEGER PRIMARY KEY, [" & column & "] INTEGER)")
-            conn.Execute("INSERT INTO [" & table & "] ([" & column & "]) VALUES (2), (1)")
+            Dim column As String = CStr(refs(refRow, 1))
+            Dim referrer As ISAFObject = conn.Server.CreateObject(through)
+            Assert.Equal("", Host.Save(referrer, {column, CObj(2)}.Concat(fields).ToArray()))
 
             Dim params As ISAFParams = conn.Parent.newISAFParams()
             ParamsValue(params, "ID", "1") = 2
             ParamsValue(params, "TargetID") = 1
             Assert.Equal(True, reg.Execute("AggregateRecords", params))
 
-            Assert.Equal({1L, 1L}, conn.Rows("SELECT [" & column & "] AS C FROM [" & table & "]").Select(Function(r) r("C")))
+            referrer.Init()
+            Assert.Equal(1, referrer.Field(column))
             Assert.Equal({"A"}, conn.Rows("SELECT CODE FROM " & type).Select(Function(r) CStr(r("CODE"))))
             Dim log = conn.Rows("SELECT * FROM SAFLOG")
             Assert.Equal("A", CStr(Assert.Single(log)("CODE")))
             Assert.Equal(type & " Aggregated/Updated", CStr(log(0)("TEXT")))
+        End Using
+    End Sub
+
+    ''' <summary>A merge whose record or whose target does not exist changes nothing.</summary>
+    <Fact>
+    Public Sub MergeWithAMissingRecordChangesNothing()
+        Using conn As SAFConnect = Host.Connect()
+            Dim reg As ISAFObject = conn.Server.CreateObject("ERActivity")
+            Assert.Equal("", Host.Save(reg, "CODE", "A", "NAME", "a"))
+            Assert.Equal("", Host.Save(reg, "CODE", "B", "NAME", "b"))
+            Dim referrer As ISAFObject = conn.Server.CreateObject("ERPersonActivity")
+            Assert.Equal("", Host.Save(referrer, "IDERACTIVITY", 2))
+            For Each pair As Integer() In {New Integer() {77, 1}, New Integer() {2, 99}}
+                Dim params As ISAFParams = conn.Parent.newISAFParams()
+                ParamsValue(params, "ID", "1") = pair(0)
+                ParamsValue(params, "TargetID") = pair(1)
+                Assert.Null(reg.Execute("AggregateRecords", params))
+            Next
+            Assert.Equal(2L, conn.Scalar("SELECT COUNT(*) FROM ERACTIVITY"))
+            referrer.Init()
+            Assert.Equal(2, referrer.Field("IDERACTIVITY"))
         End Using
     End Sub
 
