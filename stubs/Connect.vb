@@ -24,6 +24,8 @@ Namespace Mellaria.SAF
         Public Sub New(ByVal databasePath As String, ByVal project As Assembly)
             mDb = New SqliteConnection("Data Source=" & databasePath)
             mDb.Open()
+            ' Text as the files compare it under Option Compare Text: 'en' and 'EN' are one code.
+            mDb.CreateCollation("VBTEXT", Function(a As String, b As String) StrComp(a, b, CompareMethod.Text))
             mServer = New SAFServer(Me, project)
         End Sub
 

@@ -58,9 +58,7 @@ Namespace Mellaria.SAF.ServFunctions
                     Dim column As String = CStr(ParamsValue(key, "Field_1"))
                     Dim value As Object = obj.Field(column)
                     If value Is Nothing OrElse IsDBNull(value) OrElse CStr(value) = "" Then Continue For
-                    ' The files compare under Option Compare Text: 'en' and 'EN' are one code.
-                    If data.Connect.Rows("SELECT [" & column & "] AS V FROM [" & data.TableName & "] WHERE ID <> @p0", obj.Field("ID")).
-                            Any(Function(r) r("V") IsNot Nothing AndAlso StrComp(CStr(r("V")), CStr(value), CompareMethod.Text) = 0) Then
+                    If CLng(data.Connect.Scalar("SELECT COUNT(*) FROM [" & data.TableName & "] WHERE [" & column & "] = @p0 COLLATE VBTEXT AND ID <> @p1", value, obj.Field("ID"))) > 0 Then
                         Return "The value '" & CStr(value) & "' of field " & column & " is already used."
                     End If
                 End If
