@@ -119,13 +119,13 @@ Partial Public Class EPPerson
 83:         aID = CInt(.Field("ID"))
 84:         aBeginDate0 = CDate(.Field("BeginDate"))
 85:         aEndDate0 = CDate(.Field("EndDate"))
+90:         If aEndDate0 < #1/1/1900# Then
+91:             aEndDate0 = Date.Today
+92:         End If
 86:         aVacationFromBalance = CBool(.Field("VacationFromBalance"))
 87:         aPersonFilter = aPersonFilter & " and (P.WorkEndDate>=" & SAFServFunctions.SQLDate(aEndDate0, False, True) & " or cast(P.WorkEndDate as int)<2) and P.WorkBeginDate<=" & SAFServFunctions.SQLDate(aEndDate0, False, True)
 88:         aPersonFilter = aPersonFilter & " and exists(select * from WRPersonVBalance X with (nolock) where P.ID=X.IDWRPerson)"
 89:     End With
-90:     If aEndDate0 < #1/1/1900# Then
-91:         aEndDate0 = Date.Today
-92:     End If
 93:     aTable = "tmpEPPersonPeriods_" & CStr(mSAFConnect.UserID)
         On Error Resume Next
 94:     mSAFConnect.ExecuteSQL("IF OBJECT_ID (N'" & aTable & "', N'U') IS NOT NULL drop table " & aTable, 4)
@@ -427,9 +427,9 @@ Partial Public Class EPPerson
                 vbTab & vbTab & vbTab & vbTab & vbTab & "where T.BeginDate<" & SAFServFunctions.SQLDate(aEndDate0, False, True) & ") X" & vbNewLine & _
                 vbTab & vbTab & vbTab & "group by X.IDWRPerson"
 203:        aSQL = "update V" & vbNewLine & _
-                "set VacationReserve=V.VacationBalance+TF1.Tariff-isnull(TF1.ExceptionTariff,0)-V.VacationDays-" & vbNewLine & _
+                "set VacationReserve=V.VacationBalance+isnull(TF1.Tariff,0)-isnull(TF1.ExceptionTariff,0)-V.VacationDays-" & vbNewLine & _
                 vbTab & vbTab & vbTab & "isnull((select sum(X.DayCount) from WRPersonVacation X with (nolock) where V.IDWRPerson=X.IDWRPerson and X.Method=N'A' and X.EndDate between V.BeginDate and " & SAFServFunctions.SQLDate(aEndDate0, False, True) & "),0)" & vbNewLine & _
-                vbTab & ", AddVacationReserve=V.AddVacationBalance+TF1.AddTariff-isnull(TF1.ExceptionATariff,0)-V.AddVacation" & vbNewLine & _
+                vbTab & ", AddVacationReserve=V.AddVacationBalance+isnull(TF1.AddTariff,0)-isnull(TF1.ExceptionATariff,0)-V.AddVacation" & vbNewLine & _
                 "from EPPersonVacation V" & vbNewLine & _
                 vbTab & "inner join (select X.ID, sum(X.C*X.YearDays/X.ReportDays) as YD" & vbNewLine & _
                 vbTab & vbTab & vbTab & "from (select A.ID, count(B.SAFDate) as C" & vbNewLine & _

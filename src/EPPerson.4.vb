@@ -330,7 +330,7 @@ L0:
 	End Function
 
 	Public Function UpdateTableStruc(ByRef pParams As ISAFParams) As Object
-		mData.Execute("UpdateTableStruc", pParams)
+		UpdateTableStruc = mData.Execute("UpdateTableStruc", pParams)
 	End Function
 
 	Private Function ISAFObject_Execute(ByVal name As String, Optional ByRef params As ISAFParams = Nothing, Optional ByVal pID As Integer = 0) As Object Implements ISAFObject.Execute

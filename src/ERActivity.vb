@@ -200,7 +200,7 @@ Public Class ERActivity
 	Private Function ISAFObject_Update() As Boolean Implements ISAFObject.Update
 		
 		'Set DXCode if new record
-		If mData.Field("DXCode") = "" Then
+		If IsDBNull(mData.Field("DXCode")) OrElse mData.Field("DXCode") = "" Then
 			mData.Field("DXCode") = SAFServFunctions.GetDXCode(mData, "")
 		ElseIf CBool(mSAFConnect.GetUserOption(0, "GDocument", "UpdateRegisterXML", 0, False)) Then 
 			mData.Field("DXCode") = mData.Field("Code")

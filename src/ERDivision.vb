@@ -263,7 +263,7 @@ Public Class ERDivision
     Private Function ISAFObject_Update() As Boolean Implements ISAFObject.Update
         ' An empty DXCode is always generated. A non-empty one is overwritten with Code only when
         ' the UpdateRegisterXML user option is on.
-        If mData.Field("DXCode") = "" Then
+        If IsDBNull(mData.Field("DXCode")) OrElse mData.Field("DXCode") = "" Then
 
             mData.Field("DXCode") = GetDXCode(mData, "")
 

@@ -178,7 +178,7 @@ Public Class EREmplFreeze
     Private Function ISAFObject_Update() As Boolean Implements ISAFObject.Update
         Dim errStr As String
         ' check DXCode
-        If CStr(mData.Field("DXCode")) = "" Then
+        If IsDBNull(mData.Field("DXCode")) OrElse CStr(mData.Field("DXCode")) = "" Then
             ' An empty DXCode is generated from the current record.
             mData.Field("DXCode") = SAFServFunctions.GetDXCode(mData, "")
         Else

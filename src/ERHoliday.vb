@@ -41,7 +41,7 @@ Imports Mellaria.SAF.ServFunctions
         ' cleared, because x And (x Xor 256) keeps every other bit. For example, 300 gives 300 And
         ' 44 = 44, and 44 stays 44. CInt needs a non-null SYS_FLAGS, which the field layout
         ' declares not null.
-        If mData.Field("DXCode") = "" Then
+        If IsDBNull(mData.Field("DXCode")) OrElse mData.Field("DXCode") = "" Then
             mData.Field("DXCode") = SAFServFunctions.GetDXCode(mData, "")
         End If
 

@@ -27,7 +27,7 @@ Public Class ERJob : Implements ISAFObject
         ' Purpose     : Update SYS_FLAGS
         '---------------------------------------------------------------------------------------
 
-        If mData.Field("DXCode") = "" Then
+        If IsDBNull(mData.Field("DXCode")) OrElse mData.Field("DXCode") = "" Then
             'Get the DXCode
             mData.Field("DXCode") = GetDXCode(mData, "")
         End If

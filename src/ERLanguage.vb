@@ -190,7 +190,7 @@ Public Class ERLanguage
 
       ' Update order: fill DXCode, stamp TS, clear bit 256 of SYS_FLAGS, check uniqueness, then
       ' save. Clearing uses x And (x Xor 256), e.g. 260 gives 260 And 4 = 4, and 4 stays 4.
-      If CStr(mData.Field("DXCode")) = "" Then
+      If IsDBNull(mData.Field("DXCode")) OrElse CStr(mData.Field("DXCode")) = "" Then
          mData.Field("DXCode") = GetDXCode(mData, "")
       ElseIf CBool(mSAFConnect.GetUserOption(0, "GDocument", "UpdateRegisterXML", 0, False)) Then
          mData.Field("DXCode") = mData.Field("Code")

@@ -33,8 +33,8 @@ Partial Public Class ERPayAccount
 
         ' An empty ExportCode or DXCode is filled from GetDXCode before the uniqueness check, so
         ' generated values are checked too. Each field gets its own call.
-        If mData.Field("ExportCode") = "" Then mData.let_Field("ExportCode", GetDXCode(mData))
-        If mData.Field("DXCode") = "" Then mData.let_Field("DXCode", GetDXCode(mData))
+        If IsDBNull(mData.Field("ExportCode")) OrElse mData.Field("ExportCode") = "" Then mData.let_Field("ExportCode", GetDXCode(mData))
+        If IsDBNull(mData.Field("DXCode")) OrElse mData.Field("DXCode") = "" Then mData.let_Field("DXCode", GetDXCode(mData))
 
         ' TS is stamped on every save attempt, before the uniqueness check. A rejected save has
         ' therefore already written it to the current record before the edit is cancelled.

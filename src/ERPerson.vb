@@ -38,7 +38,7 @@ Public Class ERPerson
 
         ' A non-zero IDEREMPLOYEE means the person is linked to an employee. Zero skips the copy
         ' and keeps the codes already on the record.
-        If CInt(mData.Field("IDEREmployee")) Then
+        If Not IsDBNull(mData.Field("IDEREmployee")) AndAlso CInt(mData.Field("IDEREmployee")) Then
             ' CInt and then CStr turn the id into plain integer text before it is joined into the
             ' SQL.
             vRecord = mSAFConnect.Parent.InitObject("SELECT Code, DXCode FROM EREmployee WHERE ID=" & CStr(CInt(mData.Field("IDEREmployee"))), "", "", "", SAFRecordSetType.saftypeStatic)

@@ -282,7 +282,7 @@ Public Class ERPosition
         Dim str1 As String
         ' An empty DXCode is generated on save. A filled one is overwritten with Code only when
         ' the UpdateRegisterXML user option is set.
-        If mData.Field("DXCode") = "" Then
+        If IsDBNull(mData.Field("DXCode")) OrElse mData.Field("DXCode") = "" Then
             mData.Field("DXCode") = GetDXCode(mData)
         Else
             If mSAFConnect.GetUserOption(0, "GDocument", "UpdateRegisterXML") Then 'same as Code

@@ -176,7 +176,7 @@ Public Class ERTraining
 	Private Function ISAFObject_Update() As Boolean Implements ISAFObject.Update
 		' An empty DXCode is always generated. A non-empty one is replaced by Code only when the
 		' user option is set.
-		If mData.Field("DXCode") = "" Then
+		If IsDBNull(mData.Field("DXCode")) OrElse mData.Field("DXCode") = "" Then
 			mData.Field("DXCode") = GetDXCode(mData, "")
 		ElseIf mSAFConnect.GetUserOption(0, "GDocument", "UpdateRegisterXML", 0, False) Then
 			mData.Field("DXCode") = mData.Field("Code")

@@ -218,7 +218,7 @@ Public Class ERWork
         ' DXCode is filled before the uniqueness check so that a generated or copied value is
         ' tested against the unique DXCODE index. An empty DXCode always gets a generated one. A
         ' non-empty DXCode is replaced by Code only when the user option is set.
-        If CStr(mData.Field("DXCode")) = "" Then
+        If IsDBNull(mData.Field("DXCode")) OrElse CStr(mData.Field("DXCode")) = "" Then
             mData.Field("DXCode") = SAFServFunctions.GetDXCode(mData, "")
         Else
             If mSAFConnect.GetUserOption(0, "GDocument", "UpdateRegisterXML", 0, False) Then

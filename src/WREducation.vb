@@ -192,7 +192,7 @@ Public Class WREducation
         Dim ErrDescr As String
         ' A blank DXCode gets a generated value. A filled one is overwritten with Code only when
         ' the UpdateRegisterXML user option is on; otherwise it is left as it is.
-        If CStr(mData.Field("DXCode")) = "" Then
+        If IsDBNull(mData.Field("DXCode")) OrElse CStr(mData.Field("DXCode")) = "" Then
             mData.Field("DXCode") = SAFServFunctions.GetDXCode(mData, "")
         ElseIf mSAFConnect.GetUserOption(0, "GDocument", "UpdateRegisterXML", 0, False) Then
             mData.Field("DXCode") = mData.Field("Code")

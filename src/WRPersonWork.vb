@@ -36,7 +36,7 @@ Implements ISAFObject
         lStrucChange = mSAFConnect.GetOption(0, "Database", "LastStrucChange", 0, False)
         ' This calls mData.Execute and not this class's Execute, which would route the same name
         ' back here.
-        mData.Execute("UpdateTableStruc", pParams)
+        UpdateTableStruc = mData.Execute("UpdateTableStruc", pParams)
     End Function
 
     ''' <summary>
