@@ -22,10 +22,14 @@ Public Class WRPersonDependent
     Private mErrorDescription As String = ""
 
     ''' <summary>
-    ''' Always reports valid. No check is done here.
+    ''' Reports the inner object's validity and copies its message. No other check is done here.
     ''' </summary>
     Private ReadOnly Property IsValid() As Boolean Implements ISAFObject.IsValid
         Get
+            If Not mData.IsValid Then
+                mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription)
+                Return False
+            End If
             IsValid = True
         End Get
     End Property

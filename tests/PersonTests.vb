@@ -69,6 +69,7 @@ Public Class PersonTests
             Dim rec As ISAFObject = conn.Server.CreateObject(type)
             Assert.EndsWith("CodeErr_MustHaveAValue", Host.Save(rec, "WRPERSON.ERECORD_STATE", "A"))
             Assert.EndsWith("Err_PersonnelUsersCount", Host.Save(rec, "WRPERSON.CODE", "P0"))
+            Assert.False(rec.IsValid)
             Assert.Equal("", Host.Save(rec, "WRPERSON.CODE", "P5", "WRPERSON.ERECORD_STATE", "A"))
             Dim personID As Integer = CInt(rec.Field("IDWRPERSON"))
             Assert.Equal(1, personID)
