@@ -263,6 +263,7 @@ Partial Public Class EPPerson
 		mSAFConnect.ExecuteSQL(StrSQL)
 		'63: 
 		TempVacYear = "delete from eppersonvyear where tvacationdays = vacationdays and idepperson = " & IDEPPerson
+		mSAFConnect.ExecuteSQL(TempVacYear, SQLExecuteEnum.sqlNoWaitCursor)
 		'64: 
 		mSAFConnect.ExecuteSQL("IF OBJECT_ID (N'" & tmpVacalcall & "', N'U') IS NOT NULL DROP TABLE " & tmpVacalcall, SQLExecuteEnum.sqlNoWaitCursor)
 		'65: If..
