@@ -35,7 +35,7 @@ Imports Mellaria.SAF.ServFunctions.SAFServFunctions
 2:			mCallBack = ParamsValue(pParams, "CallBack")
 3:		End If
 4:		If Not mCallBack Is Nothing Then
-5:			mCallBack.Notify(1001, enuSAFNotifies.NOTIFY_STARTMSG, "", 5)
+5:			mCallBack.Notify(1001, enuSAFNotifies.SAFNotify_Caption, "", 5)
 6:		End If
 		
 		' The delete, the insert and the missing-code count all filter on IDSAFUser, so each
@@ -45,14 +45,14 @@ Imports Mellaria.SAF.ServFunctions.SAFServFunctions
 7:		pUserID = mSAFConnect.UserID
 		
 8:		If CInt(mSAFConnect.Parent.Attributes(SAFTypeLibNET.SAFServerAttributeEnum.UsersCount)) < CInt(mSAFConnect.Parent.Attributes(SAFTypeLibNET.SAFServerAttributeEnum.PersonnelUsersCount)) Then
-9:			errorStr = mSAFConnect.Parent.Translate("Err_PersonnelUsersCount", SAFLanguageEnum.SAFLanguageDescription, SAFLanguageEnum.SAFLanguageName)
+9:			errorStr = mSAFConnect.Parent.Translate("Err_PersonnelUsersCount", SAFLanguageEnum.SAFLanguageCurrent, SAFLanguageEnum.SAFLanguageDefault)
 10:			GoTo ErrorCat
 11:		End If
 		
 12:		mSAFConnect.ExecuteSQL("DELETE FROM EPEmplExp WHERE IDSAFUser=" & CStr(pUserID), SQLExecuteEnum.Cascade Or SQLExecuteEnum.CacheRefresh)
 		
 13:		If Not mCallBack Is Nothing Then
-14:			mCallBack.Notify(1001, enuSAFNotifies.NOTIFY_ENDMSG, "", Nothing)
+14:			mCallBack.Notify(1001, enuSAFNotifies.SAFNotify_Step, "", Nothing)
 15:		End If
 		
 		' #12/30/1899# is the zero Date, and the SQL uses the same value '1899-12-30T00:00:00' for
@@ -103,16 +103,16 @@ Imports Mellaria.SAF.ServFunctions.SAFServFunctions
 33:		mSAFConnect.ExecuteSQL("insert into EPEmplExp(IDSAFUser, IDWRPerson, IDWRPersonWork, IDEREmplType, IDEREmplPlace, IDEREmplFreeze" & vbCrLf & "   , IDEREmploymentAct" & vbCrLf & "   , EmplRegCode, Type, WorkBeginDate, WorkEndDate, ContractNo, Profession, FreezeperiodStart, FreezePeriodEnd, FreezeFirstStart, EmplNote)" & vbCrLf & "select " & pUserID & ", P.ID, W.ID, W.IDEREmplType, W.IDEREmplPlace, W.IDEREmplFreeze" & vbCrLf & "   , case when WU.EndDate='1899-12-30T00:00:00' then null else W.IDEREmploymentAct end" & vbCrLf & "   , coalesce(nullif(W.EmplRegCode,N''),nullif(P.EmplRegCode,N''),N'')" & vbCrLf & "   , case when W.IDFirst is null and W.EmplFreeze=0 and (W.EndDate='1899-12-30T00:00:00' or (W.BeginDate>=" & SQLDate(BeginDate, False, True) & " and W.EndDate>'1899-12-30T00:00:00')) then N'R' else N'M' end" & vbCrLf & "   , case when W.EmplFreeze=0 then WU.BeginDate else '1899-12-30T00:00:00' end" & vbCrLf & "   , case when W.EmplFreeze=0 then WU.EndDate else '1899-12-30T00:00:00' end" & vbCrLf & "   , coalesce(nullif(W.BeginDoc,N''),nullif(W1.BeginDoc,N''),N'')" & vbCrLf & "   , isnull(J.Code,N'')" & vbCrLf & "   , case when W.EmplFreeze=0 then '1899-12-30T00:00:00' else WU.BeginDate end" & vbCrLf & "   , case when W.EmplFreeze=0 then '1899-12-30T00:00:00' else WU.EndDate end" & vbCrLf & "   , case when W.EmplFreeze=0 then '1899-12-30T00:00:00' else (select min(X.BeginDate) from WRPersonWork X with (nolock) where W.IDWRPerson=X.IDWRPerson and X.EmplFreeze=1) end" & vbCrLf & "   , W.EmplNote" & vbCrLf & "from (" & sqlSelect & ") WU" & vbCrLf & "   inner join WRPersonWork W with (nolock) on W.ID=WU.ID" & vbCrLf & "   inner join WRPerson P with (nolock) on P.ID=WU.IDWRPerson" & vbCrLf & "   left join (select max(X.BeginDate) as mxBegin, X.IDWRPerson from WRPersonWork X with (nolock) where X.ExtraWork=0 and X.EmplFreeze=0 and X.BeginDate<=" & SQLDate(EndDate, False, True) & " and (X.EndDate>=" & SQLDate(BeginDate, False, True) & " or X.EndDate='1899-12-30T00:00:00') group by X.IDWRPerson) W01 on W.IDWRPerson=W01.IDWRPerson" & vbCrLf & "   left join (select max(X.ID) as mxID, X.BeginDate, X.IDWRPerson from WRPersonWork X with (nolock) where X.ExtraWork=0 and X.EmplFreeze=0 group by X.IDWRPerson, X.BeginDate) W02 on W01.IDWRPerson=W02.IDWRPerson and W01.mxBegin=W02.BeginDate" & vbCrLf & "   left join WRPersonWork W1 with (nolock) on W1.ID=W02.mxID" & vbCrLf & "   left join WRJob J with (nolock) on J.ID=W.IDWRJob" & vbCrLf & "order by W.IDWRPerson, WU.SortNo", SQLExecuteEnum.Cascade Or SQLExecuteEnum.CacheRefresh)
 		
 34:		If Not mCallBack Is Nothing Then
-35:			mCallBack.Notify(1001, enuSAFNotifies.NOTIFY_ENDMSG, "", Nothing)
-36:			mCallBack.Notify(1001, enuSAFNotifies.NOTIFY_ENDMSG, "", Nothing)
+35:			mCallBack.Notify(1001, enuSAFNotifies.SAFNotify_Step, "", Nothing)
+36:			mCallBack.Notify(1001, enuSAFNotifies.SAFNotify_Step, "", Nothing)
 37:		End If
 		' The insert's coalesce turns a missing code into N'' rather than null, which this
 		' equality test relies on. Rows of type N'R' that have a begin date are not counted. A hit
 		' only sets ErrorMessage, and the run still counts as successful.
 		Dim RECSET As SAFTypeLibNET.ISAFObject
-38:		RECSET = mSAFConnect.Parent.InitObject("select count(*) as C" & vbCrLf & "from EPEmplExp E with (nolock)" & vbCrLf & "where E.IDSAFUser=" & CStr(pUserID) & " and not (E.Type=N'R' and E.WorkBeginDate>'1899-12-30T00:00:00') and E.EmplRegCode=N''", "", "", "", SAFRecordSetType.SAF_ReadOnly)
+38:		RECSET = mSAFConnect.Parent.InitObject("select count(*) as C" & vbCrLf & "from EPEmplExp E with (nolock)" & vbCrLf & "where E.IDSAFUser=" & CStr(pUserID) & " and not (E.Type=N'R' and E.WorkBeginDate>'1899-12-30T00:00:00') and E.EmplRegCode=N''", "", "", "", SAFRecordSetType.SAFRecordSetReadOnly)
 39:		If CInt(RECSET.Field("C")) > 0 Then
-40:			ParamsValue(pParams, "ErrorMessage") = mSAFConnect.Parent.Translate("Err_EmplRegCodeMissing", SAFLanguageEnum.SAFLanguageDescription, SAFLanguageEnum.SAFLanguageName)
+40:			ParamsValue(pParams, "ErrorMessage") = mSAFConnect.Parent.Translate("Err_EmplRegCodeMissing", SAFLanguageEnum.SAFLanguageCurrent, SAFLanguageEnum.SAFLanguageDefault)
 41:		End If
 42:		RECSET = Nothing
 		
@@ -131,15 +131,15 @@ ErrorCat:
 		On Error Resume Next
 		
 46:		If Not mCallBack Is Nothing Then
-47:			mCallBack.Notify(1001, enuSAFNotifies.NOTIFY_ENDMSG, "", Nothing)
+47:			mCallBack.Notify(1001, enuSAFNotifies.SAFNotify_Step, "", Nothing)
 48:			If Not MakeReport_OK Then
 49:				If errorStr = "" Then
-50:					mCallBack.MsgBox(1001, mSAFConnect.Parent.Translate("Mes_ReportError", SAFLanguageEnum.SAFLanguageDescription, SAFLanguageEnum.SAFLanguageName) & " (" & CStr(thisBlockLine) & ")" & vbCrLf & thisBlockError, SAFMsgBoxStyle.MB_OK Or SAFMsgBoxStyle.MB_ICONEXCLAMATION, "", "", 0)
+50:					mCallBack.MsgBox(1001, mSAFConnect.Parent.Translate("Mes_ReportError", SAFLanguageEnum.SAFLanguageCurrent, SAFLanguageEnum.SAFLanguageDefault) & " (" & CStr(thisBlockLine) & ")" & vbCrLf & thisBlockError, SAFMsgBoxStyle.SAFMsgBoxTypeOk Or SAFMsgBoxStyle.SAFMsgBoxIconExclamation, "", "", 0)
 51:				Else
-52:					mCallBack.MsgBox(1001, errorStr, SAFMsgBoxStyle.MB_OK Or SAFMsgBoxStyle.MB_ICONEXCLAMATION, "", "", 0)
+52:					mCallBack.MsgBox(1001, errorStr, SAFMsgBoxStyle.SAFMsgBoxTypeOk Or SAFMsgBoxStyle.SAFMsgBoxIconExclamation, "", "", 0)
 53:				End If
 54:			End If
-55:			mCallBack.Notify(1001, enuSAFNotifies.NOTIFY_ENDMSG_ALL, "", Nothing)
+55:			mCallBack.Notify(1001, enuSAFNotifies.SAFNotify_Exit, "", Nothing)
 56:		End If
 		
 	End Function
@@ -177,8 +177,8 @@ ErrorCat:
 			With f
 				.Name = "ID"
 				.FType = SAFDataType.SAF_I4
-				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.Readable) = True
-				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.Updatable) = True
+				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeAutoIncrement) = True
+				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
 				.IndexType = SAFTypeLibNET.IndexTypeEnum.IndexPrimary
 			End With
 			.Add(f)
@@ -187,7 +187,7 @@ ErrorCat:
 			With f
 				.Name = "SYS_FLAGS"
 				.FType = SAFDataType.SAF_I2
-				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.Updatable) = True
+				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
 			End With
 			.Add(f)
 			
@@ -195,7 +195,7 @@ ErrorCat:
 			With f
 				.Name = "WORKENDDATE"
 				.FType = SAFDataType.SAF_DATE
-				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.Queryable) = True
+				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
 			End With
 			.Add(f)
 			
@@ -203,7 +203,7 @@ ErrorCat:
 			With f
 				.Name = "WORKBEGINDATE"
 				.FType = SAFDataType.SAF_DATE
-				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.Queryable) = True
+				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
 			End With
 			.Add(f)
 			
@@ -212,7 +212,7 @@ ErrorCat:
 				.Name = "TYPE"
 				.FType = SAFDataType.SAF_CHAR
 				.Size = 1
-				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.Queryable) = True
+				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
 			End With
 			.Add(f)
 			
@@ -221,8 +221,8 @@ ErrorCat:
 				.Name = "PROFESSION"
 				.FType = SAFDataType.SAF_CHAR
 				.Size = 127
-				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.Returnable) = True
-				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.Queryable) = True
+				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeRequired) = True
+				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
 			End With
 			.Add(f)
 			
@@ -230,7 +230,7 @@ ErrorCat:
 			With f
 				.Name = "FREEZEPERIODSTART"
 				.FType = SAFDataType.SAF_DATE
-				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.Queryable) = True
+				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
 			End With
 			.Add(f)
 			
@@ -238,7 +238,7 @@ ErrorCat:
 			With f
 				.Name = "FREEZEPERIODEND"
 				.FType = SAFDataType.SAF_DATE
-				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.Queryable) = True
+				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
 			End With
 			.Add(f)
 			
@@ -246,7 +246,7 @@ ErrorCat:
 			With f
 				.Name = "FREEZEFIRSTSTART"
 				.FType = SAFDataType.SAF_DATE
-				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.Queryable) = True
+				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
 			End With
 			.Add(f)
 			
@@ -255,8 +255,8 @@ ErrorCat:
 				.Name = "EMPLREGCODE"
 				.FType = SAFDataType.SAF_CHAR
 				.Size = 127
-				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.Returnable) = True
-				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.Queryable) = True
+				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeRequired) = True
+				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
 			End With
 			.Add(f)
 			
@@ -265,7 +265,7 @@ ErrorCat:
 				.Name = "EMPLNOTE"
 				.FType = SAFDataType.SAF_CHAR
 				.Size = 255
-				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.Queryable) = True
+				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
 			End With
 			.Add(f)
 			
@@ -274,8 +274,8 @@ ErrorCat:
 				.Name = "CONTRACTNO"
 				.FType = SAFDataType.SAF_CHAR
 				.Size = 127
-				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.Returnable) = True
-				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.Queryable) = True
+				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeRequired) = True
+				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
 			End With
 			.Add(f)
 			
@@ -283,9 +283,9 @@ ErrorCat:
 			With f
 				.Name = "IDWRPERSON"
 				.FType = SAFDataType.SAF_I4
-				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.Updatable) = True
-				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.Creatable) = True
-				.IndexType = SAFTypeLibNET.IndexTypeEnum.IndexForeign
+				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
+				.IndexType = SAFTypeLibNET.IndexTypeEnum.IndexNonUnique
 			End With
 			.Add(f)
 			
@@ -293,8 +293,8 @@ ErrorCat:
 			With f
 				.Name = "IDEREMPLTYPE"
 				.FType = SAFDataType.SAF_I4
-				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.Updatable) = True
-				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.Creatable) = True
+				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
 			End With
 			.Add(f)
 			
@@ -302,8 +302,8 @@ ErrorCat:
 			With f
 				.Name = "IDEREMPLPLACE"
 				.FType = SAFDataType.SAF_I4
-				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.Updatable) = True
-				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.Creatable) = True
+				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
 			End With
 			.Add(f)
 			
@@ -311,8 +311,8 @@ ErrorCat:
 			With f
 				.Name = "IDEREMPLFREEZE"
 				.FType = SAFDataType.SAF_I4
-				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.Updatable) = True
-				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.Creatable) = True
+				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
 			End With
 			.Add(f)
 			
@@ -320,8 +320,8 @@ ErrorCat:
 			With f
 				.Name = "IDSAFUSER"
 				.FType = SAFDataType.SAF_I4
-				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.Updatable) = True
-				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.Creatable) = True
+				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
 			End With
 			.Add(f)
 			
@@ -329,8 +329,8 @@ ErrorCat:
 			With f
 				.Name = "IDEREMPLOYMENTACT"
 				.FType = SAFDataType.SAF_I4
-				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.Updatable) = True
-				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.Creatable) = True
+				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
 			End With
 			.Add(f)
 			
@@ -338,9 +338,9 @@ ErrorCat:
 			With f
 				.Name = "IDWRPERSONWORK"
 				.FType = SAFDataType.SAF_I4
-				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.Updatable) = True
-				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.Creatable) = True
-				.IndexType = SAFTypeLibNET.IndexTypeEnum.IndexForeign
+				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
+				.IndexType = SAFTypeLibNET.IndexTypeEnum.IndexNonUnique
 			End With
 			.Add(f)
 			
@@ -349,7 +349,7 @@ ErrorCat:
 				.Name = "WRPERSON"
 				.FType = SAFDataType.SAF_STRUCT
 				.LinkObject = "WRPERSON"
-				.LinkAttributes = SAFTypeLibNET.LinkAttributeEnum.SAF_LOOKUP
+				.LinkAttributes = SAFTypeLibNET.LinkAttributeEnum.LinkForward
 				.LinkQuery = "ID=<?>"
 				With .LinkProperty
 					.Name = "ID"
@@ -362,9 +362,9 @@ ErrorCat:
 			With f
 				.Name = "ERPERSON"
 				.FType = SAFDataType.SAF_STRUCT
-				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.BinaryReturn) = True
+				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeRetrieveOnly) = True
 				.LinkObject = "ERPERSON"
-				.LinkAttributes = SAFTypeLibNET.LinkAttributeEnum.SAF_LOOKUP
+				.LinkAttributes = SAFTypeLibNET.LinkAttributeEnum.LinkForward
 				.LinkQuery = "ID=<?>"
 				With .LinkProperty
 					.Name = "ID"
@@ -378,7 +378,7 @@ ErrorCat:
 				.Name = "EREMPLTYPE"
 				.FType = SAFDataType.SAF_STRUCT
 				.LinkObject = "EREMPLTYPE"
-				.LinkAttributes = SAFTypeLibNET.LinkAttributeEnum.SAF_LOOKUP
+				.LinkAttributes = SAFTypeLibNET.LinkAttributeEnum.LinkForward
 				.LinkQuery = "ID=<?>"
 				With .LinkProperty
 					.Name = "ID"
@@ -392,7 +392,7 @@ ErrorCat:
 				.Name = "EREMPLPLACE"
 				.FType = SAFDataType.SAF_STRUCT
 				.LinkObject = "EREMPLPLACE"
-				.LinkAttributes = SAFTypeLibNET.LinkAttributeEnum.SAF_LOOKUP
+				.LinkAttributes = SAFTypeLibNET.LinkAttributeEnum.LinkForward
 				.LinkQuery = "ID=<?>"
 				With .LinkProperty
 					.Name = "ID"
@@ -406,7 +406,7 @@ ErrorCat:
 				.Name = "EREMPLFREEZE"
 				.FType = SAFDataType.SAF_STRUCT
 				.LinkObject = "EREMPLFREEZE"
-				.LinkAttributes = SAFTypeLibNET.LinkAttributeEnum.SAF_LOOKUP
+				.LinkAttributes = SAFTypeLibNET.LinkAttributeEnum.LinkForward
 				.LinkQuery = "ID=<?>"
 				With .LinkProperty
 					.Name = "ID"
@@ -420,7 +420,7 @@ ErrorCat:
 				.Name = "SAFUSER"
 				.FType = SAFDataType.SAF_STRUCT
 				.LinkObject = "SAFUSER"
-				.LinkAttributes = SAFTypeLibNET.LinkAttributeEnum.SAF_LOOKUP
+				.LinkAttributes = SAFTypeLibNET.LinkAttributeEnum.LinkForward
 				.LinkQuery = "ID=<?>"
 				With .LinkProperty
 					.Name = "ID"
@@ -434,7 +434,7 @@ ErrorCat:
 				.Name = "EREMPLOYMENTACT"
 				.FType = SAFDataType.SAF_STRUCT
 				.LinkObject = "EREMPLOYMENTACT"
-				.LinkAttributes = SAFTypeLibNET.LinkAttributeEnum.SAF_LOOKUP
+				.LinkAttributes = SAFTypeLibNET.LinkAttributeEnum.LinkForward
 				.LinkQuery = "ID=<?>"
 				With .LinkProperty
 					.Name = "ID"
@@ -448,7 +448,7 @@ ErrorCat:
 				.Name = "WRPERSONWORK"
 				.FType = SAFDataType.SAF_STRUCT
 				.LinkObject = "WRPERSONWORK"
-				.LinkAttributes = SAFTypeLibNET.LinkAttributeEnum.SAF_LOOKUP
+				.LinkAttributes = SAFTypeLibNET.LinkAttributeEnum.LinkForward
 				.LinkQuery = "ID=<?>"
 				With .LinkProperty
 					.Name = "ID"
@@ -520,7 +520,7 @@ ErrorCat:
 		mData_Requery = mData.Requery(memberQuery, deep, localQuery)
 	End Function
 	
-	Private Function mData_Find(ByVal vFind As String, Optional ByVal direction As SAFTypeLibNET.SAFFindDirectionEnum = SAFTypeLibNET.SAFFindDirectionEnum.FIND_NEXT) As Boolean Implements SAFTypeLibNET.ISAFObject.Find
+	Private Function mData_Find(ByVal vFind As String, Optional ByVal direction As SAFTypeLibNET.SAFFindDirectionEnum = SAFTypeLibNET.SAFFindDirectionEnum.SAFFindForward) As Boolean Implements SAFTypeLibNET.ISAFObject.Find
 		mData_Find = mData.Find(vFind, direction)
 	End Function
 	
@@ -558,7 +558,7 @@ ErrorCat:
 				mData.Field(pIndex) = Value
 			Else
 				If InStr(1, pIndex, ".", CompareMethod.Binary) > 0 Then
-					mData.let_Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.SAF_EditMode, True)
+					mData.let_Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.SAFObjectAttributeSubPropertyAccess, True)
 					Dim point As Integer = InStr(1, pIndex, ".", CompareMethod.Binary)
 					Dim subObject As SAFTypeLibNET.ISAFObject = CType(mData.Field(Left(pIndex, point - 1)), SAFTypeLibNET.ISAFObject)
 					subObject.Field(Mid(pIndex, point + 1)) = Value
@@ -612,7 +612,7 @@ ErrorCat:
 		Get
 			mData_IsValid = mData.IsValid
 			If Not mData_IsValid Then
-				mErrorDescription = mData.Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.SAF_ErrorDescription)
+				mErrorDescription = mData.Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription)
 				Exit Property
 			End If
 			If mData.EOF Then mData_IsValid = True
@@ -629,20 +629,20 @@ ErrorCat:
 	End Property
 	
 	''' <summary>
-	''' SAF_TableDef puts a clustered primary key on ID and indexes on IDWRPERSON and
+	''' SAFObjectAttributeIndexes puts a clustered primary key on ID and indexes on IDWRPERSON and
 	''' IDWRPERSONWORK. ReadOnly and Private always report False here.
 	''' </summary>
 	Private Property mData_Attributes(ByVal index As SAFTypeLibNET.ISAFObjectAttributeEnum) As Object Implements SAFTypeLibNET.ISAFObject.Attributes
 		Get
 			Select Case index
-				Case ISAFObjectAttributeEnum.SAF_TableDef
+				Case ISAFObjectAttributeEnum.SAFObjectAttributeIndexes
 					Dim params As ISAFParams = mSAFConnect.Parent.newISAFParams
 					ParamsValue(params, "Clustered") = "ID"
 					ParamsValue(params, "Primary") = "ID"
 					ParamsValue(params, "I_EPEmplExp_IDWRPERSON", "Field_1") = "IDWRPERSON"
 					ParamsValue(params, "I_EPEmplExp_IDWRPERSONWORK", "Field_1") = "IDWRPERSONWORK"
 					mData_Attributes = params
-				Case ISAFObjectAttributeEnum.SAF_ErrorDescription
+				Case ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription
 					mData_Attributes = mErrorDescription
 				Case ISAFObjectAttributeEnum.SAF_ReadOnly
 					mData_Attributes = False

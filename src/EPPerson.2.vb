@@ -53,13 +53,13 @@ Partial Public Class EPPerson
             Case Is >= 1
 9:              If CStr(ParamsValue(pParams, "ReportSubType")) = "" Then GoTo ExitProc
 10:             If CInt(mSAFConnect.Parent.Attributes(SAFServerAttributeEnum.SAFServer_Attributes)) < CInt(mSAFConnect.Parent.Attributes(SAFServerAttributeEnum.SAFServer_Attributes_Max)) Then
-11:                 mMsg = mSAFConnect.Parent.Translate("Err_PersonnelUsersCount", SAFLanguageEnum.SAFLanguage_Russian, SAFLanguageEnum.SAFLanguage_English)
+11:                 mMsg = mSAFConnect.Parent.Translate("Err_PersonnelUsersCount", SAFLanguageEnum.SAFLanguageCurrent, SAFLanguageEnum.SAFLanguageDefault)
 12:                 GoTo ExitProc
 13:             End If
 14:             rstQ1 = Nothing
 
 15:             mvReportSubType = ParamsValue(pParams, "ReportSubType")
-16:             rstMain = mSAFConnect.Parent.InitObject("SELECT * FROM EPPerson WHERE ID=" & CStr(ParamsValue(pParams, "ID", 1)), "", "", "", SAFRecordSetType.SAFRecordSetType_Static_ReadOnly)
+16:             rstMain = mSAFConnect.Parent.InitObject("SELECT * FROM EPPerson WHERE ID=" & CStr(ParamsValue(pParams, "ID", 1)), "", "", "", SAFRecordSetType.SAFRecordSetReadOnly)
                 mvYearFilter = ""
                 mvInnerFilter = ""
                 mvBeforeFilter = ""
@@ -580,7 +580,7 @@ Partial Public Class EPPerson
                             "	LEFT JOIN WRPersonWork W ON A.IDWRPerson=W.IDWRPerson and W.EmplFreeze=0" & vbCrLf &
                             "WHERE 1=1" & mvRegisterFilter & mvYearFilter & mvPersonFilter & vbCrLf &
                             "ORDER BY A.IDWRDisability, A.BeginDate"
-364:                    rstQ1 = mSAFConnect.Parent.InitObject(SQLCreate, "", "", "", SAFRecordSetType.SAFRecordSetType_Static_ReadOnly)
+364:                    rstQ1 = mSAFConnect.Parent.InitObject(SQLCreate, "", "", "", SAFRecordSetType.SAFRecordSetReadOnly)
 
 365:                    mTempTableName = "tmpEPPerson_" & mvReportSubType & "_" & mSAFConnect.UserID
                         On Error Resume Next
@@ -605,10 +605,10 @@ Partial Public Class EPPerson
                                                 "                   and (W.EndDate=cast('1899-12-30T00:00:00' as datetime) or W.EndDate>=" & SQLDate(rstQ1.Field("EndDate"), False, True) & "))" & vbCrLf &
                                                 "group by W.BeginDate, W.EndDate" & vbCrLf &
                                                 "order by W.BeginDate, W.EndDate"
-371:                        rstQ2 = mSAFConnect.Parent.InitObject(SQLCreate, "", "", "", SAFRecordSetType.SAFRecordSetType_Static_ReadOnly)
+371:                        rstQ2 = mSAFConnect.Parent.InitObject(SQLCreate, "", "", "", SAFRecordSetType.SAFRecordSetReadOnly)
 
 372:                        If rstQ2.EOF Then
-373:                            rstQ3 = mSAFConnect.Parent.InitObject("SELECT COUNT(*) AS C FROM WRPersonWork WHERE IDWRPerson=" & CStr(rstQ1.Field("IDWRPerson")), "", "", "", SAFRecordSetType.SAFRecordSetType_Static_ReadOnly)
+373:                            rstQ3 = mSAFConnect.Parent.InitObject("SELECT COUNT(*) AS C FROM WRPersonWork WHERE IDWRPerson=" & CStr(rstQ1.Field("IDWRPerson")), "", "", "", SAFRecordSetType.SAFRecordSetReadOnly)
 374:                            If CInt(rstQ3.Field("C")) = 0 Then
 375:                                mSAFConnect.ExecuteSQL("INSERT INTO " & mTempTableName & " (IDWRPerson, IDWRDisability, IDWRPersonDisability, AvgCount)" & vbCrLf &
                                             "VALUES (" & CStr(rstQ1.Field("IDWRPerson")) & vbCrLf &
@@ -771,7 +771,7 @@ ExitProc:
 447:        objCallBack.Notify(1001, enuSAFNotifies.SAFNotify_Step, "", Nothing)
 448:        If Not mInitialized Then
 449:            If mMsg = "" Then
-450:                objCallBack.MsgBox(1001, mSAFConnect.Parent.Translate("Mes_ReportError", SAFLanguageEnum.SAFLanguage_Russian, SAFLanguageEnum.SAFLanguage_English) & " (" & mErrNum & ")" & vbCrLf & mErrDescription,
+450:                objCallBack.MsgBox(1001, mSAFConnect.Parent.Translate("Mes_ReportError", SAFLanguageEnum.SAFLanguageCurrent, SAFLanguageEnum.SAFLanguageDefault) & " (" & mErrNum & ")" & vbCrLf & mErrDescription,
                             SAFMsgBoxStyle.SAFMsgBoxTypeOk Or SAFMsgBoxStyle.SAFMsgBoxIconExclamation, "", "", 0)
 451:            Else
 452:                objCallBack.MsgBox(1001, mMsg, SAFMsgBoxStyle.SAFMsgBoxTypeOk Or SAFMsgBoxStyle.SAFMsgBoxIconExclamation, "", "", 0)

@@ -47,7 +47,7 @@ Partial Public Class EPPerson
 11:     ElseIf CStr(SAFServFunctions.ParamsValue(pParams, "HolidaysTaken")) = "V" Then
 12:         aBalanceFilter3 = " AND A.HolidaysTaken<>0"
 13:     End If
-14:     aRes = mSAFConnect.Parent.InitObject("select * from EPPerson with (nolock) where ID=" & CStr(CLng(SAFServFunctions.ParamsValue(pParams, "ID", "1"))), "", "", "", SAFRecordSetType.SAFDefault)
+14:     aRes = mSAFConnect.Parent.InitObject("select * from EPPerson with (nolock) where ID=" & CStr(CLng(SAFServFunctions.ParamsValue(pParams, "ID", "1"))), "", "", "", SAFRecordSetType.SAFRecordSetDefault)
 15:     With aRes
 16:         If CDate(.Field("BeginDate")) > #1/1/1900# Then
 17:             aBalanceFilter2 = "datediff(d," & SAFServFunctions.SQLDate(CDate(.Field("BeginDate")), False, True) & "," & If(CDate(.Field("EndDate")) > #1/1/1900#, SAFServFunctions.SQLDate(CDate(.Field("EndDate")), False, True), SAFServFunctions.SQLDate(Date.Today, False, True)) & ")"
@@ -57,7 +57,7 @@ Partial Public Class EPPerson
 21:         If Trim(.Field("WRPayAccountIDs")) <> "" Then
 22:             aEPPersonVacationBalance1 = "A.IDWRPayAccount in (" & Trim(.Field("WRPayAccountIDs")) & ")"
 23:         ElseIf CInt(.Field("IDWRPayAccountCat")) <> 0 Then
-24:             With mSAFConnect.Parent.InitObject("select IDWRPayAccount from WRPayAccountCatRel with (nolock) where IDWRPayAccountCat=" & CStr(.Field("IDWRPayAccountCat")), "", "", "", SAFRecordSetType.SAFDefault)
+24:             With mSAFConnect.Parent.InitObject("select IDWRPayAccount from WRPayAccountCatRel with (nolock) where IDWRPayAccountCat=" & CStr(.Field("IDWRPayAccountCat")), "", "", "", SAFRecordSetType.SAFRecordSetDefault)
 25:                 If Not .EOF Then
 26:                     aEPPersonVacationBalance1 = "A.IDWRPayAccount in (" & CStr(.Field("IDWRPayAccount")) & ")"
 27:                     .NextRec()
@@ -73,7 +73,7 @@ Partial Public Class EPPerson
 37:         If Trim(.Field("ExtraPAccountIDs")) <> "" Then
 38:             aEPPersonVacationBalance2 = "A.IDWRPayAccount IN (" & Trim(.Field("ExtraPAccountIDs")) & ")"
 39:         ElseIf CInt(.Field("IDExtraPACat")) <> 0 Then
-40:             With mSAFConnect.Parent.InitObject("select IDWRPayAccount from WRPayAccountCatRel with (nolock) where IDWRPayAccountCat=" & CStr(.Field("IDExtraPACat")), "", "", "", SAFRecordSetType.SAFDefault)
+40:             With mSAFConnect.Parent.InitObject("select IDWRPayAccount from WRPayAccountCatRel with (nolock) where IDWRPayAccountCat=" & CStr(.Field("IDExtraPACat")), "", "", "", SAFRecordSetType.SAFRecordSetDefault)
 41:                 If Not .EOF Then
 42:                     aEPPersonVacationBalance2 = "A.IDWRPayAccount in (" & CStr(.Field("IDWRPayAccount")) & ")"
 43:                     .NextRec()
@@ -87,7 +87,7 @@ Partial Public Class EPPerson
 51:         If Trim(.Field("SocialPAccountIDs")) <> "" Then
 52:             aEPPersonVacationBalance3 = "A.IDWRPayAccount IN (" & Trim(.Field("SocialPAccountIDs")) & ")"
 53:         ElseIf CInt(.Field("IDSocialPACat")) <> 0 Then
-54:             With mSAFConnect.Parent.InitObject("select IDWRPayAccount from WRPayAccountCatRel with (nolock) where IDWRPayAccountCat=" & CStr(.Field("IDSocialPACat")), "", "", "", SAFRecordSetType.SAFDefault)
+54:             With mSAFConnect.Parent.InitObject("select IDWRPayAccount from WRPayAccountCatRel with (nolock) where IDWRPayAccountCat=" & CStr(.Field("IDSocialPACat")), "", "", "", SAFRecordSetType.SAFRecordSetDefault)
 55:                 If Not .EOF Then
 56:                     aEPPersonVacationBalance3 = "A.IDWRPayAccount in (" & CStr(.Field("IDWRPayAccount")) & ")"
 57:                     .NextRec()
@@ -213,7 +213,7 @@ Partial Public Class EPPerson
                 "where 1=1" & aRegisterFilter & aMethodFilter & aPersonFilter & vbNewLine & _
                 "order by A.IDWRPayAccount, A.BeginDate"
 116:    End If
-117:    aPeriods = mSAFConnect.Parent.InitObject(aSQL, "", "", "", SAFRecordSetType.SAFDefault)
+117:    aPeriods = mSAFConnect.Parent.InitObject(aSQL, "", "", "", SAFRecordSetType.SAFRecordSetDefault)
 118:    TmpVTable = "tmpEPPersonVacation_" & CStr(mSAFConnect.UserID)
         On Error Resume Next
 119:    mSAFConnect.ExecuteSQL("IF OBJECT_ID (N'" & TmpVTable & "', N'U') IS NOT NULL drop table " & TmpVTable, 4)
@@ -228,7 +228,7 @@ Partial Public Class EPPerson
                         "from WRPerson P with (nolock) inner join WRPersonVBalance B with (nolock) on P.ID=B.IDWRPerson" & vbNewLine & _
                         "where P.ID=" & CStr(aPeriods.Field("IDWRPerson")) & vbNewLine & _
                         vbTab & "and B.BeginDate<" & SAFServFunctions.SQLDate(aEndDate0, False, True) & vbNewLine & _
-                        vbTab & "and B.BeginDate>=isnull((select max(X.BeginDate) from WRPersonVBalance X with (nolock) where P.ID=X.IDWRPerson and X.BeginDate<" & SAFServFunctions.SQLDate(aEndDate0, False, True) & "),cast('1899-12-30T00:00:00' as datetime))" & aPersonFilter, "", "", "", SAFRecordSetType.SAFDefault)
+                        vbTab & "and B.BeginDate>=isnull((select max(X.BeginDate) from WRPersonVBalance X with (nolock) where P.ID=X.IDWRPerson and X.BeginDate<" & SAFServFunctions.SQLDate(aEndDate0, False, True) & "),cast('1899-12-30T00:00:00' as datetime))" & aPersonFilter, "", "", "", SAFRecordSetType.SAFRecordSetDefault)
 127:                If Not .EOF Then
 128:                    aMXDate = CDate(.Field("BeginDate"))
 129:                End If
@@ -254,9 +254,9 @@ Partial Public Class EPPerson
                     "               where W.IDWRPerson=X.IDWRPerson and X.EmplFreeze=0 and X.ExtraWork=0" & vbNewLine & _
                     "                   and W.EndDate=X.EndDate AND X.BeginDate>W.BeginDate and X.BeginDate<=" & SAFServFunctions.SQLDate(aPeriods.Field("AccEndDate"), False, True) & aRegisterFilter3 & ")" & vbNewLine & _
                     "group by W.BeginDate, isnull(W2.EndDate,W.EndDate)" & vbNewLine & _
-                    "order by W.BeginDate, isnull(W2.EndDate,W.EndDate)", "", "", "", SAFRecordSetType.SAFForwardOnly)
+                    "order by W.BeginDate, isnull(W2.EndDate,W.EndDate)", "", "", "", SAFRecordSetType.SAFRecordSetReadOnly)
 136:        If aWork.EOF Then
-137:            With mSAFConnect.Parent.InitObject("select count(*) as C from WRPersonWork with (nolock) where IDWRPerson=" & CStr(aPeriods.Field("IDWRPerson")), "", "", "", SAFRecordSetType.SAFDefault)
+137:            With mSAFConnect.Parent.InitObject("select count(*) as C from WRPersonWork with (nolock) where IDWRPerson=" & CStr(aPeriods.Field("IDWRPerson")), "", "", "", SAFRecordSetType.SAFRecordSetDefault)
 138:                If CInt(.Field("C")) = 0 Then
 139:                    mSAFConnect.ExecuteSQL("insert into " & TmpVTable & " (IDWRPerson, IDWRPayAccount, IDWRPersonVacation, AvgCount, BeginDate)" & vbNewLine & _
                                 "select A.ID, " & If(CLng(aPeriods.Field("IDWRPayAccount")) = 0, "NULL", CStr(aPeriods.Field("IDWRPayAccount"))) & ", " & If(CLng(aPeriods.Field("IDWRPersonVacation")) = 0, "NULL", CStr(aPeriods.Field("IDWRPersonVacation"))) & vbNewLine & _
@@ -601,7 +601,7 @@ chPEx:
 251:    End If
 252:    If Not (aCallBack Is Nothing) Then
 253:        If aErrDescr <> "" Then
-254:            aCallBack.MsgBox(1001, mSAFConnect.Parent.Translate("Mes_ReportError", 2, 1) & " (" & CStr(aErrNo) & ")" & vbNewLine & aErrDescr, 48, "", "", 0)
+254:            aCallBack.MsgBox(1001, mSAFConnect.Parent.Translate("Mes_ReportError", SAFLanguageEnum.SAFLanguageCurrent, SAFLanguageEnum.SAFLanguageDefault) & " (" & CStr(aErrNo) & ")" & vbNewLine & aErrDescr, SAFMsgBoxStyle.SAFMsgBoxIconExclamation, "", "", 0)
 255:        End If
 256:    End If
 257:    aRes = Nothing

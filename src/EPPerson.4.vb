@@ -292,7 +292,7 @@ L0:
 	Public Function AfterUpdate(ByRef pParams As ISAFParams) As Object
 		Dim SAFTemp As ISAFObject
 
-		SAFTemp = mSAFConnect.Parent.InitObject(SAFType, , "ID=" & CInt(ParamsValue(pParams, "ID", "1")), , SAFRecordSetType.dbOpenDynaset)
+		SAFTemp = mSAFConnect.Parent.InitObject(SAFType, , "ID=" & CInt(ParamsValue(pParams, "ID", "1")), , SAFRecordSetType.SAFRecordSetDynaset)
 		If FillCodes(SAFTemp) Then _
 			ParamsValue(pParams, "ReturnID") = SAFTemp.Field("ID")
 		SAFTemp = Nothing
@@ -316,7 +316,7 @@ L0:
 			Dim IDs As String = Trim(CStr(pObj.Field(Pairs(i, 0))))
 			If IDs <> "" Then
 				Dim CodeOf As New Dictionary(Of Integer, String)
-				Dim Register As ISAFObject = mSAFConnect.Parent.InitObject(Pairs(i, 2), "", "", "", SAFRecordSetType.SAFForwardOnly)
+				Dim Register As ISAFObject = mSAFConnect.Parent.InitObject(Pairs(i, 2), "", "", "", SAFRecordSetType.SAFRecordSetReadOnly)
 				Do While Not Register.EOF
 					CodeOf(CInt(Register.Field("ID"))) = CStr(Register.Field("CODE"))
 					Register.NextRec()

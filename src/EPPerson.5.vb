@@ -17,11 +17,11 @@ Partial Public Class EPPerson
 				.Name = "ID"
 			.FType = SAFDataType.Integer
 			' ID is the only field marked Savable. The link keys below are only Updatable.
-			.Attributes(ISAFFieldAttributeEnum.sfaSavable) = True
-			.Attributes(ISAFFieldAttributeEnum.sfaUpdatable) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeAutoIncrement) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
 			' The unique index on ID matters because the three child lists find their rows through
 			' this value.
-			.IndexType = IndexTypeEnum.Unique
+			.IndexType = IndexTypeEnum.IndexPrimary
 			End With
 			.Add(newField)
  
@@ -30,25 +30,25 @@ Partial Public Class EPPerson
 				.Name = "SYS_FLAGS"
 			' A Byte field holds 0 to 255, so flags stored here have to fit in eight bits.
 			.FType = SAFDataType.Byte
-			.Attributes(ISAFFieldAttributeEnum.sfaUpdatable) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
 			End With
 			.Add(newField)
  
 			newField = .newField
 			With newField
 				.Name = "ACTIVITYCODES"
-			.FType = SAFDataType.Text
+			.FType = SAFDataType.SAFMemo
 			' The calculated fields from here through WRPERSONIDS carry neither the Savable nor
 			' the Updatable flag.
-			.Attributes(ISAFFieldAttributeEnum.sfaCalculated) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
 			End With
 			.Add(newField)
  
 			newField = .newField
 			With newField
 				.Name = "ARTICLECODES"
-			.FType = SAFDataType.Text
-			.Attributes(ISAFFieldAttributeEnum.sfaCalculated) = True
+			.FType = SAFDataType.SAFMemo
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
 			End With
 			.Add(newField)
  
@@ -56,7 +56,7 @@ Partial Public Class EPPerson
 			With newField
 				.Name = "BEGINDATE"
 			.FType = SAFDataType.Date
-			.Attributes(ISAFFieldAttributeEnum.sfaCalculated) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
 			End With
 			.Add(newField)
  
@@ -64,7 +64,7 @@ Partial Public Class EPPerson
 			With newField
 				.Name = "BEGINDURATIONBEGIN"
 			.FType = SAFDataType.Date
-			.Attributes(ISAFFieldAttributeEnum.sfaCalculated) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
 			End With
 			.Add(newField)
  
@@ -72,7 +72,7 @@ Partial Public Class EPPerson
 			With newField
 				.Name = "BEGINDURATIONEND"
 			.FType = SAFDataType.Date
-			.Attributes(ISAFFieldAttributeEnum.sfaCalculated) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
 			End With
 			.Add(newField)
  
@@ -80,7 +80,7 @@ Partial Public Class EPPerson
 			With newField
 				.Name = "BEGINPERIOD"
 			.FType = SAFDataType.Date
-			.Attributes(ISAFFieldAttributeEnum.sfaCalculated) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
 			End With
 			.Add(newField)
  
@@ -88,7 +88,7 @@ Partial Public Class EPPerson
 			With newField
 				.Name = "BEGINYEAR"
 			.FType = SAFDataType.Integer
-			.Attributes(ISAFFieldAttributeEnum.sfaCalculated) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
 			End With
 			.Add(newField)
  
@@ -96,7 +96,7 @@ Partial Public Class EPPerson
 			With newField
 				.Name = "BIRTHDATEBEGIN"
 			.FType = SAFDataType.Date
-			.Attributes(ISAFFieldAttributeEnum.sfaCalculated) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
 			End With
 			.Add(newField)
  
@@ -104,47 +104,47 @@ Partial Public Class EPPerson
 			With newField
 				.Name = "BIRTHDATEEND"
 			.FType = SAFDataType.Date
-			.Attributes(ISAFFieldAttributeEnum.sfaCalculated) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
 			End With
 			.Add(newField)
  
 			newField = .newField
 			With newField
 				.Name = "COUNTBALANCEBEGIN"
-			.FType = SAFDataType.Double
-			.Attributes(ISAFFieldAttributeEnum.sfaCalculated) = True
+			.FType = SAFDataType.SAFBoolean
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
 			End With
 			.Add(newField)
  
 			newField = .newField
 			With newField
 				.Name = "DISABILITYCODES"
-			.FType = SAFDataType.Text
-			.Attributes(ISAFFieldAttributeEnum.sfaCalculated) = True
+			.FType = SAFDataType.SAFMemo
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
 			End With
 			.Add(newField)
  
 			newField = .newField
 			With newField
 				.Name = "DIVISIONCODES"
-			.FType = SAFDataType.Text
-			.Attributes(ISAFFieldAttributeEnum.sfaCalculated) = True
+			.FType = SAFDataType.SAFMemo
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
 			End With
 			.Add(newField)
  
 			newField = .newField
 			With newField
 				.Name = "DOCUMENTCODES"
-			.FType = SAFDataType.Text
-			.Attributes(ISAFFieldAttributeEnum.sfaCalculated) = True
+			.FType = SAFDataType.SAFMemo
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
 			End With
 			.Add(newField)
  
 			newField = .newField
 			With newField
 				.Name = "EDUCATIONCODES"
-			.FType = SAFDataType.Text
-			.Attributes(ISAFFieldAttributeEnum.sfaCalculated) = True
+			.FType = SAFDataType.SAFMemo
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
 			End With
 			.Add(newField)
  
@@ -152,7 +152,7 @@ Partial Public Class EPPerson
 			With newField
 				.Name = "ENDDATE"
 			.FType = SAFDataType.Date
-			.Attributes(ISAFFieldAttributeEnum.sfaCalculated) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
 			End With
 			.Add(newField)
  
@@ -160,7 +160,7 @@ Partial Public Class EPPerson
 			With newField
 				.Name = "ENDDURATIONBEGIN"
 			.FType = SAFDataType.Date
-			.Attributes(ISAFFieldAttributeEnum.sfaCalculated) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
 			End With
 			.Add(newField)
  
@@ -168,7 +168,7 @@ Partial Public Class EPPerson
 			With newField
 				.Name = "ENDDURATIONEND"
 			.FType = SAFDataType.Date
-			.Attributes(ISAFFieldAttributeEnum.sfaCalculated) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
 			End With
 			.Add(newField)
  
@@ -176,195 +176,195 @@ Partial Public Class EPPerson
 			With newField
 				.Name = "ENDPERIOD"
 			.FType = SAFDataType.Date
-			.Attributes(ISAFFieldAttributeEnum.sfaCalculated) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
 			End With
 			.Add(newField)
  
 			newField = .newField
 			With newField
 				.Name = "ERACTIVITYIDS"
-			.FType = SAFDataType.Text
-			.Attributes(ISAFFieldAttributeEnum.sfaCalculated) = True
+			.FType = SAFDataType.SAFMemo
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
 			End With
 			.Add(newField)
  
 			newField = .newField
 			With newField
 				.Name = "ERDISABILITYIDS"
-			.FType = SAFDataType.Text
-			.Attributes(ISAFFieldAttributeEnum.sfaCalculated) = True
+			.FType = SAFDataType.SAFMemo
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
 			End With
 			.Add(newField)
  
 			newField = .newField
 			With newField
 				.Name = "ERDIVISIONIDS"
-			.FType = SAFDataType.Text
-			.Attributes(ISAFFieldAttributeEnum.sfaCalculated) = True
+			.FType = SAFDataType.SAFMemo
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
 			End With
 			.Add(newField)
  
 			newField = .newField
 			With newField
 				.Name = "ERDOCUMENTIDS"
-			.FType = SAFDataType.Text
-			.Attributes(ISAFFieldAttributeEnum.sfaCalculated) = True
+			.FType = SAFDataType.SAFMemo
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
 			End With
 			.Add(newField)
  
 			newField = .newField
 			With newField
 				.Name = "EREMPLOYEECATIDS"
-			.FType = SAFDataType.Text
-			.Attributes(ISAFFieldAttributeEnum.sfaCalculated) = True
+			.FType = SAFDataType.SAFMemo
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
 			End With
 			.Add(newField)
  
 			newField = .newField
 			With newField
 				.Name = "ERPOSITIONIDS"
-			.FType = SAFDataType.Text
-			.Attributes(ISAFFieldAttributeEnum.sfaCalculated) = True
+			.FType = SAFDataType.SAFMemo
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
 			End With
 			.Add(newField)
  
 			newField = .newField
 			With newField
 				.Name = "ERSANCTIONIDS"
-			.FType = SAFDataType.Text
-			.Attributes(ISAFFieldAttributeEnum.sfaCalculated) = True
+			.FType = SAFDataType.SAFMemo
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
 			End With
 			.Add(newField)
  
 			newField = .newField
 			With newField
 				.Name = "ERTRAININGIDS"
-			.FType = SAFDataType.Text
-			.Attributes(ISAFFieldAttributeEnum.sfaCalculated) = True
+			.FType = SAFDataType.SAFMemo
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
 			End With
 			.Add(newField)
  
 			newField = .newField
 			With newField
 				.Name = "ERWORKIDS"
-			.FType = SAFDataType.Text
-			.Attributes(ISAFFieldAttributeEnum.sfaCalculated) = True
+			.FType = SAFDataType.SAFMemo
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
 			End With
 			.Add(newField)
  
 			newField = .newField
 			With newField
 				.Name = "EXTRAPACCOUNTCODES"
-			.FType = SAFDataType.Text
-			.Attributes(ISAFFieldAttributeEnum.sfaCalculated) = True
+			.FType = SAFDataType.SAFMemo
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
 			End With
 			.Add(newField)
  
 			newField = .newField
 			With newField
 				.Name = "EXTRAPACCOUNTIDS"
-			.FType = SAFDataType.Text
-			.Attributes(ISAFFieldAttributeEnum.sfaCalculated) = True
+			.FType = SAFDataType.SAFMemo
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
 			End With
 			.Add(newField)
  
 			newField = .newField
 			With newField
 				.Name = "EXTRAWORK"
-			.FType = SAFDataType.Double
-			.Attributes(ISAFFieldAttributeEnum.sfaCalculated) = True
+			.FType = SAFDataType.SAFBoolean
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
 			End With
 			.Add(newField)
  
 			newField = .newField
 			With newField
 				.Name = "GRARTICLEIDS"
-			.FType = SAFDataType.Text
-			.Attributes(ISAFFieldAttributeEnum.sfaCalculated) = True
+			.FType = SAFDataType.SAFMemo
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
 			End With
 			.Add(newField)
  
 			newField = .newField
 			With newField
 				.Name = "HOLIDAYSTAKEN"
-			.FType = SAFDataType.LongText
+			.FType = SAFDataType.SAFText
 			.Size = 1
-			.Attributes(ISAFFieldAttributeEnum.sfaCalculated) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
 			End With
 			.Add(newField)
  
 			newField = .newField
 			With newField
 				.Name = "PAYACCOUNTCODES"
-			.FType = SAFDataType.Text
-			.Attributes(ISAFFieldAttributeEnum.sfaCalculated) = True
+			.FType = SAFDataType.SAFMemo
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
 			End With
 			.Add(newField)
  
 			newField = .newField
 			With newField
 				.Name = "PDEPENDENTCODES"
-			.FType = SAFDataType.Text
-			.Attributes(ISAFFieldAttributeEnum.sfaCalculated) = True
+			.FType = SAFDataType.SAFMemo
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
 			End With
 			.Add(newField)
  
 			newField = .newField
 			With newField
 				.Name = "POSITIONCODES"
-			.FType = SAFDataType.Text
-			.Attributes(ISAFFieldAttributeEnum.sfaCalculated) = True
+			.FType = SAFDataType.SAFMemo
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
 			End With
 			.Add(newField)
  
 			newField = .newField
 			With newField
 				.Name = "SANCTIONCODES"
-			.FType = SAFDataType.Text
-			.Attributes(ISAFFieldAttributeEnum.sfaCalculated) = True
+			.FType = SAFDataType.SAFMemo
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
 			End With
 			.Add(newField)
  
 			newField = .newField
 			With newField
 				.Name = "SOCIALPACCOUNTCODES"
-			.FType = SAFDataType.Text
-			.Attributes(ISAFFieldAttributeEnum.sfaCalculated) = True
+			.FType = SAFDataType.SAFMemo
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
 			End With
 			.Add(newField)
  
 			newField = .newField
 			With newField
 				.Name = "SOCIALPACCOUNTIDS"
-			.FType = SAFDataType.Text
-			.Attributes(ISAFFieldAttributeEnum.sfaCalculated) = True
+			.FType = SAFDataType.SAFMemo
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
 			End With
 			.Add(newField)
  
 			newField = .newField
 			With newField
 				.Name = "TRAININGCODES"
-			.FType = SAFDataType.Text
-			.Attributes(ISAFFieldAttributeEnum.sfaCalculated) = True
+			.FType = SAFDataType.SAFMemo
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
 			End With
 			.Add(newField)
  
 			newField = .newField
 			With newField
 				.Name = "TYPE"
-			.FType = SAFDataType.LongText
+			.FType = SAFDataType.SAFText
 			' TYPE is both calculated and read-only, and is limited to 127 characters.
 			.Size = 127
-			.Attributes(ISAFFieldAttributeEnum.sfaReadOnly) = True
-			.Attributes(ISAFFieldAttributeEnum.sfaCalculated) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRequired) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
 			End With
 			.Add(newField)
  
 			newField = .newField
 			With newField
 				.Name = "VACATIONFROMBALANCE"
-			.FType = SAFDataType.Double
-			.Attributes(ISAFFieldAttributeEnum.sfaCalculated) = True
+			.FType = SAFDataType.SAFBoolean
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
 			End With
 			.Add(newField)
  
@@ -372,7 +372,7 @@ Partial Public Class EPPerson
 			With newField
 				.Name = "WORKBEGINEND"
 			.FType = SAFDataType.Date
-			.Attributes(ISAFFieldAttributeEnum.sfaCalculated) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
 			End With
 			.Add(newField)
  
@@ -380,15 +380,15 @@ Partial Public Class EPPerson
 			With newField
 				.Name = "WORKBEGINSTART"
 			.FType = SAFDataType.Date
-			.Attributes(ISAFFieldAttributeEnum.sfaCalculated) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
 			End With
 			.Add(newField)
  
 			newField = .newField
 			With newField
 				.Name = "WORKCODES"
-			.FType = SAFDataType.Text
-			.Attributes(ISAFFieldAttributeEnum.sfaCalculated) = True
+			.FType = SAFDataType.SAFMemo
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
 			End With
 			.Add(newField)
  
@@ -396,39 +396,39 @@ Partial Public Class EPPerson
 			With newField
 				.Name = "WORKENDDATE"
 			.FType = SAFDataType.Date
-			.Attributes(ISAFFieldAttributeEnum.sfaCalculated) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
 			End With
 			.Add(newField)
  
 			newField = .newField
 			With newField
 				.Name = "WREDUCATIONIDS"
-			.FType = SAFDataType.Text
-			.Attributes(ISAFFieldAttributeEnum.sfaCalculated) = True
+			.FType = SAFDataType.SAFMemo
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
 			End With
 			.Add(newField)
  
 			newField = .newField
 			With newField
 				.Name = "WRPAYACCOUNTIDS"
-			.FType = SAFDataType.Text
-			.Attributes(ISAFFieldAttributeEnum.sfaCalculated) = True
+			.FType = SAFDataType.SAFMemo
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
 			End With
 			.Add(newField)
  
 			newField = .newField
 			With newField
 				.Name = "WRPDEPENDENTIDS"
-			.FType = SAFDataType.Text
-			.Attributes(ISAFFieldAttributeEnum.sfaCalculated) = True
+			.FType = SAFDataType.SAFMemo
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
 			End With
 			.Add(newField)
  
 			newField = .newField
 			With newField
 				.Name = "WRPERSONIDS"
-			.FType = SAFDataType.Text
-			.Attributes(ISAFFieldAttributeEnum.sfaCalculated) = True
+			.FType = SAFDataType.SAFMemo
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
 			End With
 			.Add(newField)
  
@@ -436,10 +436,10 @@ Partial Public Class EPPerson
 			With newField
 				.Name = "IDWRPAYACCOUNTCAT"
 			.FType = SAFDataType.Integer
-			.Attributes(ISAFFieldAttributeEnum.sfaUpdatable) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
 			' The link keys hold IDs of other records. The matching object fields further down
 			' resolve them through LinkProperty.
-			.Attributes(ISAFFieldAttributeEnum.sfaLink) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
 			End With
 			.Add(newField)
  
@@ -447,8 +447,8 @@ Partial Public Class EPPerson
 			With newField
 				.Name = "IDEXTRAPACAT"
 			.FType = SAFDataType.Integer
-			.Attributes(ISAFFieldAttributeEnum.sfaUpdatable) = True
-			.Attributes(ISAFFieldAttributeEnum.sfaLink) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
 			End With
 			.Add(newField)
  
@@ -456,8 +456,8 @@ Partial Public Class EPPerson
 			With newField
 				.Name = "IDSOCIALPACAT"
 			.FType = SAFDataType.Integer
-			.Attributes(ISAFFieldAttributeEnum.sfaUpdatable) = True
-			.Attributes(ISAFFieldAttributeEnum.sfaLink) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
 			End With
 			.Add(newField)
  
@@ -465,8 +465,8 @@ Partial Public Class EPPerson
 			With newField
 				.Name = "IDSAFUSER"
 			.FType = SAFDataType.Integer
-			.Attributes(ISAFFieldAttributeEnum.sfaUpdatable) = True
-			.Attributes(ISAFFieldAttributeEnum.sfaLink) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
 			End With
 			.Add(newField)
  
@@ -474,11 +474,11 @@ Partial Public Class EPPerson
 			With newField
 				.Name = "IDSAFShortCut"
 			.FType = SAFDataType.Integer
-			.Attributes(ISAFFieldAttributeEnum.sfaUpdatable) = True
-			.Attributes(ISAFFieldAttributeEnum.sfaLink) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
 			' IDSAFShortCut and IDSAFForms get a non-unique index, so many persons may share one
 			' value.
-			.IndexType = IndexTypeEnum.NonUnique
+			.IndexType = IndexTypeEnum.IndexNonUnique
 			End With
 			.Add(newField)
  
@@ -486,19 +486,19 @@ Partial Public Class EPPerson
 			With newField
 				.Name = "IDSAFForms"
 			.FType = SAFDataType.Integer
-			.Attributes(ISAFFieldAttributeEnum.sfaUpdatable) = True
-			.Attributes(ISAFFieldAttributeEnum.sfaLink) = True
-			.IndexType = IndexTypeEnum.NonUnique
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
+			.IndexType = IndexTypeEnum.IndexNonUnique
 			End With
 			.Add(newField)
  
 			newField = .newField
 			With newField
 				.Name = "CurrencyMode"
-			.FType = SAFDataType.LongText
+			.FType = SAFDataType.SAFText
 			.Size = 10
 			' CurrencyMode is calculated and limited to 10 characters.
-			.Attributes(ISAFFieldAttributeEnum.sfaCalculated) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
 			End With
 			.Add(newField)
  
@@ -507,11 +507,11 @@ Partial Public Class EPPerson
 				.Name = "EPPERSONROW"
 			.FType = SAFDataType.Object
 			.LinkObject = "EPPERSONROW"
-			' samDelete ties the child rows to this record, so deleting a person also deletes its
+			' LinkCascadeDelete ties the child rows to this record, so deleting a person also deletes its
 			' EPPERSONROW rows. The LinkProperty pairs the child column IDEPPERSON with this
 			' record's ID field: for a person with ID 42, the children are the rows whose
 			' IDEPPERSON is 42.
-			.LinkAttributes = LinkAttributeEnum.samDelete + LinkAttributeEnum.samLinkQuery
+			.LinkAttributes = LinkAttributeEnum.LinkCascadeDelete + LinkAttributeEnum.LinkReverse
 			.LinkQuery = "IDEPPERSON=<?>" 
 			With .LinkProperty
 				.Name = "IDEPPERSON"
@@ -527,7 +527,7 @@ Partial Public Class EPPerson
 			.LinkObject = "EPPERSONVACATION"
 			' This uses the same delete and query rule as EPPERSONROW, so vacations are removed
 			' together with the person.
-			.LinkAttributes = LinkAttributeEnum.samDelete + LinkAttributeEnum.samLinkQuery
+			.LinkAttributes = LinkAttributeEnum.LinkCascadeDelete + LinkAttributeEnum.LinkReverse
 			.LinkQuery = "IDEPPERSON=<?>" 
 			With .LinkProperty
 				.Name = "IDEPPERSON"
@@ -543,7 +543,7 @@ Partial Public Class EPPerson
 			.LinkObject = "EPPERSONVYEAR"
 			' Vacation years follow the same rule, so all three child lists go when the person is
 			' deleted.
-			.LinkAttributes = LinkAttributeEnum.samDelete + LinkAttributeEnum.samLinkQuery
+			.LinkAttributes = LinkAttributeEnum.LinkCascadeDelete + LinkAttributeEnum.LinkReverse
 			.LinkQuery = "IDEPPERSON=<?>" 
 			With .LinkProperty
 				.Name = "IDEPPERSON"
@@ -557,10 +557,10 @@ Partial Public Class EPPerson
 				.Name = "WRPAYACCOUNTCAT"
 			.FType = SAFDataType.Object
 			.LinkObject = "WRPAYACCOUNTCAT"
-			' Only samLink is set, without samDelete, so deleting a person leaves the category row
+			' Only LinkForward is set, without LinkCascadeDelete, so deleting a person leaves the category row
 			' in place. The category is found by matching its ID to this record's
 			' IDWRPAYACCOUNTCAT.
-			.LinkAttributes = LinkAttributeEnum.samLink
+			.LinkAttributes = LinkAttributeEnum.LinkForward
 			.LinkQuery = "ID=<?>"
 			With .LinkProperty
 				.Name = "ID"
@@ -577,7 +577,7 @@ Partial Public Class EPPerson
 			' WRPAYACCOUNTCAT. Only the key field differs, so one person can hold three different
 			' categories of that one kind.
 			.LinkObject = "WRPAYACCOUNTCAT"
-			.LinkAttributes = LinkAttributeEnum.samLink
+			.LinkAttributes = LinkAttributeEnum.LinkForward
 			.LinkQuery = "ID=<?>"
 			With .LinkProperty
 				.Name = "ID"
@@ -591,7 +591,7 @@ Partial Public Class EPPerson
 				.Name = "SOCIALPACAT"
 			.FType = SAFDataType.Object
 			.LinkObject = "WRPAYACCOUNTCAT"
-			.LinkAttributes = LinkAttributeEnum.samLink
+			.LinkAttributes = LinkAttributeEnum.LinkForward
 			.LinkQuery = "ID=<?>"
 			With .LinkProperty
 				.Name = "ID"
@@ -606,7 +606,7 @@ Partial Public Class EPPerson
 			.FType = SAFDataType.Object
 			.LinkObject = "SAFUSER"
 			' This is a plain link, so deleting a person never deletes the user it points to.
-			.LinkAttributes = LinkAttributeEnum.samLink
+			.LinkAttributes = LinkAttributeEnum.LinkForward
 			.LinkQuery = "ID=<?>"
 			With .LinkProperty
 				.Name = "ID"

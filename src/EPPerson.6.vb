@@ -46,7 +46,7 @@ Partial Public Class EPPerson
         Return mData.Requery(memberQuery, deep, localQuery)
     End Function
 
-    Private Function ISAFObject_Find(ByVal vFind As String, Optional ByVal direction As SAFFindDirectionEnum = SAFFindDirectionEnum.FirstDir) As Boolean Implements ISAFObject.Find
+    Private Function ISAFObject_Find(ByVal vFind As String, Optional ByVal direction As SAFFindDirectionEnum = SAFFindDirectionEnum.SAFFindForward) As Boolean Implements ISAFObject.Find
         Return mData.Find(vFind, direction)
     End Function
 
@@ -95,7 +95,7 @@ Partial Public Class EPPerson
             If InStr(1, pIndex, ".") > 0 Then
                 ' Sub-property access is switched on before the member is read, and nothing here
                 ' switches it off again.
-                mData.let_Attributes(ISAFObjectAttributeEnum.safObjAttributesAllowSubPropertyAccess, True)
+                mData.let_Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeSubPropertyAccess, True)
                 Dim dotpos As Integer
                 dotpos = InStr(1, pIndex, ".")
                 Dim temp As ISAFObject
@@ -156,7 +156,7 @@ Partial Public Class EPPerson
             If (t = False) Then
                 ' The list is copied here so that the ValidationInvalidItemsList attribute can
                 ' still return it after this call.
-                mErrorDescription = CStr(mData.Attributes(ISAFObjectAttributeEnum.safObjAttributesValidationInvalidItemsList))
+                mErrorDescription = CStr(mData.Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription))
                 Return (False)
             End If
             If (mData.EOF) Then Return (True)
@@ -184,12 +184,12 @@ Partial Public Class EPPerson
             Select Case index
                 ' Both the clustered and the primary search key are the ID field. A new params
                 ' object is built on every read.
-                Case ISAFObjectAttributeEnum.safObjAttributesDefaultSearchBy
+                Case ISAFObjectAttributeEnum.SAFObjectAttributeIndexes
                     persarr = mSAFConnect.Parent.newISAFParams
                     ParamsValue(persarr, "Clustered") = "ID"
                     ParamsValue(persarr, "Primary") = "ID"
                     Return (persarr)
-                Case ISAFObjectAttributeEnum.safObjAttributesMasterDetailsStructure
+                Case ISAFObjectAttributeEnum.SAFObjectAttributeChildren
                     ' ReDim t(2, 2) gives a 3 by 3 array. Each row is one detail object and holds
                     ' its name, the linking field IDEPPERSON and False.
                     ReDim t(2, 2)
@@ -204,14 +204,14 @@ Partial Public Class EPPerson
                     t(2, 2) = False
                     Return (t)
                 ' Returns the text kept by IsValid rather than asking mData.
-                Case ISAFObjectAttributeEnum.safObjAttributesValidationInvalidItemsList
+                Case ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription
                     Return (mErrorDescription)
                 Case ISAFObjectAttributeEnum.safObjAttributesIndividual
                     Return (False)
                 Case ISAFObjectAttributeEnum.safObjAttributesActiveInfo
                     Return False
                 ' The locale is fixed here and is never taken from mData.
-                Case ISAFObjectAttributeEnum.safObjAttributesLocaleID
+                Case ISAFObjectAttributeEnum.SAFObjectAttributeClassID
                     Return (3081)
 
             End Select

@@ -56,116 +56,115 @@ Public Class EPPersonRow
         With mData.Fields
             .Clear()
 
-            ' ID is the primary key. It cannot be updated and has a unique index, which matches
-            ' the Clustered and Primary entries reported under giSAFObjectAttribStaticLink.
+            ' ID is the auto-numbered primary key, with the primary index that matches
+            ' the Clustered and Primary entries reported under SAFObjectAttributeIndexes.
             newField = .newField()
             With newField
                 .Name = "ID"
                 .FType = SAFDataType.giSAFDataInteger
-                .Attributes(ISAFFieldAttributeEnum.giSAFFieldAttribPrimaryKey) = True
-                .Attributes(ISAFFieldAttributeEnum.giSAFFieldAttribProhibitUpdate) = True
-                .IndexType = IndexTypeEnum.giSAFIndexUnique
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeAutoIncrement) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+                .IndexType = IndexTypeEnum.IndexPrimary
             End With
             .Add(newField)
-            ' SYS_FLAGS is ProhibitUpdate rather than ReadOnly, like the ID fields.
+            ' SYS_FLAGS is a system column, like ID.
             newField = .newField()
             With newField
                 .Name = "SYS_FLAGS"
                 .FType = SAFDataType.giSAFDataLong
-                .Attributes(ISAFFieldAttributeEnum.giSAFFieldAttribProhibitUpdate) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
             End With
             .Add(newField)
-            ' The measure fields from AMOUNT through YEARNUM are all ReadOnly, so these values
-            ' come only from the query.
+            ' The measure fields from AMOUNT through YEARNUM are all user data columns.
             newField = .newField()
             With newField
                 .Name = "AMOUNT"
                 .FType = SAFDataType.giSAFDataDouble
-                .Attributes(ISAFFieldAttributeEnum.giSAFFieldAttribReadOnly) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
             End With
             .Add(newField)
             newField = .newField()
             With newField
                 .Name = "AVGAGE"
                 .FType = SAFDataType.giSAFDataLong
-                .Attributes(ISAFFieldAttributeEnum.giSAFFieldAttribReadOnly) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
             End With
             .Add(newField)
             newField = .newField()
             With newField
                 .Name = "AVGAGEF"
                 .FType = SAFDataType.giSAFDataLong
-                .Attributes(ISAFFieldAttributeEnum.giSAFFieldAttribReadOnly) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
             End With
             .Add(newField)
             newField = .newField()
             With newField
                 .Name = "AVGAGEM"
                 .FType = SAFDataType.giSAFDataLong
-                .Attributes(ISAFFieldAttributeEnum.giSAFFieldAttribReadOnly) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
             End With
             .Add(newField)
             newField = .newField()
             With newField
                 .Name = "AVGCOUNT"
                 .FType = SAFDataType.giSAFDataInteger
-                .Attributes(ISAFFieldAttributeEnum.giSAFFieldAttribReadOnly) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
             End With
             .Add(newField)
             newField = .newField()
             With newField
                 .Name = "AVGCOUNTF"
                 .FType = SAFDataType.giSAFDataInteger
-                .Attributes(ISAFFieldAttributeEnum.giSAFFieldAttribReadOnly) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
             End With
             .Add(newField)
             newField = .newField()
             With newField
                 .Name = "AVGCOUNTM"
                 .FType = SAFDataType.giSAFDataInteger
-                .Attributes(ISAFFieldAttributeEnum.giSAFFieldAttribReadOnly) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
             End With
             .Add(newField)
             newField = .newField()
             With newField
                 .Name = "BEGINDATE"
                 .FType = SAFDataType.giSAFDataDate
-                .Attributes(ISAFFieldAttributeEnum.giSAFFieldAttribReadOnly) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
             End With
             .Add(newField)
             newField = .newField()
             With newField
                 .Name = "DAYCOUNT"
                 .FType = SAFDataType.giSAFDataLong
-                .Attributes(ISAFFieldAttributeEnum.giSAFFieldAttribReadOnly) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
             End With
             .Add(newField)
             newField = .newField()
             With newField
                 .Name = "EXTRAWORK"
                 .FType = SAFDataType.giSAFDataBoolean
-                .Attributes(ISAFFieldAttributeEnum.giSAFFieldAttribReadOnly) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
             End With
             .Add(newField)
             newField = .newField()
             With newField
                 .Name = "HOURCOUNT"
                 .FType = SAFDataType.giSAFDataExt
-                .Attributes(ISAFFieldAttributeEnum.giSAFFieldAttribReadOnly) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
             End With
             .Add(newField)
             newField = .newField()
             With newField
                 .Name = "MONTHNUM"
                 .FType = SAFDataType.giSAFDataLong
-                .Attributes(ISAFFieldAttributeEnum.giSAFFieldAttribReadOnly) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
             End With
             .Add(newField)
             newField = .newField()
             With newField
                 .Name = "PERCENT"
                 .FType = SAFDataType.giSAFDataExt
-                .Attributes(ISAFFieldAttributeEnum.giSAFFieldAttribReadOnly) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
             End With
             .Add(newField)
             ' TYPE is the only NotNull field and the only one with a size, which caps it at 127
@@ -175,36 +174,36 @@ Public Class EPPersonRow
                 .Name = "TYPE"
                 .FType = SAFDataType.giSAFDataString
                 .Size = 127
-                .Attributes(ISAFFieldAttributeEnum.giSAFFieldAttribNotNull) = True
-                .Attributes(ISAFFieldAttributeEnum.giSAFFieldAttribReadOnly) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRequired) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
             End With
             .Add(newField)
             newField = .newField()
             With newField
                 .Name = "WORKLOAD"
                 .FType = SAFDataType.giSAFDataExt
-                .Attributes(ISAFFieldAttributeEnum.giSAFFieldAttribReadOnly) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
             End With
             .Add(newField)
             newField = .newField()
             With newField
                 .Name = "WORKLOADF"
                 .FType = SAFDataType.giSAFDataExt
-                .Attributes(ISAFFieldAttributeEnum.giSAFFieldAttribReadOnly) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
             End With
             .Add(newField)
             newField = .newField()
             With newField
                 .Name = "WORKLOADU"
                 .FType = SAFDataType.giSAFDataExt
-                .Attributes(ISAFFieldAttributeEnum.giSAFFieldAttribReadOnly) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
             End With
             .Add(newField)
             newField = .newField()
             With newField
                 .Name = "YEARNUM"
                 .FType = SAFDataType.giSAFDataLong
-                .Attributes(ISAFFieldAttributeEnum.giSAFFieldAttribReadOnly) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
             End With
             .Add(newField)
             newField = .newField()
@@ -217,179 +216,179 @@ Public Class EPPersonRow
                 ' and ERPAYACCOUNT share a key with a WR link.
                 .Name = "IDEPPERSON"
                 .FType = SAFDataType.giSAFDataInteger
-                .Attributes(ISAFFieldAttributeEnum.giSAFFieldAttribProhibitUpdate) = True
-                .Attributes(ISAFFieldAttributeEnum.giSAFFieldAttribMemberQuery) = True
-                .IndexType = IndexTypeEnum.giSAFIndexStandarized
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
+                .IndexType = IndexTypeEnum.IndexNonUnique
             End With
             .Add(newField)
             newField = .newField()
             With newField
                 .Name = "IDWRDISABILITY"
                 .FType = SAFDataType.giSAFDataInteger
-                .Attributes(ISAFFieldAttributeEnum.giSAFFieldAttribProhibitUpdate) = True
-                .Attributes(ISAFFieldAttributeEnum.giSAFFieldAttribMemberQuery) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
             End With
             .Add(newField)
             newField = .newField()
             With newField
                 .Name = "IDWRPERSON"
                 .FType = SAFDataType.giSAFDataInteger
-                .Attributes(ISAFFieldAttributeEnum.giSAFFieldAttribProhibitUpdate) = True
-                .Attributes(ISAFFieldAttributeEnum.giSAFFieldAttribMemberQuery) = True
-                .IndexType = IndexTypeEnum.giSAFIndexStandarized
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
+                .IndexType = IndexTypeEnum.IndexNonUnique
             End With
             .Add(newField)
             newField = .newField()
             With newField
                 .Name = "IDERDIVISION"
                 .FType = SAFDataType.giSAFDataInteger
-                .Attributes(ISAFFieldAttributeEnum.giSAFFieldAttribProhibitUpdate) = True
-                .Attributes(ISAFFieldAttributeEnum.giSAFFieldAttribMemberQuery) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
             End With
             .Add(newField)
             newField = .newField()
             With newField
                 .Name = "IDERPOSITION"
                 .FType = SAFDataType.giSAFDataInteger
-                .Attributes(ISAFFieldAttributeEnum.giSAFFieldAttribProhibitUpdate) = True
-                .Attributes(ISAFFieldAttributeEnum.giSAFFieldAttribMemberQuery) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
             End With
             .Add(newField)
             newField = .newField()
             With newField
                 .Name = "IDERWORK"
                 .FType = SAFDataType.giSAFDataInteger
-                .Attributes(ISAFFieldAttributeEnum.giSAFFieldAttribProhibitUpdate) = True
-                .Attributes(ISAFFieldAttributeEnum.giSAFFieldAttribMemberQuery) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
             End With
             .Add(newField)
             newField = .newField()
             With newField
                 .Name = "IDWREDUCATION"
                 .FType = SAFDataType.giSAFDataInteger
-                .Attributes(ISAFFieldAttributeEnum.giSAFFieldAttribProhibitUpdate) = True
-                .Attributes(ISAFFieldAttributeEnum.giSAFFieldAttribMemberQuery) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
             End With
             .Add(newField)
             newField = .newField()
             With newField
                 .Name = "IDERPERSONSUPPLIES"
                 .FType = SAFDataType.giSAFDataInteger
-                .Attributes(ISAFFieldAttributeEnum.giSAFFieldAttribProhibitUpdate) = True
-                .Attributes(ISAFFieldAttributeEnum.giSAFFieldAttribMemberQuery) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
             End With
             .Add(newField)
             newField = .newField()
             With newField
                 .Name = "IDWRPERSONDEPENDENT"
                 .FType = SAFDataType.giSAFDataInteger
-                .Attributes(ISAFFieldAttributeEnum.giSAFFieldAttribProhibitUpdate) = True
-                .Attributes(ISAFFieldAttributeEnum.giSAFFieldAttribMemberQuery) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
             End With
             .Add(newField)
             newField = .newField()
             With newField
                 .Name = "IDWRPERSONWORK"
                 .FType = SAFDataType.giSAFDataInteger
-                .Attributes(ISAFFieldAttributeEnum.giSAFFieldAttribProhibitUpdate) = True
-                .Attributes(ISAFFieldAttributeEnum.giSAFFieldAttribMemberQuery) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
             End With
             .Add(newField)
             newField = .newField()
             With newField
                 .Name = "IDERSANCTION"
                 .FType = SAFDataType.giSAFDataInteger
-                .Attributes(ISAFFieldAttributeEnum.giSAFFieldAttribProhibitUpdate) = True
-                .Attributes(ISAFFieldAttributeEnum.giSAFFieldAttribMemberQuery) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
             End With
             .Add(newField)
             newField = .newField()
             With newField
                 .Name = "IDERPERSONSANCTION"
                 .FType = SAFDataType.giSAFDataInteger
-                .Attributes(ISAFFieldAttributeEnum.giSAFFieldAttribProhibitUpdate) = True
-                .Attributes(ISAFFieldAttributeEnum.giSAFFieldAttribMemberQuery) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
             End With
             .Add(newField)
             newField = .newField()
             With newField
                 .Name = "IDERTRAINING"
                 .FType = SAFDataType.giSAFDataInteger
-                .Attributes(ISAFFieldAttributeEnum.giSAFFieldAttribProhibitUpdate) = True
-                .Attributes(ISAFFieldAttributeEnum.giSAFFieldAttribMemberQuery) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
             End With
             .Add(newField)
             newField = .newField()
             With newField
                 .Name = "IDERPERSONTRAINING"
                 .FType = SAFDataType.giSAFDataInteger
-                .Attributes(ISAFFieldAttributeEnum.giSAFFieldAttribProhibitUpdate) = True
-                .Attributes(ISAFFieldAttributeEnum.giSAFFieldAttribMemberQuery) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
             End With
             .Add(newField)
             newField = .newField()
             With newField
                 .Name = "IDERACTIVITY"
                 .FType = SAFDataType.giSAFDataInteger
-                .Attributes(ISAFFieldAttributeEnum.giSAFFieldAttribProhibitUpdate) = True
-                .Attributes(ISAFFieldAttributeEnum.giSAFFieldAttribMemberQuery) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
             End With
             .Add(newField)
             newField = .newField()
             With newField
                 .Name = "IDERPERSONACTIVITY"
                 .FType = SAFDataType.giSAFDataInteger
-                .Attributes(ISAFFieldAttributeEnum.giSAFFieldAttribProhibitUpdate) = True
-                .Attributes(ISAFFieldAttributeEnum.giSAFFieldAttribMemberQuery) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
             End With
             .Add(newField)
             newField = .newField()
             With newField
                 .Name = "IDERDOCUMENT"
                 .FType = SAFDataType.giSAFDataInteger
-                .Attributes(ISAFFieldAttributeEnum.giSAFFieldAttribProhibitUpdate) = True
-                .Attributes(ISAFFieldAttributeEnum.giSAFFieldAttribMemberQuery) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
             End With
             .Add(newField)
             newField = .newField()
             With newField
                 .Name = "IDERPERSONDOCUMENT"
                 .FType = SAFDataType.giSAFDataInteger
-                .Attributes(ISAFFieldAttributeEnum.giSAFFieldAttribProhibitUpdate) = True
-                .Attributes(ISAFFieldAttributeEnum.giSAFFieldAttribMemberQuery) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
             End With
             .Add(newField)
             newField = .newField()
             With newField
                 .Name = "IDGRARTICLE"
                 .FType = SAFDataType.giSAFDataInteger
-                .Attributes(ISAFFieldAttributeEnum.giSAFFieldAttribProhibitUpdate) = True
-                .Attributes(ISAFFieldAttributeEnum.giSAFFieldAttribMemberQuery) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
             End With
             .Add(newField)
             newField = .newField()
             With newField
                 .Name = "IDSAFUSER"
                 .FType = SAFDataType.giSAFDataInteger
-                .Attributes(ISAFFieldAttributeEnum.giSAFFieldAttribProhibitUpdate) = True
-                .Attributes(ISAFFieldAttributeEnum.giSAFFieldAttribMemberQuery) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
             End With
             .Add(newField)
             newField = .newField()
             With newField
                 .Name = "IDWRPAYACCOUNT"
                 .FType = SAFDataType.giSAFDataInteger
-                .Attributes(ISAFFieldAttributeEnum.giSAFFieldAttribProhibitUpdate) = True
-                .Attributes(ISAFFieldAttributeEnum.giSAFFieldAttribMemberQuery) = True
-                .IndexType = IndexTypeEnum.giSAFIndexStandarized
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
+                .IndexType = IndexTypeEnum.IndexNonUnique
             End With
             .Add(newField)
             newField = .newField()
             With newField
                 .Name = "IDWRPERSONDISABILITY"
                 .FType = SAFDataType.giSAFDataInteger
-                .Attributes(ISAFFieldAttributeEnum.giSAFFieldAttribProhibitUpdate) = True
-                .Attributes(ISAFFieldAttributeEnum.giSAFFieldAttribMemberQuery) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
             End With
             .Add(newField)
             newField = .newField
@@ -401,7 +400,7 @@ Public Class EPPersonRow
                 .Name = "EPPERSON"
                 .FType = SAFDataType.giSAFDataObject
                 .LinkObject = "EPPERSON"
-                .LinkAttributes = LinkAttributeEnum.giSAFLinkAvoidLoop
+                .LinkAttributes = LinkAttributeEnum.LinkForward
                 .LinkQuery = "ID=<?>"
                 With .LinkProperty
                     .Name = "ID"
@@ -414,7 +413,7 @@ Public Class EPPersonRow
                 .Name = "WRDISABILITY"
                 .FType = SAFDataType.giSAFDataObject
                 .LinkObject = "WRDISABILITY"
-                .LinkAttributes = LinkAttributeEnum.giSAFLinkAvoidLoop
+                .LinkAttributes = LinkAttributeEnum.LinkForward
                 .LinkQuery = "ID=<?>"
                 With .LinkProperty
                     .Name = "ID"
@@ -429,9 +428,9 @@ Public Class EPPersonRow
             With newField
                 .Name = "ERDISABILITY"
                 .FType = SAFDataType.giSAFDataObject
-                .Attributes(ISAFFieldAttributeEnum.giSAFFieldAttribShowDeleted) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRetrieveOnly) = True
                 .LinkObject = "ERDISABILITY"
-                .LinkAttributes = LinkAttributeEnum.giSAFLinkAvoidLoop
+                .LinkAttributes = LinkAttributeEnum.LinkForward
                 .LinkQuery = "ID=<?>"
                 With .LinkProperty
                     .Name = "ID"
@@ -444,7 +443,7 @@ Public Class EPPersonRow
                 .Name = "WRPERSON"
                 .FType = SAFDataType.giSAFDataObject
                 .LinkObject = "WRPERSON"
-                .LinkAttributes = LinkAttributeEnum.giSAFLinkAvoidLoop
+                .LinkAttributes = LinkAttributeEnum.LinkForward
                 .LinkQuery = "ID=<?>"
                 With .LinkProperty
                     .Name = "ID"
@@ -456,9 +455,9 @@ Public Class EPPersonRow
             With newField
                 .Name = "ERPERSON"
                 .FType = SAFDataType.giSAFDataObject
-                .Attributes(ISAFFieldAttributeEnum.giSAFFieldAttribShowDeleted) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRetrieveOnly) = True
                 .LinkObject = "ERPERSON"
-                .LinkAttributes = LinkAttributeEnum.giSAFLinkAvoidLoop
+                .LinkAttributes = LinkAttributeEnum.LinkForward
                 .LinkQuery = "ID=<?>"
                 With .LinkProperty
                     .Name = "ID"
@@ -471,7 +470,7 @@ Public Class EPPersonRow
                 .Name = "ERDIVISION"
                 .FType = SAFDataType.giSAFDataObject
                 .LinkObject = "ERDIVISION"
-                .LinkAttributes = LinkAttributeEnum.giSAFLinkAvoidLoop
+                .LinkAttributes = LinkAttributeEnum.LinkForward
                 .LinkQuery = "ID=<?>"
                 With .LinkProperty
                     .Name = "ID"
@@ -484,7 +483,7 @@ Public Class EPPersonRow
                 .Name = "ERPOSITION"
                 .FType = SAFDataType.giSAFDataObject
                 .LinkObject = "ERPOSITION"
-                .LinkAttributes = LinkAttributeEnum.giSAFLinkAvoidLoop
+                .LinkAttributes = LinkAttributeEnum.LinkForward
                 .LinkQuery = "ID=<?>"
                 With .LinkProperty
                     .Name = "ID"
@@ -497,7 +496,7 @@ Public Class EPPersonRow
                 .Name = "ERWORK"
                 .FType = SAFDataType.giSAFDataObject
                 .LinkObject = "ERWORK"
-                .LinkAttributes = LinkAttributeEnum.giSAFLinkAvoidLoop
+                .LinkAttributes = LinkAttributeEnum.LinkForward
                 .LinkQuery = "ID=<?>"
                 With .LinkProperty
                     .Name = "ID"
@@ -510,7 +509,7 @@ Public Class EPPersonRow
                 .Name = "WREDUCATION"
                 .FType = SAFDataType.giSAFDataObject
                 .LinkObject = "WREDUCATION"
-                .LinkAttributes = LinkAttributeEnum.giSAFLinkAvoidLoop
+                .LinkAttributes = LinkAttributeEnum.LinkForward
                 .LinkQuery = "ID=<?>"
                 With .LinkProperty
                     .Name = "ID"
@@ -523,7 +522,7 @@ Public Class EPPersonRow
                 .Name = "ERPERSONSUPPLIES"
                 .FType = SAFDataType.giSAFDataObject
                 .LinkObject = "ERPERSONSUPPLIES"
-                .LinkAttributes = LinkAttributeEnum.giSAFLinkAvoidLoop
+                .LinkAttributes = LinkAttributeEnum.LinkForward
                 .LinkQuery = "ID=<?>"
                 With .LinkProperty
                     .Name = "ID"
@@ -536,7 +535,7 @@ Public Class EPPersonRow
                 .Name = "WRPERSONDEPENDENT"
                 .FType = SAFDataType.giSAFDataObject
                 .LinkObject = "WRPERSONDEPENDENT"
-                .LinkAttributes = LinkAttributeEnum.giSAFLinkAvoidLoop
+                .LinkAttributes = LinkAttributeEnum.LinkForward
                 .LinkQuery = "ID=<?>"
                 With .LinkProperty
                     .Name = "ID"
@@ -549,7 +548,7 @@ Public Class EPPersonRow
                 .Name = "WRPERSONWORK"
                 .FType = SAFDataType.giSAFDataObject
                 .LinkObject = "WRPERSONWORK"
-                .LinkAttributes = LinkAttributeEnum.giSAFLinkAvoidLoop
+                .LinkAttributes = LinkAttributeEnum.LinkForward
                 .LinkQuery = "ID=<?>"
                 With .LinkProperty
                     .Name = "ID"
@@ -562,7 +561,7 @@ Public Class EPPersonRow
                 .Name = "ERSANCTION"
                 .FType = SAFDataType.giSAFDataObject
                 .LinkObject = "ERSANCTION"
-                .LinkAttributes = LinkAttributeEnum.giSAFLinkAvoidLoop
+                .LinkAttributes = LinkAttributeEnum.LinkForward
                 .LinkQuery = "ID=<?>"
                 With .LinkProperty
                     .Name = "ID"
@@ -575,7 +574,7 @@ Public Class EPPersonRow
                 .Name = "ERPERSONSANCTION"
                 .FType = SAFDataType.giSAFDataObject
                 .LinkObject = "ERPERSONSANCTION"
-                .LinkAttributes = LinkAttributeEnum.giSAFLinkAvoidLoop
+                .LinkAttributes = LinkAttributeEnum.LinkForward
                 .LinkQuery = "ID=<?>"
                 With .LinkProperty
                     .Name = "ID"
@@ -588,7 +587,7 @@ Public Class EPPersonRow
                 .Name = "ERTRAINING"
                 .FType = SAFDataType.giSAFDataObject
                 .LinkObject = "ERTRAINING"
-                .LinkAttributes = LinkAttributeEnum.giSAFLinkAvoidLoop
+                .LinkAttributes = LinkAttributeEnum.LinkForward
                 .LinkQuery = "ID=<?>"
                 With .LinkProperty
                     .Name = "ID"
@@ -601,7 +600,7 @@ Public Class EPPersonRow
                 .Name = "ERPERSONTRAINING"
                 .FType = SAFDataType.giSAFDataObject
                 .LinkObject = "ERPERSONTRAINING"
-                .LinkAttributes = LinkAttributeEnum.giSAFLinkAvoidLoop
+                .LinkAttributes = LinkAttributeEnum.LinkForward
                 .LinkQuery = "ID=<?>"
                 With .LinkProperty
                     .Name = "ID"
@@ -614,7 +613,7 @@ Public Class EPPersonRow
                 .Name = "ERACTIVITY"
                 .FType = SAFDataType.giSAFDataObject
                 .LinkObject = "ERACTIVITY"
-                .LinkAttributes = LinkAttributeEnum.giSAFLinkAvoidLoop
+                .LinkAttributes = LinkAttributeEnum.LinkForward
                 .LinkQuery = "ID=<?>"
                 With .LinkProperty
                     .Name = "ID"
@@ -627,7 +626,7 @@ Public Class EPPersonRow
                 .Name = "ERPERSONACTIVITY"
                 .FType = SAFDataType.giSAFDataObject
                 .LinkObject = "ERPERSONACTIVITY"
-                .LinkAttributes = LinkAttributeEnum.giSAFLinkAvoidLoop
+                .LinkAttributes = LinkAttributeEnum.LinkForward
                 .LinkQuery = "ID=<?>"
                 With .LinkProperty
                     .Name = "ID"
@@ -640,7 +639,7 @@ Public Class EPPersonRow
                 .Name = "ERDOCUMENT"
                 .FType = SAFDataType.giSAFDataObject
                 .LinkObject = "ERDOCUMENT"
-                .LinkAttributes = LinkAttributeEnum.giSAFLinkAvoidLoop
+                .LinkAttributes = LinkAttributeEnum.LinkForward
                 .LinkQuery = "ID=<?>"
                 With .LinkProperty
                     .Name = "ID"
@@ -653,7 +652,7 @@ Public Class EPPersonRow
                 .Name = "ERPERSONDOCUMENT"
                 .FType = SAFDataType.giSAFDataObject
                 .LinkObject = "ERPERSONDOCUMENT"
-                .LinkAttributes = LinkAttributeEnum.giSAFLinkAvoidLoop
+                .LinkAttributes = LinkAttributeEnum.LinkForward
                 .LinkQuery = "ID=<?>"
                 With .LinkProperty
                     .Name = "ID"
@@ -666,7 +665,7 @@ Public Class EPPersonRow
                 .Name = "GRARTICLE"
                 .FType = SAFDataType.giSAFDataObject
                 .LinkObject = "GRARTICLE"
-                .LinkAttributes = LinkAttributeEnum.giSAFLinkAvoidLoop
+                .LinkAttributes = LinkAttributeEnum.LinkForward
                 .LinkQuery = "ID=<?>"
                 With .LinkProperty
                     .Name = "ID"
@@ -679,7 +678,7 @@ Public Class EPPersonRow
                 .Name = "SAFUSER"
                 .FType = SAFDataType.giSAFDataObject
                 .LinkObject = "SAFUSER"
-                .LinkAttributes = LinkAttributeEnum.giSAFLinkAvoidLoop
+                .LinkAttributes = LinkAttributeEnum.LinkForward
                 .LinkQuery = "ID=<?>"
                 With .LinkProperty
                     .Name = "ID"
@@ -692,7 +691,7 @@ Public Class EPPersonRow
                 .Name = "WRPAYACCOUNT"
                 .FType = SAFDataType.giSAFDataObject
                 .LinkObject = "WRPAYACCOUNT"
-                .LinkAttributes = LinkAttributeEnum.giSAFLinkAvoidLoop
+                .LinkAttributes = LinkAttributeEnum.LinkForward
                 .LinkQuery = "ID=<?>"
                 With .LinkProperty
                     .Name = "ID"
@@ -704,9 +703,9 @@ Public Class EPPersonRow
             With newField
                 .Name = "ERPAYACCOUNT"
                 .FType = SAFDataType.giSAFDataObject
-                .Attributes(ISAFFieldAttributeEnum.giSAFFieldAttribShowDeleted) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRetrieveOnly) = True
                 .LinkObject = "ERPAYACCOUNT"
-                .LinkAttributes = LinkAttributeEnum.giSAFLinkAvoidLoop
+                .LinkAttributes = LinkAttributeEnum.LinkForward
                 .LinkQuery = "ID=<?>"
                 With .LinkProperty
                     .Name = "ID"
@@ -719,7 +718,7 @@ Public Class EPPersonRow
                 .Name = "WRPERSONDISABILITY"
                 .FType = SAFDataType.giSAFDataObject
                 .LinkObject = "WRPERSONDISABILITY"
-                .LinkAttributes = LinkAttributeEnum.giSAFLinkAvoidLoop
+                .LinkAttributes = LinkAttributeEnum.LinkForward
                 .LinkQuery = "ID=<?>"
                 With .LinkProperty
                     .Name = "ID"
@@ -789,7 +788,7 @@ Public Class EPPersonRow
     Private Function ISAFObject_Requery(Optional ByVal memberQuery As Boolean = True, Optional ByVal deep As Boolean = False, Optional ByVal localQuery As Boolean = False) As Boolean Implements ISAFObject.Requery
         Return mData.Requery(memberQuery, deep, localQuery)
     End Function
-    Private Function ISAFObject_Find(ByVal vFind As String, Optional ByVal direction As SAFFindDirectionEnum = SAFFindDirectionEnum.giSAFFindNext) As Boolean Implements ISAFObject.Find
+    Private Function ISAFObject_Find(ByVal vFind As String, Optional ByVal direction As SAFFindDirectionEnum = SAFFindDirectionEnum.SAFFindForward) As Boolean Implements ISAFObject.Find
         Return mData.Find(vFind, direction)
     End Function
     Private Function ISAFObject_ChangeStructure(ByVal newFields As ISAFFields) As Boolean Implements ISAFObject.ChangeStructure
@@ -828,12 +827,10 @@ Public Class EPPersonRow
                 ' Mid(pIndex, 12) gives "NAME". Only the first dot splits the name, so anything
                 ' after it goes unchanged to the linked object's own Field.
                 If InStr(1, pIndex, ".") > 0 Then
-                    ' These three skip attributes are set to True on mData before the linked
-                    ' object is fetched. Nothing in this setter sets them back, so they stay set
-                    ' on mData after the call returns.
-                    mData.let_Attributes(ISAFObjectAttributeEnum.giSAFObjectAttribSkipGets Or _
-                    ISAFObjectAttributeEnum.giSAFObjectAttribSkipSets Or _
-                    ISAFObjectAttributeEnum.giSAFObjectAttribSkipChecks, True)
+                    ' Sub-property access is set to True on mData before the linked object is
+                    ' fetched. Nothing in this setter sets it back, so it stays set on mData after
+                    ' the call returns.
+                    mData.let_Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeSubPropertyAccess, True)
                     Dim lPoint As Integer = InStr(1, pIndex, ".")
                     ' The part before the dot must name one of the giSAFDataObject link fields
                     ' defined in InitFields, because the result is used as an ISAFObject.
@@ -890,7 +887,7 @@ Public Class EPPersonRow
             ' On failure the engine's error text is copied to mErrorDescription, so callers can
             ' read it from this object's Attributes after IsValid returns False.
             If Not ret Then
-                mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.giSAFObjectAttribErrDescription)
+                mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription)
                 Return False
             End If
             If mData.EOF Then
@@ -912,10 +909,10 @@ Public Class EPPersonRow
             Select Case index
                 ' A new params object is built on every read and describes the row's index layout.
                 ' The clustered and primary key is ID. The three single-field indexes name exactly
-                ' the fields given giSAFIndexStandarized in InitFields: IDEPPERSON, IDWRPERSON and
+                ' the fields given IndexNonUnique in InitFields: IDEPPERSON, IDWRPERSON and
                 ' IDWRPAYACCOUNT. If a field's IndexType changes there, this list has to change
                 ' with it.
-                Case ISAFObjectAttributeEnum.giSAFObjectAttribStaticLink
+                Case ISAFObjectAttributeEnum.SAFObjectAttributeIndexes
                     Dim ret As ISAFParams
                     ret = mSAFConnect.Parent.newISAFParams
                     SAFServFunctions.ParamsValue(ret, "Clustered") = "ID"
@@ -926,7 +923,7 @@ Public Class EPPersonRow
                     Return ret
                 ' This returns the text last copied in by IsValid. It stays "" until a validation
                 ' fails, and a later successful validation does not clear it.
-                Case ISAFObjectAttributeEnum.giSAFObjectAttribErrDescription
+                Case ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription
                     Return mErrorDescription
                 ' These two answers are fixed here and are never forwarded to mData. Every other
                 ' attribute is forwarded.

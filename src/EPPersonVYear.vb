@@ -37,9 +37,9 @@ Public Class EPPersonVYear
         With field
             .Name = "ID"
             .FType = SAFDataType.dtLong
-            .Attributes(ISAFFieldAttributeEnum.isAutoincrement) = True
-            .Attributes(ISAFFieldAttributeEnum.isIndexed) = True
-            .IndexType = IndexTypeEnum.itPrimary
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeAutoIncrement) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+            .IndexType = IndexTypeEnum.IndexPrimary
         End With
         fields.Add(field)
 
@@ -47,7 +47,7 @@ Public Class EPPersonVYear
         With field
             .Name = "SYS_FLAGS"
             .FType = SAFDataType.dtInteger
-            .Attributes(ISAFFieldAttributeEnum.isIndexed) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
         End With
         fields.Add(field)
 
@@ -55,7 +55,7 @@ Public Class EPPersonVYear
         With field
             .Name = "YEARNUM"
             .FType = SAFDataType.dtLong
-            .Attributes(ISAFFieldAttributeEnum.isRequired) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
         End With
         fields.Add(field)
 
@@ -64,7 +64,7 @@ Public Class EPPersonVYear
             .Name = "VACATIONTYPE"
             .FType = SAFDataType.dtChar
             .Size = 1
-            .Attributes(ISAFFieldAttributeEnum.isRequired) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
         End With
         fields.Add(field)
 
@@ -73,7 +73,7 @@ Public Class EPPersonVYear
         With field
             .Name = "VACATIONDAYS"
             .FType = SAFDataType.dtDecimal
-            .Attributes(ISAFFieldAttributeEnum.isRequired) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
         End With
         fields.Add(field)
 
@@ -81,7 +81,7 @@ Public Class EPPersonVYear
         With field
             .Name = "TVACATIONDAYS"
             .FType = SAFDataType.dtDecimal
-            .Attributes(ISAFFieldAttributeEnum.isRequired) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
         End With
         fields.Add(field)
 
@@ -89,7 +89,7 @@ Public Class EPPersonVYear
         With field
             .Name = "EXPIREDDAYS"
             .FType = SAFDataType.dtDecimal
-            .Attributes(ISAFFieldAttributeEnum.isRequired) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
         End With
         fields.Add(field)
 
@@ -97,7 +97,7 @@ Public Class EPPersonVYear
         With field
             .Name = "ENDPERIOD"
             .FType = SAFDataType.dtDate
-            .Attributes(ISAFFieldAttributeEnum.isRequired) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
         End With
         fields.Add(field)
 
@@ -105,7 +105,7 @@ Public Class EPPersonVYear
         With field
             .Name = "ENDDATE"
             .FType = SAFDataType.dtDate
-            .Attributes(ISAFFieldAttributeEnum.isRequired) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
         End With
         fields.Add(field)
 
@@ -113,7 +113,7 @@ Public Class EPPersonVYear
         With field
             .Name = "DAYCOUNT"
             .FType = SAFDataType.dtDecimal
-            .Attributes(ISAFFieldAttributeEnum.isRequired) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
         End With
         fields.Add(field)
 
@@ -121,7 +121,7 @@ Public Class EPPersonVYear
         With field
             .Name = "BEGINPERIOD"
             .FType = SAFDataType.dtDate
-            .Attributes(ISAFFieldAttributeEnum.isRequired) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
         End With
         fields.Add(field)
 
@@ -129,7 +129,7 @@ Public Class EPPersonVYear
         With field
             .Name = "BEGINDATE"
             .FType = SAFDataType.dtDate
-            .Attributes(ISAFFieldAttributeEnum.isRequired) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
         End With
         fields.Add(field)
 
@@ -139,9 +139,9 @@ Public Class EPPersonVYear
         With field
             .Name = "IDEPPERSON"
             .FType = SAFDataType.dtLong
-            .Attributes(ISAFFieldAttributeEnum.isIndexed) = True
-            .Attributes(ISAFFieldAttributeEnum.isClientWritable) = True
-            .IndexType = IndexTypeEnum.itSecondary
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
+            .IndexType = IndexTypeEnum.IndexNonUnique
         End With
         fields.Add(field)
 
@@ -149,9 +149,9 @@ Public Class EPPersonVYear
         With field
             .Name = "IDWRPERSON"
             .FType = SAFDataType.dtLong
-            .Attributes(ISAFFieldAttributeEnum.isIndexed) = True
-            .Attributes(ISAFFieldAttributeEnum.isClientWritable) = True
-            .IndexType = IndexTypeEnum.itSecondary
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
+            .IndexType = IndexTypeEnum.IndexNonUnique
         End With
         fields.Add(field)
 
@@ -159,8 +159,8 @@ Public Class EPPersonVYear
         With field
             .Name = "IDSAFUSER"
             .FType = SAFDataType.dtLong
-            .Attributes(ISAFFieldAttributeEnum.isIndexed) = True
-            .Attributes(ISAFFieldAttributeEnum.isClientWritable) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
         End With
         fields.Add(field)
 
@@ -171,7 +171,7 @@ Public Class EPPersonVYear
             .Name = "EPPERSON"
             .FType = SAFDataType.dtLink
             .LinkObject = "EPPERSON"
-            .LinkAttributes = LinkAttributeEnum.safLinkParentCollection
+            .LinkAttributes = LinkAttributeEnum.LinkForward
             .LinkQuery = "ID=<?>"
             With .LinkProperty
                 .Name = "ID"
@@ -185,7 +185,7 @@ Public Class EPPersonVYear
             .Name = "WRPERSON"
             .FType = SAFDataType.dtLink
             .LinkObject = "WRPERSON"
-            .LinkAttributes = LinkAttributeEnum.safLinkParentCollection
+            .LinkAttributes = LinkAttributeEnum.LinkForward
             .LinkQuery = "ID=<?>"
             With .LinkProperty
                 .Name = "ID"
@@ -199,9 +199,9 @@ Public Class EPPersonVYear
         With field
             .Name = "ERPERSON"
             .FType = SAFDataType.dtLink
-            .Attributes(ISAFFieldAttributeEnum.isReadOnly) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRetrieveOnly) = True
             .LinkObject = "ERPERSON"
-            .LinkAttributes = LinkAttributeEnum.safLinkParentCollection
+            .LinkAttributes = LinkAttributeEnum.LinkForward
             .LinkQuery = "ID=<?>"
             With .LinkProperty
                 .Name = "ID"
@@ -215,7 +215,7 @@ Public Class EPPersonVYear
             .Name = "SAFUSER"
             .FType = SAFDataType.dtLink
             .LinkObject = "SAFUSER"
-            .LinkAttributes = LinkAttributeEnum.safLinkParentCollection
+            .LinkAttributes = LinkAttributeEnum.LinkForward
             .LinkQuery = "ID=<?>"
             With .LinkProperty
                 .Name = "ID"
@@ -325,9 +325,9 @@ Public Class EPPersonVYear
                 ' Left takes "EPPERSON" and Mid takes "NAME". Only the first dot splits; anything
                 ' after it goes to the linked object unchanged.
                 If InStr(1, pIndex, ".") > 0 Then
-                    ' The isForceLocal attribute is set on this object before the linked field is
+                    ' The SAFObjectAttributeSubPropertyAccess attribute is set on this object before the linked field is
                     ' written, and is not reset afterwards.
-                    mData.let_Attributes(ISAFObjectAttributeEnum.isForceLocal, True)
+                    mData.let_Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeSubPropertyAccess, True)
                     Dim pos As Integer = InStr(1, pIndex, ".")
                     ' The named field must hold an ISAFObject, meaning a link field; any other
                     ' field makes this cast fail.
@@ -385,9 +385,9 @@ Public Class EPPersonVYear
             Dim b As Boolean
             b = mData.IsValid
             ' The description is captured only on failure, so after a later passing check the
-            ' isValid attribute still returns the last failure text.
+            ' SAFObjectAttributeErrorDescription attribute still returns the last failure text.
             If b = False Then
-                mErrorDescription = CStr(mData.Attributes(ISAFObjectAttributeEnum.isValid))
+                mErrorDescription = CStr(mData.Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription))
                 Return False
             Else
                 ' With no current record there is nothing to check, so the result is True.
@@ -410,16 +410,16 @@ Public Class EPPersonVYear
         Get
             Dim params As ISAFParams
             Select Case CInt(Index)
-                ' The index names here match the itSecondary flags on IDEPPERSON and IDWRPERSON in
+                ' The index names here match the IndexNonUnique flags on IDEPPERSON and IDWRPERSON in
                 ' InitFields. ID is both the clustered and the primary key.
-                Case SAFTypeLibNET.ISAFObjectAttributeEnum.isClusterCriteria
+                Case SAFTypeLibNET.ISAFObjectAttributeEnum.SAFObjectAttributeIndexes
                     params = mSAFConnect.Parent.newISAFParams
                     ParamsValue(params, "Clustered") = "ID"
                     ParamsValue(params, "Primary") = "ID"
                     ParamsValue(params, "I_EPPersonVYear_IDEPPERSON", "Field_1") = "IDEPPERSON"
                     ParamsValue(params, "I_EPPersonVYear_IDWRPERSON", "Field_1") = "IDWRPERSON"
                     mISAFObject_Attributes = params
-                Case SAFTypeLibNET.ISAFObjectAttributeEnum.isValid
+                Case SAFTypeLibNET.ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription
                     mISAFObject_Attributes = mErrorDescription
                 ' Unlike other attributes, these two are always answered here and never read from
                 ' the data layer.

@@ -73,10 +73,10 @@ Public Class EPPersonVacation
       With myField
         .Name = "ID"
         .FType = SAFDataType.SAFLongDT
-        .Attributes(ISAFFieldAttributeEnum.SAFFieldNoDesign) = True
-        .Attributes(ISAFFieldAttributeEnum.SAFFieldSystem) = True
+        .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeAutoIncrement) = True
+        .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
         ' ID is the only primary index. The column chooser entry also reports it as clustered.
-        .IndexType = IndexTypeEnum.SAFPrimaryIndex
+        .IndexType = IndexTypeEnum.IndexPrimary
       End With
       .Add(myField)
       '---------------------------------------------------------------------------
@@ -85,7 +85,7 @@ Public Class EPPersonVacation
       With myField
         .Name = "SYS_FLAGS"
         .FType = SAFDataType.SAFIntegerDT
-        .Attributes(ISAFFieldAttributeEnum.SAFFieldSystem) = True
+        .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
       End With
       .Add(myField)
       '---------------------------------------------------------------------------
@@ -95,8 +95,8 @@ Public Class EPPersonVacation
       ' read-only. BEGINDATE is the only date among them.
       With myField
         .Name = "VACATIONRESERVE"
-        .FType = SAFDataType.SAFCurrencyDT
-        .Attributes(ISAFFieldAttributeEnum.SAFFieldReadOnly) = True
+        .FType = SAFDataType.SAFDecimal
+        .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
       End With
       .Add(myField)
       '---------------------------------------------------------------------------
@@ -104,8 +104,8 @@ Public Class EPPersonVacation
       myField = .newField
       With myField
         .Name = "VACATIONEXCEPTION"
-        .FType = SAFDataType.SAFCurrencyDT
-        .Attributes(ISAFFieldAttributeEnum.SAFFieldReadOnly) = True
+        .FType = SAFDataType.SAFDecimal
+        .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
       End With
       .Add(myField)
       '---------------------------------------------------------------------------
@@ -113,8 +113,8 @@ Public Class EPPersonVacation
       myField = .newField
       With myField
         .Name = "VACATIONDAYS"
-        .FType = SAFDataType.SAFCurrencyDT
-        .Attributes(ISAFFieldAttributeEnum.SAFFieldReadOnly) = True
+        .FType = SAFDataType.SAFDecimal
+        .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
       End With
       .Add(myField)
       '---------------------------------------------------------------------------
@@ -122,8 +122,8 @@ Public Class EPPersonVacation
       myField = .newField
       With myField
         .Name = "VACATIONBALANCE"
-        .FType = SAFDataType.SAFCurrencyDT
-        .Attributes(ISAFFieldAttributeEnum.SAFFieldReadOnly) = True
+        .FType = SAFDataType.SAFDecimal
+        .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
       End With
       .Add(myField)
       '---------------------------------------------------------------------------
@@ -131,8 +131,8 @@ Public Class EPPersonVacation
       myField = .newField
       With myField
         .Name = "TARIFFVACATION"
-        .FType = SAFDataType.SAFCurrencyDT
-        .Attributes(ISAFFieldAttributeEnum.SAFFieldReadOnly) = True
+        .FType = SAFDataType.SAFDecimal
+        .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
       End With
       .Add(myField)
       '---------------------------------------------------------------------------
@@ -140,8 +140,8 @@ Public Class EPPersonVacation
       myField = .newField
       With myField
         .Name = "TARIFFADDVACATION"
-        .FType = SAFDataType.SAFCurrencyDT
-        .Attributes(ISAFFieldAttributeEnum.SAFFieldReadOnly) = True
+        .FType = SAFDataType.SAFDecimal
+        .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
       End With
       .Add(myField)
       '---------------------------------------------------------------------------
@@ -149,8 +149,8 @@ Public Class EPPersonVacation
       myField = .newField
       With myField
         .Name = "SOCIALVACATION"
-        .FType = SAFDataType.SAFCurrencyDT
-        .Attributes(ISAFFieldAttributeEnum.SAFFieldReadOnly) = True
+        .FType = SAFDataType.SAFDecimal
+        .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
       End With
       .Add(myField)
       '---------------------------------------------------------------------------
@@ -159,7 +159,7 @@ Public Class EPPersonVacation
       With myField
         .Name = "BEGINDATE"
         .FType = SAFDataType.SAFDateDT
-        .Attributes(ISAFFieldAttributeEnum.SAFFieldReadOnly) = True
+        .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
       End With
       .Add(myField)
       '---------------------------------------------------------------------------
@@ -167,8 +167,8 @@ Public Class EPPersonVacation
       myField = .newField
       With myField
         .Name = "ADDVACATIONRESERVE"
-        .FType = SAFDataType.SAFCurrencyDT
-        .Attributes(ISAFFieldAttributeEnum.SAFFieldReadOnly) = True
+        .FType = SAFDataType.SAFDecimal
+        .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
       End With
       .Add(myField)
       '---------------------------------------------------------------------------
@@ -176,8 +176,8 @@ Public Class EPPersonVacation
       myField = .newField
       With myField
         .Name = "ADDVACATIONBALANCE"
-        .FType = SAFDataType.SAFCurrencyDT
-        .Attributes(ISAFFieldAttributeEnum.SAFFieldReadOnly) = True
+        .FType = SAFDataType.SAFDecimal
+        .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
       End With
       .Add(myField)
       '---------------------------------------------------------------------------
@@ -185,8 +185,8 @@ Public Class EPPersonVacation
       myField = .newField
       With myField
         .Name = "ADDVACATION"
-        .FType = SAFDataType.SAFCurrencyDT
-        .Attributes(ISAFFieldAttributeEnum.SAFFieldReadOnly) = True
+        .FType = SAFDataType.SAFDecimal
+        .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
       End With
       .Add(myField)
       '---------------------------------------------------------------------------
@@ -195,9 +195,9 @@ Public Class EPPersonVacation
       With myField
         .Name = "IDEPPERSON"
         .FType = SAFDataType.SAFLongDT
-        .Attributes(ISAFFieldAttributeEnum.SAFFieldSystem) = True
-        .Attributes(ISAFFieldAttributeEnum.SAFFieldRequared) = True
-        .IndexType = IndexTypeEnum.SAFNormalIndex
+        .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+        .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
+        .IndexType = IndexTypeEnum.IndexNonUnique
       End With
       .Add(myField)
       '---------------------------------------------------------------------------
@@ -206,9 +206,9 @@ Public Class EPPersonVacation
       With myField
         .Name = "IDWRPERSON"
         .FType = SAFDataType.SAFLongDT
-        .Attributes(ISAFFieldAttributeEnum.SAFFieldSystem) = True
-        .Attributes(ISAFFieldAttributeEnum.SAFFieldRequared) = True
-        .IndexType = IndexTypeEnum.SAFNormalIndex
+        .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+        .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
+        .IndexType = IndexTypeEnum.IndexNonUnique
       End With
       .Add(myField)
       '---------------------------------------------------------------------------
@@ -217,10 +217,10 @@ Public Class EPPersonVacation
       With myField
         .Name = "IDERDIVISION"
         .FType = SAFDataType.SAFLongDT
-        .Attributes(ISAFFieldAttributeEnum.SAFFieldSystem) = True
+        .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
         ' This field is required but has no index, unlike IDEPPERSON and IDWRPERSON. Adding one
-        ' means adding an entry to the SAFAttrColumnChooser params too.
-        .Attributes(ISAFFieldAttributeEnum.SAFFieldRequared) = True
+        ' means adding an entry to the SAFObjectAttributeIndexes params too.
+        .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
       End With
       .Add(myField)
       '---------------------------------------------------------------------------
@@ -229,8 +229,8 @@ Public Class EPPersonVacation
       With myField
         .Name = "IDERPOSITION"
         .FType = SAFDataType.SAFLongDT
-        .Attributes(ISAFFieldAttributeEnum.SAFFieldSystem) = True
-        .Attributes(ISAFFieldAttributeEnum.SAFFieldRequared) = True
+        .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+        .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
       End With
       .Add(myField)
       '---------------------------------------------------------------------------
@@ -239,8 +239,8 @@ Public Class EPPersonVacation
       With myField
         .Name = "IDSAFUSER"
         .FType = SAFDataType.SAFLongDT
-        .Attributes(ISAFFieldAttributeEnum.SAFFieldSystem) = True
-        .Attributes(ISAFFieldAttributeEnum.SAFFieldRequared) = True
+        .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+        .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
       End With
       .Add(myField)
       '---------------------------------------------------------------------------
@@ -250,7 +250,7 @@ Public Class EPPersonVacation
         .Name = "EPPERSON"
         .FType = SAFDataType.SAFObjectDT
         .LinkObject = "EPPERSON"
-        .LinkAttributes = LinkAttributeEnum.SAFLinkEntireRow
+        .LinkAttributes = LinkAttributeEnum.LinkForward
         .LinkQuery = "ID=<?>"
         With .LinkProperty
           .Name = "ID"
@@ -267,7 +267,7 @@ Public Class EPPersonVacation
         .Name = "WRPERSON"
         .FType = SAFDataType.SAFObjectDT
         .LinkObject = "WRPERSON"
-        .LinkAttributes = LinkAttributeEnum.SAFLinkEntireRow
+        .LinkAttributes = LinkAttributeEnum.LinkForward
         .LinkQuery = "ID=<?>"
         With .LinkProperty
           .Name = "ID"
@@ -283,9 +283,9 @@ Public Class EPPersonVacation
         .FType = SAFDataType.SAFObjectDT
         ' This virtual link resolves through IDWRPERSON, the same key as WRPERSON, so both fields
         ' read from one stored ID. ERPERSON has no ID column of its own.
-        .Attributes(ISAFFieldAttributeEnum.SAFFieldVirtual) = True
+        .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRetrieveOnly) = True
         .LinkObject = "ERPERSON"
-        .LinkAttributes = LinkAttributeEnum.SAFLinkEntireRow
+        .LinkAttributes = LinkAttributeEnum.LinkForward
         .LinkQuery = "ID=<?>"
         With .LinkProperty
           .Name = "ID"
@@ -300,7 +300,7 @@ Public Class EPPersonVacation
         .Name = "ERDIVISION"
         .FType = SAFDataType.SAFObjectDT
         .LinkObject = "ERDIVISION"
-        .LinkAttributes = LinkAttributeEnum.SAFLinkEntireRow
+        .LinkAttributes = LinkAttributeEnum.LinkForward
         .LinkQuery = "ID=<?>"
         With .LinkProperty
           .Name = "ID"
@@ -315,7 +315,7 @@ Public Class EPPersonVacation
         .Name = "ERPOSITION"
         .FType = SAFDataType.SAFObjectDT
         .LinkObject = "ERPOSITION"
-        .LinkAttributes = LinkAttributeEnum.SAFLinkEntireRow
+        .LinkAttributes = LinkAttributeEnum.LinkForward
         .LinkQuery = "ID=<?>"
         With .LinkProperty
           .Name = "ID"
@@ -330,7 +330,7 @@ Public Class EPPersonVacation
         .Name = "SAFUSER"
         .FType = SAFDataType.SAFObjectDT
         .LinkObject = "SAFUSER"
-        .LinkAttributes = LinkAttributeEnum.SAFLinkEntireRow
+        .LinkAttributes = LinkAttributeEnum.LinkForward
         .LinkQuery = "ID=<?>"
         With .LinkProperty
           .Name = "ID"
@@ -403,7 +403,7 @@ Public Class EPPersonVacation
     Requery = mData.Requery(memberQuery, deep, localQuery)
   End Function
   '----------------------------------------------------------------------------
-  Public Function Find(ByVal vFind As String, Optional ByVal direction As SAFFindDirectionEnum = SAFFindDirectionEnum.SAFFindNext) As Boolean Implements ISAFObject.Find
+  Public Function Find(ByVal vFind As String, Optional ByVal direction As SAFFindDirectionEnum = SAFFindDirectionEnum.SAFFindForward) As Boolean Implements ISAFObject.Find
     Find = mData.Find(vFind, direction)
   End Function
   '----------------------------------------------------------------------------
@@ -441,7 +441,7 @@ Public Class EPPersonVacation
         mData.Field(pIndex) = Value
       Else
         If InStr(1, pIndex, ".") > 0 Then
-          mData.Attributes(ISAFObjectAttributeEnum.SAFAttrFields) = True
+          mData.Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeSubPropertyAccess) = True
           Dim curpoint As Integer = InStr(1, pIndex, ".")
           ' Only the first dot splits the name, and the rest goes to the linked object as it
           ' stands. If the part before the dot is not an object field, the cast or the write on
@@ -498,9 +498,9 @@ Public Class EPPersonVacation
     Get
       IsValid = mData.IsValid
       If Not IsValid Then
-        ' The error text is kept for SAFAttrErrorStr. It is not cleared by a later valid check, so
+        ' The error text is kept for SAFObjectAttributeErrorDescription. It is not cleared by a later valid check, so
         ' it holds the last failure until the next one.
-        mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.SAFAttrErrorStr)
+        mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription)
         Return False
       ElseIf mData.EOF Then
         Return True
@@ -524,7 +524,7 @@ Public Class EPPersonVacation
       ' SAFAttrAutoIncrement and SAFAttrCalculated are always False, whatever the engine would
       ' report.
       Select Case index
-        Case ISAFObjectAttributeEnum.SAFAttrColumnChooser
+        Case ISAFObjectAttributeEnum.SAFObjectAttributeIndexes
           Dim utPar As ISAFParams
           ' A new params object is built on each read, so this needs SAFConnect set. The entries
           ' must match InitFields: ID as primary and clustered, and normal indexes only on
@@ -535,7 +535,7 @@ Public Class EPPersonVacation
           SAFServFunctions.ParamsValue(utPar, "I_EPPersonVacation_IDEPPERSON", "Field_1") = "IDEPPERSON"
           SAFServFunctions.ParamsValue(utPar, "I_EPPersonVacation_IDWRPERSON", "Field_1") = "IDWRPERSON"
           Return utPar
-        Case ISAFObjectAttributeEnum.SAFAttrErrorStr
+        Case ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription
           Return mErrorDescription
         Case ISAFObjectAttributeEnum.SAFAttrAutoIncrement
           Return False

@@ -23,9 +23,9 @@ Public Class ERActivity
 		Get
 			
 			' The message from the underlying object is copied to mErrorDescription, which
-			' Attributes(SAFErrorDescription) returns.
+			' Attributes(SAFObjectAttributeErrorDescription) returns.
 			If Not mData.IsValid Then
-				mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.SAFErrorDescription)
+				mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription)
 				Return False
 			End If
 			
@@ -36,7 +36,7 @@ Public Class ERActivity
 			' OrElse stops a DBNull Code from being compared with "". Under Option Compare Text, a
 			' value of only spaces still counts as a value.
 			If IsDBNull(mData.Field("Code")) OrElse mData.Field("Code") = "" Then
-				mErrorDescription = mSAFConnect.Parent.Translate("Code", SAFLanguageEnum.SAFLanguage_Both, SAFLanguageEnum.SAFLanguage_Local) & mSAFConnect.Parent.Translate("Err_MustHaveAValue", SAFLanguageEnum.SAFLanguage_Both, SAFLanguageEnum.SAFLanguage_Local)
+				mErrorDescription = mSAFConnect.Parent.Translate("Code", SAFLanguageEnum.SAFLanguageCurrent, SAFLanguageEnum.SAFLanguageDefault) & mSAFConnect.Parent.Translate("Err_MustHaveAValue", SAFLanguageEnum.SAFLanguageCurrent, SAFLanguageEnum.SAFLanguageDefault)
 				Return False
 			End If
 			
@@ -64,14 +64,14 @@ Public Class ERActivity
 			End If
 		Next Rec
 		
-		' The log entry is written only when GetAudit returns 4 for this register.
-		If mSAFConnect.GetAudit(0, "REGISTER", ISAFObject_Type, 0, 4) = 4 Then
+		' The log entry is written only when GetAudit returns LogActivityAggregate for this register.
+		If mSAFConnect.GetAudit(0, "REGISTER", ISAFObject_Type, 0, LogActivityEnum.LogActivityAggregate) = LogActivityEnum.LogActivityAggregate Then
 			Dim rs As ISAFObject
 			' CLng(Val()) turns TargetID into a number before it goes into the SQL. Example:
 			' "12abc" becomes 12, and text with no leading digits becomes 0.
-			rs = mSAFConnect.Parent.InitObject("SELECT Code FROM " & ISAFObject_Type & " WHERE ID=" & CLng(Val(ParamsValue(pParams, "TargetID"))), "", "", "", SAFRecordSetType.SAFRecordStatic)
+			rs = mSAFConnect.Parent.InitObject("SELECT Code FROM " & ISAFObject_Type & " WHERE ID=" & CLng(Val(ParamsValue(pParams, "TargetID"))), "", "", "", SAFRecordSetType.SAFRecordSetReadOnly)
 			' The log is written only if the target record still exists.
-			If Not rs.EOF Then mSAFConnect.WriteLog(LogActionEnum.log_UPDATE, ISAFObject_Type, ParamsValue(pParams, "TargetID"), ISAFObject_Type & " Aggregated/Updated", rs.Field("code"), 0)
+			If Not rs.EOF Then mSAFConnect.WriteLog(LogActionEnum.LogActionUpdate, ISAFObject_Type, ParamsValue(pParams, "TargetID"), ISAFObject_Type & " Aggregated/Updated", rs.Field("code"), 0)
 			rs = Nothing
 		End If
 		
@@ -112,9 +112,9 @@ Public Class ERActivity
 		With fField
 			.Name = "ID"
 			.FType = SAFDataType.SAFField_LONG
-			.Attributes(ISAFFieldAttributeEnum.SAFUnique) = True
-			.Attributes(ISAFFieldAttributeEnum.SAFSystem) = True
-			.IndexType = IndexTypeEnum.SAFIndex_Primary
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeAutoIncrement) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+			.IndexType = IndexTypeEnum.IndexPrimary
 		End With
 		fFields.Add(fField)
 		
@@ -122,7 +122,7 @@ Public Class ERActivity
 		With fField
 			.Name = "SYS_FLAGS"
 			.FType = SAFDataType.SAFField_INTEGER
-			.Attributes(ISAFFieldAttributeEnum.SAFSystem) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
 		End With
 		fFields.Add(fField)
 		
@@ -131,7 +131,7 @@ Public Class ERActivity
 			.Name = "RECORD_STATE"
 			.FType = SAFDataType.SAFField_STRING
 			.Size = 1
-			.Attributes(ISAFFieldAttributeEnum.SAFInvisible) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
 		End With
 		fFields.Add(fField)
 		
@@ -139,7 +139,7 @@ Public Class ERActivity
 		With fField
 			.Name = "TS"
 			.FType = SAFDataType.SAFField_DATE
-			.Attributes(ISAFFieldAttributeEnum.SAFSystem) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
 		End With
 		fFields.Add(fField)
 		
@@ -148,8 +148,8 @@ Public Class ERActivity
 			.Name = "NAME"
 			.FType = SAFDataType.SAFField_STRING
 			.Size = 127
-			.Attributes(ISAFFieldAttributeEnum.SAFMandatory) = True
-			.Attributes(ISAFFieldAttributeEnum.SAFInvisible) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRequired) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
 		End With
 		fFields.Add(fField)
 		
@@ -158,9 +158,9 @@ Public Class ERActivity
 			.Name = "DXCODE"
 			.FType = SAFDataType.SAFField_STRING
 			.Size = 127
-			.Attributes(ISAFFieldAttributeEnum.SAFMandatory) = True
-			.Attributes(ISAFFieldAttributeEnum.SAFInvisible) = True
-			.IndexType = IndexTypeEnum.SAFIndex_Unique
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRequired) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
+			.IndexType = IndexTypeEnum.IndexUnique
 		End With
 		fFields.Add(fField)
 		
@@ -171,9 +171,9 @@ Public Class ERActivity
 			.Name = "CODE"
 			.FType = SAFDataType.SAFField_STRING
 			.Size = 127
-			.Attributes(ISAFFieldAttributeEnum.SAFMandatory) = True
-			.Attributes(ISAFFieldAttributeEnum.SAFInvisible) = True
-			.IndexType = IndexTypeEnum.SAFIndex_Unique
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRequired) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
+			.IndexType = IndexTypeEnum.IndexUnique
 		End With
 		fFields.Add(fField)
 		
@@ -220,8 +220,8 @@ Public Class ERActivity
 		uniqueError = CheckUniqueFields(mData)
 		If Not uniqueError = "" Then
 			ISAFObject_CancelUpdate()
-			mData.Attributes(ISAFObjectAttributeEnum.SAFWithinTrn) = False
-			mData.Attributes(ISAFObjectAttributeEnum.SAFErrorDescription) = uniqueError
+			mData.Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeValid) = False
+			mData.Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription) = uniqueError
 			ISAFObject_Update = False
 			Exit Function
 		End If
@@ -268,7 +268,7 @@ Public Class ERActivity
         Return mData.Requery(memberQuery, deep, localQuery)
     End Function
 
-    Private Function ISAFObject_Find(ByVal vFind As String, Optional ByVal direction As SAFFindDirectionEnum = SAFFindDirectionEnum.SAFFind_NoDirection) As Boolean Implements ISAFObject.Find
+    Private Function ISAFObject_Find(ByVal vFind As String, Optional ByVal direction As SAFFindDirectionEnum = SAFFindDirectionEnum.SAFFindForward) As Boolean Implements ISAFObject.Find
         Return mData.Find(vFind, direction)
     End Function
 
@@ -304,7 +304,7 @@ Public Class ERActivity
             If IsReference(value) AndAlso Not TypeOf value Is String Then
                 mData.Field(pIndex) = value
             ElseIf InStr(1, pIndex, ".") > 0 Then
-                mData.let_Attributes(ISAFObjectAttributeEnum.SAFRubberSet, True)
+                mData.let_Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeSubPropertyAccess, True)
                 Dim pos As Integer = InStr(1, pIndex, ".")
                 Dim obj As ISAFObject
                 obj = mData.Field(Left(pIndex, pos - 1))
@@ -371,7 +371,7 @@ Public Class ERActivity
             Dim aChildren(,) As Object
             Select Case index
                 ' These index names and fields must match the IndexType values set in InitFields.
-                Case ISAFObjectAttributeEnum.SAFChildren
+                Case ISAFObjectAttributeEnum.SAFObjectAttributeIndexes
                     params = mSAFConnect.Parent.newISAFParams
                     ParamsValue(params, "Clustered") = "ID"
                     ParamsValue(params, "Primary") = "ID"
@@ -381,7 +381,7 @@ Public Class ERActivity
                     ParamsValue(params, "U_ERActivity_CODE", "Field_1") = "CODE"
                     ISAFObject_Attributes = params
 
-                Case ISAFObjectAttributeEnum.SAFObjectMembers
+                Case ISAFObjectAttributeEnum.SAFObjectAttributeChildren
                     ' ReDim(1, 2) gives two rows of three columns: member type, link field and a
                     ' flag.
                     ReDim aChildren(1, 2)
@@ -393,7 +393,7 @@ Public Class ERActivity
                     aChildren(1, 2) = False
                     ISAFObject_Attributes = aChildren
 
-                Case ISAFObjectAttributeEnum.SAFErrorDescription
+                Case ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription
                     ISAFObject_Attributes = mErrorDescription
 
                 Case Is = ISAFObjectAttributeEnum.SAFCalculated
@@ -404,7 +404,7 @@ Public Class ERActivity
                     ISAFObject_Attributes = False
 
 
-                Case Is = ISAFObjectAttributeEnum.SAFErrorNumber
+                Case Is = ISAFObjectAttributeEnum.SAFObjectAttributeClassID
                     ISAFObject_Attributes = 3082
 
 

@@ -29,7 +29,7 @@ Public Class ERDisability
             If Not mData.IsValid Then
                 ' Copying mData's last error here makes it readable through the LastError
                 ' attribute, which returns mErrorDescription and not mData's own value.
-                mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.saObjLastError)
+                mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription)
                 Return False
             End If
             ' With no current record there is nothing to check, so an empty or exhausted set
@@ -41,7 +41,7 @@ Public Class ERDisability
             If IsDBNull(mData("Code")) OrElse mData("Code") = "" Then
                 ' The translated field name and the translated message are joined with no
                 ' separator.
-                mErrorDescription = mSAFConnect.Parent.Translate("Code", SAFLanguageEnum.saLanguageRuntime, SAFLanguageEnum.saLanguageClient) & mSAFConnect.Parent.Translate("Err_MustHaveAValue", SAFLanguageEnum.saLanguageRuntime, SAFLanguageEnum.saLanguageClient)
+                mErrorDescription = mSAFConnect.Parent.Translate("Code", SAFLanguageEnum.SAFLanguageCurrent, SAFLanguageEnum.SAFLanguageDefault) & mSAFConnect.Parent.Translate("Err_MustHaveAValue", SAFLanguageEnum.SAFLanguageCurrent, SAFLanguageEnum.SAFLanguageDefault)
                 Return False
             End If
             Return True
@@ -65,12 +65,12 @@ Public Class ERDisability
             End If
         Next 'lParams
         ' The log entry is written once after all merges, whether or not any succeeded, and only
-        ' when GetAudit returns 4.
-        If mSAFConnect.GetAudit(0, "REGISTER", ISAFObject_SAFType, 0, 4) = 4 Then
+        ' when GetAudit returns LogActivityAggregate.
+        If mSAFConnect.GetAudit(0, "REGISTER", ISAFObject_SAFType, 0, LogActivityEnum.LogActivityAggregate) = LogActivityEnum.LogActivityAggregate Then
             ' Val keeps only the leading number of TargetID, so "12abc" gives ID=12 and "abc"
             ' gives ID=0, which finds no row and writes no log.
             lSAFPersonel = mSAFConnect.Parent.InitObject("SELECT Code FROM " & ISAFObject_SAFType & " WHERE ID=" & Val(CStr(ParamsValue(pParams, "TargetID"))), "", "", "", 1)
-            If Not lSAFPersonel.EOF Then mSAFConnect.WriteLog(LogActionEnum.saLogAggregateUpdate, ISAFObject_SAFType, ParamsValue(pParams, "TargetID"), ISAFObject_SAFType + " Aggregated/Updated", lSAFPersonel("code"), 0)
+            If Not lSAFPersonel.EOF Then mSAFConnect.WriteLog(LogActionEnum.LogActionUpdate, ISAFObject_SAFType, ParamsValue(pParams, "TargetID"), ISAFObject_SAFType + " Aggregated/Updated", lSAFPersonel("code"), 0)
             lSAFPersonel = Nothing
         End If
     End Function
@@ -107,16 +107,16 @@ Public Class ERDisability
             With lField
                 .Name = "ID"
                 .FType = SAFDataType.saInteger
-                .Attributes(ISAFFieldAttributeEnum.saFldSystem) = True
-                .Attributes(ISAFFieldAttributeEnum.saFldUpdateDisabled) = True
-                .IndexType = IndexTypeEnum.saClustered
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeAutoIncrement) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+                .IndexType = IndexTypeEnum.IndexPrimary
             End With
             .Add(lField)
             lField = .newField
             With lField
                 .Name = "SYS_FLAGS"
                 .FType = SAFDataType.saLong
-                .Attributes(ISAFFieldAttributeEnum.saFldUpdateDisabled) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
             End With
             .Add(lField)
             lField = .newField
@@ -124,7 +124,7 @@ Public Class ERDisability
                 .Name = "RECORD_STATE"
                 .FType = SAFDataType.saString
                 .Size = 1
-                .Attributes(ISAFFieldAttributeEnum.saFldTranslatable) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
             End With
             .Add(lField)
             lField = .newField
@@ -132,11 +132,11 @@ Public Class ERDisability
                 .Name = "CODE"
                 .FType = SAFDataType.saString
                 .Size = 127
-                .Attributes(ISAFFieldAttributeEnum.saFldMandatory) = True
-                .Attributes(ISAFFieldAttributeEnum.saFldTranslatable) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRequired) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
                 ' The unique indexes on CODE and DXCODE must match the U_ERDisability_* entries
-                ' returned for saObjCustomSortFields.
-                .IndexType = IndexTypeEnum.saUnique
+                ' returned for SAFObjectAttributeIndexes.
+                .IndexType = IndexTypeEnum.IndexUnique
             End With
             .Add(lField)
             lField = .newField
@@ -144,9 +144,9 @@ Public Class ERDisability
                 .Name = "DXCODE"
                 .FType = SAFDataType.saString
                 .Size = 127
-                .Attributes(ISAFFieldAttributeEnum.saFldMandatory) = True
-                .Attributes(ISAFFieldAttributeEnum.saFldTranslatable) = True
-                .IndexType = IndexTypeEnum.saUnique
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRequired) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
+                .IndexType = IndexTypeEnum.IndexUnique
             End With
             .Add(lField)
             lField = .newField
@@ -154,22 +154,22 @@ Public Class ERDisability
                 .Name = "NAME"
                 .FType = SAFDataType.saString
                 .Size = 127
-                .Attributes(ISAFFieldAttributeEnum.saFldMandatory) = True
-                .Attributes(ISAFFieldAttributeEnum.saFldTranslatable) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRequired) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
             End With
             .Add(lField)
             lField = .newField()
             With lField
                 .Name = "REWARDEDDAYS"
                 .FType = SAFDataType.saFloat
-                .Attributes(ISAFFieldAttributeEnum.saFldTranslatable) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
             End With
             .Add(lField)
             lField = .newField()
             With lField
                 .Name = "REWARDEDPERCENT"
                 .FType = SAFDataType.saFloat
-                .Attributes(ISAFFieldAttributeEnum.saFldTranslatable) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
             End With
             .Add(lField)
             lField = .newField
@@ -177,15 +177,15 @@ Public Class ERDisability
                 .Name = "SAFINDEX"
                 .FType = SAFDataType.saString
                 .Size = 127
-                .Attributes(ISAFFieldAttributeEnum.saFldMandatory) = True
-                .Attributes(ISAFFieldAttributeEnum.saFldTranslatable) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRequired) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
             End With
             .Add(lField)
             lField = .newField
             With lField
                 .Name = "TS"
                 .FType = SAFDataType.saDateTime
-                .Attributes(ISAFFieldAttributeEnum.saFldUpdateDisabled) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
             End With
             .Add(lField)
             lField = .newField
@@ -193,7 +193,7 @@ Public Class ERDisability
                 .Name = "TVL_ORDER"
                 .FType = SAFDataType.saString
                 .Size = 1
-                .Attributes(ISAFFieldAttributeEnum.saFldTranslatable) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
             End With
             .Add(lField)
             lField = .newField
@@ -201,7 +201,7 @@ Public Class ERDisability
                 .Name = "TVL_REASON"
                 .FType = SAFDataType.saString
                 .Size = 20
-                .Attributes(ISAFFieldAttributeEnum.saFldTranslatable) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
             End With
             .Add(lField)
             lField = .newField
@@ -209,7 +209,7 @@ Public Class ERDisability
                 .Name = "TVL_STATUS"
                 .FType = SAFDataType.saString
                 .Size = 20
-                .Attributes(ISAFFieldAttributeEnum.saFldTranslatable) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
             End With
             .Add(lField)
             lField = .newField
@@ -217,14 +217,14 @@ Public Class ERDisability
                 .Name = "TVL_TYPE"
                 .FType = SAFDataType.saString
                 .Size = 20
-                .Attributes(ISAFFieldAttributeEnum.saFldTranslatable) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
             End With
             .Add(lField)
             lField = .newField()
             With lField
                 .Name = "UNREWARDEDDAYS"
                 .FType = SAFDataType.saFloat
-                .Attributes(ISAFFieldAttributeEnum.saFldTranslatable) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
             End With
             .Add(lField)
             lField = .newField()
@@ -233,27 +233,27 @@ Public Class ERDisability
                 ' Their index entries must match the I_ERDisability_* entries in the attributes.
                 .Name = "IDUNREWARDEDPAYACC"
                 .FType = SAFDataType.saInteger
-                .Attributes(ISAFFieldAttributeEnum.saFldUpdateDisabled) = True
-                .Attributes(ISAFFieldAttributeEnum.saFldLogChangesDisabled) = True
-                .IndexType = IndexTypeEnum.saRegular
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
+                .IndexType = IndexTypeEnum.IndexNonUnique
             End With
             .Add(lField)
             lField = .newField()
             With lField
                 .Name = "IDREWARDEDPAYACC"
                 .FType = SAFDataType.saInteger
-                .Attributes(ISAFFieldAttributeEnum.saFldUpdateDisabled) = True
-                .Attributes(ISAFFieldAttributeEnum.saFldLogChangesDisabled) = True
-                .IndexType = IndexTypeEnum.saRegular
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
+                .IndexType = IndexTypeEnum.IndexNonUnique
             End With
             .Add(lField)
             lField = .newField()
             With lField
                 .Name = "IDSICKFUNDREWPA"
                 .FType = SAFDataType.saInteger
-                .Attributes(ISAFFieldAttributeEnum.saFldUpdateDisabled) = True
-                .Attributes(ISAFFieldAttributeEnum.saFldLogChangesDisabled) = True
-                .IndexType = IndexTypeEnum.saRegular
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
+                .IndexType = IndexTypeEnum.IndexNonUnique
             End With
             .Add(lField)
             lField = .newField()
@@ -263,7 +263,7 @@ Public Class ERDisability
                 .LinkObject = "WRPAYACCOUNT"
                 ' Shifting 1 by the enum value turns it into a single bit in the link attribute
                 ' mask.
-                .LinkAttributes = 1 << ISAFFieldLinkAttributeEnum.saFldFilterCombination
+                .LinkAttributes = LinkAttributeEnum.LinkForward
                 ' <?> is filled from the field named in LinkProperty.Value, here
                 ' IDUNREWARDEDPAYACC, so the link selects the WRPAYACCOUNT row with that ID.
                 .LinkQuery = "ID=<?>"
@@ -278,7 +278,7 @@ Public Class ERDisability
                 .Name = "REWARDEDPAYACC"
                 .FType = SAFDataType.saLink
                 .LinkObject = "WRPAYACCOUNT"
-                .LinkAttributes = 1 << ISAFFieldLinkAttributeEnum.saFldFilterCombination
+                .LinkAttributes = LinkAttributeEnum.LinkForward
                 .LinkQuery = "ID=<?>"
                 With .LinkProperty
                     .Name = "ID"
@@ -291,7 +291,7 @@ Public Class ERDisability
                 .Name = "SICKFUNDREWPA"
                 .FType = SAFDataType.saLink
                 .LinkObject = "WRPAYACCOUNT"
-                .LinkAttributes = 1 << ISAFFieldLinkAttributeEnum.saFldFilterCombination
+                .LinkAttributes = LinkAttributeEnum.LinkForward
                 .LinkQuery = "ID=<?>"
                 With .LinkProperty
                     .Name = "ID"
@@ -301,7 +301,7 @@ Public Class ERDisability
             .Add(lField)
         End With
         ' Child instances read WRDisability, while this object's own query reads ERDISABILITY.
-        mData.Attributes(ISAFObjectAttributeEnum.saObjChildInstanceName) = "SELECT * FROM WRDisability"
+        mData.Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeStorageQuery) = "SELECT * FROM WRDisability"
         mData.Query = "SELECT * FROM ERDISABILITY"
     End Sub
     'Implemented methods
@@ -324,10 +324,10 @@ Public Class ERDisability
             ' Pending edits are discarded before the failure is recorded, so the caller must enter
             ' the values again.
             ISAFObject_CancelUpdate()
-            mData.Attributes(ISAFObjectAttributeEnum.saObjValid) = False
+            mData.Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeValid) = False
             ' The clash text is stored on mData. It reaches this object's LastError only after
             ' IsValid copies it.
-            mData.Attributes(ISAFObjectAttributeEnum.saObjLastError) = pUniqueFilter
+            mData.Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription) = pUniqueFilter
             Return False
         End If
         Return mData.Update()
@@ -361,7 +361,7 @@ Public Class ERDisability
     Private Function ISAFObject_Requery(Optional ByVal memberQuery As Boolean = True, Optional ByVal deep As Boolean = False, Optional ByVal localQuery As Boolean = False) As Boolean Implements ISAFObject.Requery
         Return mData.Requery(memberQuery, deep, localQuery)
     End Function
-    Private Function ISAFObject_Find(ByVal vFind As String, Optional ByVal direction As SAFFindDirectionEnum = SAFFindDirectionEnum.saFindFromStart) As Boolean Implements ISAFObject.Find
+    Private Function ISAFObject_Find(ByVal vFind As String, Optional ByVal direction As SAFFindDirectionEnum = SAFFindDirectionEnum.SAFFindForward) As Boolean Implements ISAFObject.Find
         Return mData.Find(vFind, direction)
     End Function
     Private Function ISAFObject_ChangeStructure(ByVal newFields As ISAFFields) As Boolean Implements ISAFObject.ChangeStructure
@@ -392,7 +392,7 @@ Public Class ERDisability
                 mData.Field(pIndex) = Value
             ElseIf InStr(1, pIndex, ".") > 0 Then
                 ' Link editing is switched on here and is not switched off afterwards.
-                mData.let_Attributes(ISAFObjectAttributeEnum.saObjEditLinks, True)
+                mData.let_Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeSubPropertyAccess, True)
                 Dim x As ISAFObject
                 x = mData.Field(Left(pIndex, InStr(1, pIndex, ".") - 1))
                 x.Field(Mid(pIndex, InStr(1, pIndex, ".") + 1)) = Value
@@ -448,7 +448,7 @@ Public Class ERDisability
             Select Case index
                 ' Describes the index layout for table building. The names and fields must stay in
                 ' step with the IndexType settings in InitFields.
-                Case ISAFObjectAttributeEnum.saObjCustomSortFields
+                Case ISAFObjectAttributeEnum.SAFObjectAttributeIndexes
                     Dim lParams As ISAFParams
                     lParams = mSAFConnect.Parent.newISAFParams
                     ParamsValue(lParams, "Clustered") = "ID"
@@ -462,7 +462,7 @@ Public Class ERDisability
                     ParamsValue(lParams, "I_ERDisability_IDSICKFUNDREWPA", "Field_1") = "IDSICKFUNDREWPA"
                     Return lParams
 
-                Case ISAFObjectAttributeEnum.saObjDependencies
+                Case ISAFObjectAttributeEnum.SAFObjectAttributeChildren
                     ' A 2 by 3 array with one row per dependent object. Each row holds the object
                     ' name, the column that refers to this record, and a flag, which differs
                     ' between the two rows.
@@ -476,7 +476,7 @@ Public Class ERDisability
                     Return ldeps
 
                 ' Returns the text set by IsValid, not mData's last error.
-                Case ISAFObjectAttributeEnum.saObjLastError
+                Case ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription
                     Return mErrorDescription
 
                 Case ISAFObjectAttributeEnum.saObjAllowZoom
@@ -485,7 +485,7 @@ Public Class ERDisability
                 Case ISAFObjectAttributeEnum.saObjHasAttachment
                     Return False
 
-                Case ISAFObjectAttributeEnum.saObjCustomCodeVersion
+                Case ISAFObjectAttributeEnum.SAFObjectAttributeClassID
                     Return 3083
 
                 Case Else

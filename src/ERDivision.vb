@@ -30,7 +30,7 @@ Public Class ERDivision
             ' Copies the inner object's error so that the Error attribute of this object returns
             ' it.
             If Not mData.IsValid Then
-                mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.SAFObjAttr_Error)
+                mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription)
                 Return False
             End If
             ' With no current record there is nothing to check, so the object counts as valid.
@@ -40,10 +40,10 @@ Public Class ERDivision
                 ' The message is the translated field name directly followed by the translated
                 ' error text, with no separator added here.
                 mErrorDescription =
-                        mSAFConnect.Parent.Translate("Code", SAFLanguageEnum.SAFLanguage_CurrentUser,
-                                                 SAFLanguageEnum.SAFLanguage_FirstDefined) &
-                        mSAFConnect.Parent.Translate("Err_MustHaveAValue", SAFLanguageEnum.SAFLanguage_CurrentUser,
-                                                 SAFLanguageEnum.SAFLanguage_FirstDefined)
+                        mSAFConnect.Parent.Translate("Code", SAFLanguageEnum.SAFLanguageCurrent,
+                                                 SAFLanguageEnum.SAFLanguageDefault) &
+                        mSAFConnect.Parent.Translate("Err_MustHaveAValue", SAFLanguageEnum.SAFLanguageCurrent,
+                                                 SAFLanguageEnum.SAFLanguageDefault)
                 Return False
             End If
             Return True
@@ -71,14 +71,14 @@ Public Class ERDivision
             End If
         Next vRef
         If mSAFConnect.GetAudit(0, "REGISTER", ISAFObject_SAFType, 0,
-                                4) = 4 Then
+                                LogActivityEnum.LogActivityAggregate) = LogActivityEnum.LogActivityAggregate Then
             ' Val and CLng turn TargetID into a number before it enters the SQL text. A
             ' non-numeric value becomes 0.
             vObj = mSAFConnect.Parent.InitObject("SELECT Code FROM " & ISAFObject_SAFType & " WHERE ID=" &
-                                                 CStr(CLng(Val(CStr(ParamsValue(pParams, "TargetID"))))), "", "", "", SAFTypeLibNET.SAFRecordSetType.SAFForwardOnly)
+                                                 CStr(CLng(Val(CStr(ParamsValue(pParams, "TargetID"))))), "", "", "", SAFTypeLibNET.SAFRecordSetType.SAFRecordSetReadOnly)
             ' Nothing is logged if the target row is not found.
             If Not vObj.EOF() Then
-                mSAFConnect.WriteLog(LogActionEnum.LogAction_Modify, ISAFObject_SAFType,
+                mSAFConnect.WriteLog(LogActionEnum.LogActionUpdate, ISAFObject_SAFType,
                                      ParamsValue(pParams, "TargetID"), ISAFObject_SAFType & " Aggregated/Updated",
                                      vObj.Field("code"), 0)
             End If
@@ -119,9 +119,9 @@ Public Class ERDivision
                 .FType = SAFTypeLibNET.SAFDataType.SAFDataType_Int
                 ' ID is the primary key. The object definition below also makes it the clustered
                 ' key.
-                .Attributes(ISAFFieldAttributeEnum.SAFFldAttr_Primary) = True
-                .Attributes(ISAFFieldAttributeEnum.SAFFldAttr_Writable) = True
-                .IndexType = IndexTypeEnum.SAFIndx_Primary
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeAutoIncrement) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+                .IndexType = IndexTypeEnum.IndexPrimary
             End With
             .Add(nFld)
 
@@ -129,7 +129,7 @@ Public Class ERDivision
             With nFld
                 .Name = "SYS_FLAGS"
                 .FType = SAFTypeLibNET.SAFDataType.SAFDataType_Byte
-                .Attributes(ISAFFieldAttributeEnum.SAFFldAttr_Writable) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
             End With
             .Add(nFld)
 
@@ -138,7 +138,7 @@ Public Class ERDivision
                 .Name = "RECORD_STATE"
                 .FType = SAFTypeLibNET.SAFDataType.SAFDataType_String
                 .Size = 1
-                .Attributes(ISAFFieldAttributeEnum.SAFFldAttr_NoCopy) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
             End With
             .Add(nFld)
 
@@ -146,7 +146,7 @@ Public Class ERDivision
             With nFld
                 .Name = "TS"
                 .FType = SAFTypeLibNET.SAFDataType.SAFDataType_DateTime
-                .Attributes(ISAFFieldAttributeEnum.SAFFldAttr_Writable) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
             End With
             .Add(nFld)
 
@@ -155,8 +155,8 @@ Public Class ERDivision
                 .Name = "NAME"
                 .FType = SAFTypeLibNET.SAFDataType.SAFDataType_String
                 .Size = 127
-                .Attributes(ISAFFieldAttributeEnum.SAFFldAttr_NeedsTranslation) = True
-                .Attributes(ISAFFieldAttributeEnum.SAFFldAttr_NoCopy) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRequired) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
             End With
             .Add(nFld)
 
@@ -165,11 +165,11 @@ Public Class ERDivision
                 .Name = "DXCODE"
                 .FType = SAFTypeLibNET.SAFDataType.SAFDataType_String
                 .Size = 127
-                .Attributes(ISAFFieldAttributeEnum.SAFFldAttr_NeedsTranslation) = True
-                .Attributes(ISAFFieldAttributeEnum.SAFFldAttr_NoCopy) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRequired) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
                 ' DXCODE and CODE must each be unique. The same indexes appear under the Unique
                 ' entries of the object definition, and Update checks them with CheckUniqueFields.
-                .IndexType = IndexTypeEnum.SAFIndx_Unique
+                .IndexType = IndexTypeEnum.IndexUnique
             End With
             .Add(nFld)
 
@@ -178,9 +178,9 @@ Public Class ERDivision
                 .Name = "CODE"
                 .FType = SAFTypeLibNET.SAFDataType.SAFDataType_String
                 .Size = 127
-                .Attributes(ISAFFieldAttributeEnum.SAFFldAttr_NeedsTranslation) = True
-                .Attributes(ISAFFieldAttributeEnum.SAFFldAttr_NoCopy) = True
-                .IndexType = IndexTypeEnum.SAFIndx_Unique
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRequired) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
+                .IndexType = IndexTypeEnum.IndexUnique
             End With
             .Add(nFld)
 
@@ -188,11 +188,11 @@ Public Class ERDivision
             With nFld
                 .Name = "IDFIRST"
                 .FType = SAFTypeLibNET.SAFDataType.SAFDataType_Int
-                .Attributes(ISAFFieldAttributeEnum.SAFFldAttr_Writable) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
                 ' IDFIRST is required and indexed as a foreign key. Both the NEXT and FIRST links
                 ' join on it.
-                .Attributes(ISAFFieldAttributeEnum.SAFFldAttr_Required) = True
-                .IndexType = IndexTypeEnum.SAFIndx_Foreign
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
+                .IndexType = IndexTypeEnum.IndexNonUnique
             End With
             .Add(nFld)
 
@@ -201,7 +201,7 @@ Public Class ERDivision
                 .Name = "NEXT"
                 .FType = SAFTypeLibNET.SAFDataType.SAFDataType_Object
                 .LinkObject = "ERDIVISION"
-                .LinkAttributes = LinkAttributeEnum.LinkAttr_Escalated Or LinkAttributeEnum.LinkAttr_LinkOnFlds
+                .LinkAttributes = LinkAttributeEnum.LinkReverse
                 ' NEXT lists the divisions whose IDFIRST equals the ID of this record.
                 .LinkQuery = "IDFIRST=<?>"
                 With .LinkProperty
@@ -216,7 +216,7 @@ Public Class ERDivision
                 .Name = "FIRST"
                 .FType = SAFTypeLibNET.SAFDataType.SAFDataType_Object
                 .LinkObject = "ERDIVISION"
-                .LinkAttributes = LinkAttributeEnum.LinkAttr_ComputeOnDemand
+                .LinkAttributes = LinkAttributeEnum.LinkForward
                 ' FIRST is the single division whose ID equals the IDFIRST of this record. It is
                 ' loaded on demand.
                 .LinkQuery = "ID=<?>"
@@ -232,7 +232,7 @@ Public Class ERDivision
                 .Name = "ERDIVISIONPOS"
                 .FType = SAFTypeLibNET.SAFDataType.SAFDataType_Object
                 .LinkObject = "ERDIVISIONPOS"
-                .LinkAttributes = LinkAttributeEnum.LinkAttr_OneWay Or LinkAttributeEnum.LinkAttr_Escalated Or LinkAttributeEnum.LinkAttr_LinkOnFlds
+                .LinkAttributes = LinkAttributeEnum.LinkAttr_OneWay Or LinkAttributeEnum.LinkReverse
                 ' Positions linked through their IDERDIVISION field. The link is marked one-way.
                 .LinkQuery = "IDERDIVISION=<?>"
                 With .LinkProperty
@@ -284,8 +284,8 @@ Public Class ERDivision
         Dim vError As String = CheckUniqueFields(mData)
         If Not vError = "" Then
             ISAFObject_CancelUpdate()
-            mData.Attributes(ISAFObjectAttributeEnum.SAFObjAttr_Writable) = False
-            mData.Attributes(ISAFObjectAttributeEnum.SAFObjAttr_Error) = vError
+            mData.Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeValid) = False
+            mData.Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription) = vError
             Return False
         End If
         ISAFObject_Update = mData.Update()
@@ -329,7 +329,7 @@ Public Class ERDivision
         Return mData.Requery(memberQuery, deep, localQuery)
     End Function
 
-    Private Function ISAFObject_Find(vFind As String, Optional direction As SAFFindDirectionEnum = SAFFindDirectionEnum.Next) As Boolean Implements ISAFObject.Find
+    Private Function ISAFObject_Find(vFind As String, Optional direction As SAFFindDirectionEnum = SAFFindDirectionEnum.SAFFindForward) As Boolean Implements ISAFObject.Find
         Return mData.Find(vFind, direction)
     End Function
 
@@ -367,7 +367,7 @@ Public Class ERDivision
                 ' split is at the first dot, so "A.B.C" passes "B.C" down. The container flag is
                 ' set before the nested assignment.
                 If InStr(1, pIndex, ".", CompareMethod.Binary) > 0 Then
-                    mData.LET_Attributes(ISAFObjectAttributeEnum.SAFObjAttr_ContainerObjs, True)
+                    mData.LET_Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeSubPropertyAccess, True)
                     Dim vIdx As Int32 = InStr(1, pIndex, ".", CompareMethod.Binary)
                     Dim vObj As ISAFObject = mData.Field(Left(pIndex, vIdx - 1))
                     vObj.Field(Mid$(pIndex, vIdx + 1)) = value
@@ -431,7 +431,7 @@ Public Class ERDivision
             Dim vParam As SAFParamsTypeLib.ISAFParams
             Dim vArr(,) As Object
             Select Case index
-                Case SAFTypeLibNET.ISAFObjectAttributeEnum.SAFObjAttr_ObjDefinition
+                Case SAFTypeLibNET.ISAFObjectAttributeEnum.SAFObjectAttributeIndexes
                     vParam = mSAFConnect.Parent.newISAFParams
                     ' These index names and fields must match the index types declared in
                     ' InitFields.
@@ -444,7 +444,7 @@ Public Class ERDivision
                     ParamsValue(vParam, "I_ERDivision_IDFIRST", "Field_1") = "IDFIRST"
                     ISAFObject_Attributes = vParam
                     Exit Property
-                Case SAFTypeLibNET.ISAFObjectAttributeEnum.SAFObjAttr_RefObj
+                Case SAFTypeLibNET.ISAFObjectAttributeEnum.SAFObjectAttributeChildren
                     ' The array bounds are inclusive, so this gives 6 rows by 3 columns. Each row
                     ' holds the object name, the field that refers to a division, and a flag.
                     vArr = New Object(5, 2) {}
@@ -468,7 +468,7 @@ Public Class ERDivision
                     vArr(5, 2) = False
                     ISAFObject_Attributes = vArr
                     Exit Property
-                Case SAFTypeLibNET.ISAFObjectAttributeEnum.SAFObjAttr_Error
+                Case SAFTypeLibNET.ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription
                     ' Returns the message last set by IsValid, not the error attribute stored on
                     ' mData.
                     Return mErrorDescription
@@ -476,7 +476,7 @@ Public Class ERDivision
                     Return False
                 Case SAFTypeLibNET.ISAFObjectAttributeEnum.SAFObjAttr_VirtualClass
                     Return False
-                Case SAFTypeLibNET.ISAFObjectAttributeEnum.SAFObjAttr_ControlChangeProperty
+                Case SAFTypeLibNET.ISAFObjectAttributeEnum.SAFObjectAttributeClassID
                     Return 3084
             End Select
             Return mData.Attributes(index)

@@ -38,51 +38,51 @@ Public Class ERDivisionPos
 		fd = fds.newField
 		With fd
 			.Name = "ID"
-			.FType = SAFInteger
-			.Attributes(SAFFieldKeySet) = True
-			.Attributes(SAFFieldRequired) = True
-			.IndexType = SAFIndex
+			.FType = SAFDataType.SAFInteger
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeAutoIncrement) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+			.IndexType = IndexTypeEnum.IndexPrimary
 		End With
 		fds.Add(fd)
 		fd = fds.newField
 		With fd
 			.Name = "SYS_FLAGS"
-			.FType = SAFByte
-			.Attributes(SAFFieldRequired) = True
+			.FType = SAFDataType.SAFByte
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
 		End With
 		fds.Add(fd)
 		fd = fds.newField
 		With fd
 			.Name = "WORKLOAD"
-			.FType = SAFSingle
+			.FType = SAFDataType.SAFSingle
 			' WORKLOAD is the only non-key column. It is optional and is carried over on copy.
-			.Attributes(SAFFieldCopy) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
 		End With
 		fds.Add(fd)
 		fd = fds.newField
 		With fd
 			.Name = "IDERDIVISION"
-			.FType = SAFInteger
-			.Attributes(SAFFieldRequired) = True
-			.Attributes(SAFFieldCopy) = True
-			.IndexType = SAFSIndex
+			.FType = SAFDataType.SAFInteger
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
+			.IndexType = IndexTypeEnum.IndexNonUnique
 		End With
 		fds.Add(fd)
 		fd = fds.newField
 		With fd
 			.Name = "IDERPOSITION"
-			.FType = SAFInteger
-			.Attributes(SAFFieldRequired) = True
-			.Attributes(SAFFieldCopy) = True
-			.IndexType = SAFSIndex
+			.FType = SAFDataType.SAFInteger
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
+			.IndexType = IndexTypeEnum.IndexNonUnique
 		End With
 		fds.Add(fd)
 		fd = fds.newField
 		With fd
 			.Name = "ERDIVISION"
-			.FType = SAFExtObject
+			.FType = SAFDataType.SAFExtObject
 			.LinkObject = "ERDIVISION"
-			.LinkAttributes = SAFLinkField Or SAFLinkCopy
+			.LinkAttributes = LinkAttributeEnum.LinkForward
 			' The link property pairs the linked object's ID with this record's IDERDIVISION
 			' column.
 			.LinkQuery = "ID=<?>"
@@ -95,9 +95,9 @@ Public Class ERDivisionPos
 		fd = fds.newField
 		With fd
 			.Name = "ERPOSITION"
-			.FType = SAFExtObject
+			.FType = SAFDataType.SAFExtObject
 			.LinkObject = "ERPOSITION"
-			.LinkAttributes = SAFLinkField Or SAFLinkCopy
+			.LinkAttributes = LinkAttributeEnum.LinkForward
 			' The link property pairs the linked object's ID with this record's IDERPOSITION
 			' column.
 			.LinkQuery = "ID=<?>"
@@ -210,7 +210,7 @@ Public Class ERDivisionPos
 				' must hold an ISAFObject, and "X" is assigned on that object, which handles any
 				' further dots itself.
 				If InStr(1, pIndex, ".") > 0 Then
-					mData.Attributes(SAFObjectReadOnly Or SAFObjectNoCommit) = True
+					mData.Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeSubPropertyAccess) = True
 					Dim p As Integer = InStr(1, pIndex, ".")
 					Dim o As ISAFObject = mData.Field(Left(pIndex, p - 1))
 					o.Field(Mid(pIndex, p + 1)) = Value
@@ -265,8 +265,8 @@ Public Class ERDivisionPos
 			Dim v As Boolean = mData.IsValid
 			If Not v Then
 				' The engine's error text is kept here so that
-				' Attributes(SAFObjectErrorDescription) can return it later.
-				mErrorDescription = mData.Attributes(SAFObjectErrorDescription Or SAFObjectErrorSource Or SAFObjectInvalid)
+				' Attributes(SAFObjectAttributeErrorDescription) can return it later.
+				mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription)
 				Return False
 			End If
 			If mData.EOF Then
@@ -290,7 +290,7 @@ Public Class ERDivisionPos
 			Select Case index
 				' The index layout matches InitFields. ID is both clustered and primary key, and
 				' each foreign-key column has a one-field secondary index.
-				Case SAFObjectClusterDef
+				Case ISAFObjectAttributeEnum.SAFObjectAttributeIndexes
 					Dim pr As ISAFParams
 					pr = mSAFConnect.Parent.newISAFParams
 					ParamsValue(pr, "Clustered") = "ID"
@@ -298,15 +298,15 @@ Public Class ERDivisionPos
 					ParamsValue(pr, "I_ERDivisionPos_IDERDIVISION,Field_1") = "IDERDIVISION"
 					ParamsValue(pr, "I_ERDivisionPos_IDERPOSITION,Field_1") = "IDERPOSITION"
 					Return pr
-				Case SAFObjectErrorDescription
+				Case ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription
 					' This is the text cached by IsValid, not the engine's current text, so it
 					' stays stale until IsValid fails again.
 					Return mErrorDescription
 				' This object always reports itself as writable and not foreign, whatever the
 				' engine holds.
-				Case SAFObjectReadOnly
+				Case ISAFObjectAttributeEnum.SAFObjectReadOnly
 					Return False
-				Case SAFObjectForeign
+				Case ISAFObjectAttributeEnum.SAFObjectForeign
 					Return False
 				Case Else
 					Return mData.Attributes(index)

@@ -22,7 +22,7 @@ Public Class EREmplFreeze
             ' Errors from the inner object come first, and their description is copied so that
             ' Attributes can return it.
             If Not mData.IsValid Then
-                mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.ERROR_DESCRIPTION)
+                mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription)
                 Return False
             End If
             ' With no current record there is nothing to check, so the object counts as valid.
@@ -32,8 +32,8 @@ Public Class EREmplFreeze
             ' Code must be neither null nor an empty string. The message joins the translated
             ' field name with the translated error text.
             If IsDBNull(mData.Field("Code")) OrElse CStr(mData.Field("Code")) = "" Then
-                mErrorDescription = mSAFConnect.Parent.Translate("Code", SAFLanguageEnum.Current, SAFLanguageEnum.Default) & _
-                                    mSAFConnect.Parent.Translate("Err_MustHaveAValue", SAFLanguageEnum.Current, SAFLanguageEnum.Default)
+                mErrorDescription = mSAFConnect.Parent.Translate("Code", SAFLanguageEnum.SAFLanguageCurrent, SAFLanguageEnum.SAFLanguageDefault) & _
+                                    mSAFConnect.Parent.Translate("Err_MustHaveAValue", SAFLanguageEnum.SAFLanguageCurrent, SAFLanguageEnum.SAFLanguageDefault)
                 Return False
             End If
             Return True
@@ -52,13 +52,13 @@ Public Class EREmplFreeze
             End If
         Next
         ' The merge is logged against TargetID only when the audit level for this register is 4.
-        If mSAFConnect.GetAudit(0, "REGISTER", ISAFObject_SAFType, 0, 4) = 4 Then
+        If mSAFConnect.GetAudit(0, "REGISTER", ISAFObject_SAFType, 0, LogActivityEnum.LogActivityAggregate) = LogActivityEnum.LogActivityAggregate Then
             ' The target is found by walking the register, so no value goes into the SQL.
-            rs = mSAFConnect.Parent.InitObject(ISAFObject_SAFType, "", "", "", SAFRecordSetType.SAFForwardOnly)
+            rs = mSAFConnect.Parent.InitObject(ISAFObject_SAFType, "", "", "", SAFRecordSetType.SAFRecordSetReadOnly)
             Do While Not rs.EOF AndAlso CInt(rs.Field("ID")) <> CInt(Val(CStr(ParamsValue(params, "TargetID"))))
                 rs.NextRec()
             Loop
-            If Not rs.EOF Then mSAFConnect.WriteLog(LogActionEnum.LogAction_Modify, ISAFObject_SAFType, ParamsValue(params, "TargetID"), ISAFObject_SAFType & " Aggregated/Updated", rs.Field("code"), 0)
+            If Not rs.EOF Then mSAFConnect.WriteLog(LogActionEnum.LogActionUpdate, ISAFObject_SAFType, ParamsValue(params, "TargetID"), ISAFObject_SAFType & " Aggregated/Updated", rs.Field("code"), 0)
             rs = Nothing
         End If
         Return Result
@@ -93,9 +93,9 @@ Public Class EREmplFreeze
             With pField
                 .Name = "ID"
                 .FType = SAFDataType.dtInt4
-                .Attributes(ISAFFieldAttributeEnum.ReadOnly) = True
-                .Attributes(ISAFFieldAttributeEnum.SYS_HIDDEN) = True
-                .IndexType = IndexTypeEnum.itPrimary
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeAutoIncrement) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+                .IndexType = IndexTypeEnum.IndexPrimary
             End With
             .Add(pField)
             ' Flags:
@@ -103,7 +103,7 @@ Public Class EREmplFreeze
             With pField
                 .Name = "SYS_FLAGS"
                 .FType = SAFDataType.dtInteger
-                .Attributes(ISAFFieldAttributeEnum.SYS_HIDDEN) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
             End With
             .Add(pField)
             pField = .newField()
@@ -111,7 +111,7 @@ Public Class EREmplFreeze
                 .Name = "RECORD_STATE"
                 .FType = SAFDataType.dtString
                 .Size = 1
-                .Attributes(ISAFFieldAttributeEnum.SYS_ADDED) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
             End With
             .Add(pField)
             ' Code:
@@ -120,11 +120,11 @@ Public Class EREmplFreeze
                 .Name = "CODE"
                 .FType = SAFDataType.dtString
                 .Size = 127
-                .Attributes(ISAFFieldAttributeEnum.ExtReadOnly) = True
-                .Attributes(ISAFFieldAttributeEnum.SYS_ADDED) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRequired) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
                 ' CODE and DXCODE each carry their own unique index, and Update checks both before
                 ' saving.
-                .IndexType = IndexTypeEnum.itUnique
+                .IndexType = IndexTypeEnum.IndexUnique
             End With
             .Add(pField)
             pField = .newField
@@ -132,9 +132,9 @@ Public Class EREmplFreeze
                 .Name = "DXCODE"
                 .FType = SAFDataType.dtString
                 .Size = 127
-                .Attributes(ISAFFieldAttributeEnum.ExtReadOnly) = True
-                .Attributes(ISAFFieldAttributeEnum.SYS_ADDED) = True
-                .IndexType = IndexTypeEnum.itUnique
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRequired) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
+                .IndexType = IndexTypeEnum.IndexUnique
             End With
             .Add(pField)
             ' normal text fields:
@@ -143,15 +143,15 @@ Public Class EREmplFreeze
                 .Name = "NAME"
                 .FType = SAFDataType.dtString
                 .Size = 127
-                .Attributes(ISAFFieldAttributeEnum.ExtReadOnly) = True
-                .Attributes(ISAFFieldAttributeEnum.SYS_ADDED) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRequired) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
             End With
             .Add(pField)
             pField = .newField
             With pField
                 .Name = "TS"
                 .FType = SAFDataType.dtTimestamp
-                .Attributes(ISAFFieldAttributeEnum.SYS_HIDDEN) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
             End With
             .Add(pField)
             ' end Fields
@@ -197,8 +197,8 @@ Public Class EREmplFreeze
         errStr = SAFServFunctions.CheckUniqueFields(mData)
         If errStr <> "" Then
             ISAFObject_CancelUpdate()
-            mData.Attributes(ISAFObjectAttributeEnum.SUPPRESS_ERROR) = False
-            mData.Attributes(ISAFObjectAttributeEnum.ERROR_DESCRIPTION) = errStr
+            mData.Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeValid) = False
+            mData.Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription) = errStr
             Return False
         End If
         Dim success = mData.Update()
@@ -245,7 +245,7 @@ Public Class EREmplFreeze
         Return mData.Requery(memberQuery, deep, localQuery)
     End Function
 
-    Private Function ISAFObject_Find(ByVal vFind As String, Optional ByVal direction As SAFFindDirectionEnum = SAFFindDirectionEnum.findFirst) As Boolean Implements ISAFObject.Find
+    Private Function ISAFObject_Find(ByVal vFind As String, Optional ByVal direction As SAFFindDirectionEnum = SAFFindDirectionEnum.SAFFindForward) As Boolean Implements ISAFObject.Find
         Return mData.Find(vFind, direction)
     End Function
 
@@ -279,7 +279,7 @@ Public Class EREmplFreeze
             If IsReference(value) AndAlso (Not TypeOf (value) Is String) Then
                 mData.Field(pIndex) = value
             ElseIf InStr(1, pIndex, ".", CompareMethod.Binary) > 0 Then
-                mData.LET_Attributes(ISAFObjectAttributeEnum.AttributeIsField, True)
+                mData.LET_Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeSubPropertyAccess, True)
                 Dim pos = InStr(1, pIndex, ".", CompareMethod.Binary)
                 Dim obj As ISAFObject = mData.Field(Left(pIndex, pos - 1))
                 obj.Field(Mid(pIndex, pos + 1)) = value
@@ -340,7 +340,7 @@ Public Class EREmplFreeze
     Private Property ISAFObject_Attributes(ByVal index As ISAFObjectAttributeEnum) As Object Implements ISAFObject.Attributes
         Get
             Select Case index
-                Case ISAFObjectAttributeEnum.IsFieldBased
+                Case ISAFObjectAttributeEnum.SAFObjectAttributeIndexes
                     ' These index definitions repeat those in InitFields: ID is primary, and CODE
                     ' and DXCODE are each unique. Change both places together.
                     Dim masterParams As ISAFParams = mSAFConnect.Parent.newISAFParams
@@ -351,7 +351,7 @@ Public Class EREmplFreeze
                     SAFServFunctions.ParamsValue(masterParams, "U_EREmplFreeze_DXCODE", "Unique") = True
                     SAFServFunctions.ParamsValue(masterParams, "U_EREmplFreeze_DXCODE", "Field_1") = "DXCODE"
                     Return masterParams
-                Case ISAFObjectAttributeEnum.SlaveOpenStructure
+                Case ISAFObjectAttributeEnum.SAFObjectAttributeChildren
                     ' The bounds are inclusive, so this is 3 rows by 3 columns. Each row gives a
                     ' dependent type, its field that refers to this record, and a flag.
                     Dim slaves(,) As Object = New Object(2, 2) {}
@@ -365,13 +365,13 @@ Public Class EREmplFreeze
                     slaves(2, 1) = "IDEREMPLFREEZE"
                     slaves(2, 2) = True
                     Return slaves
-                Case ISAFObjectAttributeEnum.ERROR_DESCRIPTION
+                Case ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription
                     Return mErrorDescription
                 Case ISAFObjectAttributeEnum.HAS_DEFAULT_VALUES
                     Return False
                 Case ISAFObjectAttributeEnum.SYS_CONFIDENTIAL
                     Return False
-                Case ISAFObjectAttributeEnum.ObjectDef
+                Case ISAFObjectAttributeEnum.SAFObjectAttributeClassID
                     Return 3224
             End Select
             ' Any attribute not handled above comes from the inner object.

@@ -58,9 +58,9 @@ Imports Mellaria.SAF.ServFunctions
             ' Cancelling also discards the DXCode, TS and flag changes just made, so a failed save
             ' leaves no stamped values behind.
             Call S_CancelUpdate()
-            mData.let_Attributes(ISAFObjectAttributeEnum.DelphiHelp, False)
+            mData.let_Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeValid, False)
             S_Update = False
-            mData.let_Attributes(ISAFObjectAttributeEnum.ErrorDescription, Errors)
+            mData.let_Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription, Errors)
         Else
             ' The result of the underlying save is returned unchanged.
             S_Update = mData.Update
@@ -79,7 +79,7 @@ Imports Mellaria.SAF.ServFunctions
 
                 'This error can occur in cursor object if the object does not correspond
                 'with the table structure.
-                mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.ErrorDescription)
+                mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription)
                 Return False
             End If
 
@@ -92,10 +92,10 @@ Imports Mellaria.SAF.ServFunctions
             ' reaches the "" test. The message is the translated field label followed by the
             ' translated rule text. No separator is added here.
             If IsDBNull(mData.Field("Code")) OrElse mData.Field("Code") = "" Then
-                mErrorDescription = mSAFConnect.Parent.Translate("Code", SAFLanguageEnum.SAFLangContext,
-                                                                 SAFLanguageEnum.SAFLangDefault) &
-                                    mSAFConnect.Parent.Translate("Err_MustHaveAValue", SAFLanguageEnum.SAFLangContext,
-                                                                 SAFLanguageEnum.SAFLangDefault)
+                mErrorDescription = mSAFConnect.Parent.Translate("Code", SAFLanguageEnum.SAFLanguageCurrent,
+                                                                 SAFLanguageEnum.SAFLanguageDefault) &
+                                    mSAFConnect.Parent.Translate("Err_MustHaveAValue", SAFLanguageEnum.SAFLanguageCurrent,
+                                                                 SAFLanguageEnum.SAFLanguageDefault)
                 Return False
             End If
 
@@ -147,7 +147,7 @@ Imports Mellaria.SAF.ServFunctions
     ''' <summary>
     ''' Clears any existing definition and rebuilds the record layout. Only ID, SYS_FLAGS and TS are
     ''' not null. CODE and DXCODE are unique here. Keep them in line with the unique keys listed
-    ''' under isaobjLinkDesc.
+    ''' under SAFObjectAttributeIndexes.
     ''' </summary>
     Private Sub InitFields()
         Dim LocalFields As ISAFFields
@@ -160,9 +160,9 @@ Imports Mellaria.SAF.ServFunctions
         With LocalField
             .Name = "ID"
             .FType = SAFDataType.SAFLONGINTEGER
-            .Attributes(ISAFFieldAttributeEnum.isaffafixedsize) = True
-            .Attributes(ISAFFieldAttributeEnum.isaffanotnull) = True
-            .IndexType = IndexTypeEnum.isaftiprimaryindexed
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeAutoIncrement) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+            .IndexType = IndexTypeEnum.IndexPrimary
         End With
 
         LocalFields.Add(LocalField)
@@ -171,7 +171,7 @@ Imports Mellaria.SAF.ServFunctions
         With LocalField
             .Name = "SYS_FLAGS"
             .FType = SAFDataType.SAFSMALLINTEGER
-            .Attributes(ISAFFieldAttributeEnum.isaffanotnull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
         End With
 
         LocalFields.Add(LocalField)
@@ -181,7 +181,7 @@ Imports Mellaria.SAF.ServFunctions
             .Name = "RECORD_STATE"
             .FType = SAFDataType.SAFCHARACTER
             .Size = 1
-            .Attributes(ISAFFieldAttributeEnum.isaffaoptional) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
         End With
 
         LocalFields.Add(LocalField)
@@ -190,7 +190,7 @@ Imports Mellaria.SAF.ServFunctions
         With LocalField
             .Name = "TS"
             .FType = SAFDataType.safdatetime
-            .Attributes(ISAFFieldAttributeEnum.isaffanotnull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
         End With
 
         LocalFields.Add(LocalField)
@@ -200,8 +200,8 @@ Imports Mellaria.SAF.ServFunctions
             .Name = "SAFINDEX"
             .FType = SAFDataType.SAFCHARACTER
             .Size = 127
-            .Attributes(ISAFFieldAttributeEnum.isaffaindexed) = True
-            .Attributes(ISAFFieldAttributeEnum.isaffaoptional) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRequired) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
         End With
 
         LocalFields.Add(LocalField)
@@ -211,8 +211,8 @@ Imports Mellaria.SAF.ServFunctions
             .Name = "NAME"
             .FType = SAFDataType.SAFCHARACTER
             .Size = 127
-            .Attributes(ISAFFieldAttributeEnum.isaffaindexed) = True
-            .Attributes(ISAFFieldAttributeEnum.isaffaoptional) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRequired) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
         End With
 
         LocalFields.Add(LocalField)
@@ -221,7 +221,7 @@ Imports Mellaria.SAF.ServFunctions
         With LocalField
             .Name = "HOURCOUNT"
             .FType = SAFDataType.SAFSMALLINTEGER
-            .Attributes(ISAFFieldAttributeEnum.isaffaoptional) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
         End With
 
         LocalFields.Add(LocalField)
@@ -231,9 +231,9 @@ Imports Mellaria.SAF.ServFunctions
             .Name = "DXCODE"
             .FType = SAFDataType.SAFCHARACTER
             .Size = 127
-            .Attributes(ISAFFieldAttributeEnum.isaffaindexed) = True
-            .Attributes(ISAFFieldAttributeEnum.isaffaoptional) = True
-            .IndexType = IndexTypeEnum.isafTiUnique
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRequired) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
+            .IndexType = IndexTypeEnum.IndexUnique
         End With
 
         LocalFields.Add(LocalField)
@@ -243,9 +243,9 @@ Imports Mellaria.SAF.ServFunctions
             .Name = "CODE"
             .FType = SAFDataType.SAFCHARACTER
             .Size = 127
-            .Attributes(ISAFFieldAttributeEnum.isaffaindexed) = True
-            .Attributes(ISAFFieldAttributeEnum.isaffaoptional) = True
-            .IndexType = IndexTypeEnum.isafTiUnique
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRequired) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
+            .IndexType = IndexTypeEnum.IndexUnique
         End With
 
         LocalFields.Add(LocalField)
@@ -254,14 +254,14 @@ Imports Mellaria.SAF.ServFunctions
         With LocalField
             .Name = "BEGINDATE"
             .FType = SAFDataType.SAFDATETIME
-            .Attributes(ISAFFieldAttributeEnum.isaffaoptional) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
         End With
 
         LocalFields.Add(LocalField)
 
         ' The object-query attribute and Query are set separately and name different sources.
         ' Change each one on purpose.
-        mData.Attributes (ISAFObjectAttributeEnum.isaobjquery) = "SELECT * FROM WRHoliday"
+        mData.Attributes (ISAFObjectAttributeEnum.SAFObjectAttributeStorageQuery) = "SELECT * FROM WRHoliday"
 
         mData.Query = "SELECT * FROM ERHOLIDAY"
     End Sub
@@ -393,9 +393,9 @@ Imports Mellaria.SAF.ServFunctions
                 ' Only the first dot splits the name. "A.B.C" sets "B.C" on the object held in
                 ' field "A", which may split it again. The getter does not split dotted names.
                 If InStr(1, pIndex, ".") > 0 Then 'Parent field
-                    ' autoCreate is switched on before the linked object is read and is not
+                    ' SAFObjectAttributeSubPropertyAccess is switched on before the linked object is read and is not
                     ' switched off afterwards.
-                    mData.let_Attributes(ISAFObjectAttributeEnum.autoCreate, True)
+                    mData.let_Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeSubPropertyAccess, True)
                     i = InStr(1, pIndex, ".")
                     vObj = mData.Field(Left(pIndex, i - 1))
                     vObj.Field(Mid(pIndex, i + 1)) = vValue
@@ -470,7 +470,7 @@ Imports Mellaria.SAF.ServFunctions
             Select Case index
                 ' A new Params is built on each call. ID is both the clustered and the primary
                 ' key, and DXCODE and CODE each get a unique key.
-                Case SAFTypeLibNET.ISAFObjectAttributeEnum.isaobjLinkDesc
+                Case SAFTypeLibNET.ISAFObjectAttributeEnum.SAFObjectAttributeIndexes
                     Dim vParams As ISAFParams
 
                     vParams = mSAFConnect.Parent.NewISAFParams
@@ -489,14 +489,14 @@ Imports Mellaria.SAF.ServFunctions
                     SAFServFunctions.ParamsValue(vParams, "U_ERHoliday_CODE", "Field_1") = "CODE"
 
                     Return vParams
-                Case SAFTypeLibNET.ISAFObjectAttributeEnum.ErrorDescription
+                Case SAFTypeLibNET.ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription
                     Return mErrorDescription
                 ' Always False, whatever state mData holds.
                 Case SAFTypeLibNET.ISAFObjectAttributeEnum.Modified
                     Return False
                 Case SAFTypeLibNET.ISAFObjectAttributeEnum.multiline
                     Return False
-                Case ISAFObjectAttributeEnum.ObjectType
+                Case ISAFObjectAttributeEnum.SAFObjectAttributeClassID
                     Return 3176
 
                 Case Else

@@ -51,9 +51,9 @@ Public Class ERJob : Implements ISAFObject
         ' returns False.
         If sError <> "" Then
             ISAFObject_CancelUpdate()
-            mData.Attributes(ISAFObjectAttributeEnum.safAtEOF) = False
+            mData.Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeValid) = False
             ISAFObject_Update = False
-            mData.Attributes(ISAFObjectAttributeEnum.safAtErrorDescription) = sError
+            mData.Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription) = sError
         Else
             ISAFObject_Update = mData.Update
         End If
@@ -68,7 +68,7 @@ Public Class ERJob : Implements ISAFObject
     Private ReadOnly Property ISAFObject_IsValid() As Boolean Implements ISAFObject.IsValid
         Get
             If Not mData.IsValid Then
-                mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.safAtErrorDescription)
+                mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription)
                 Return False
             End If
 
@@ -79,8 +79,8 @@ Public Class ERJob : Implements ISAFObject
             If IsDBNull(mData.Field("Code")) OrElse mData.Field("Code") = "" Then
                 ' The message is the translated field name followed by the translated error text,
                 ' with no separator added here.
-                mErrorDescription = mSAFConnect.Parent.Translate("Code", SAFLanguageEnum.safLan_Prompt, SAFLanguageEnum.safLan_Message) & _
-                   mSAFConnect.Parent.Translate("Err_MustHaveAValue", SAFLanguageEnum.safLan_Prompt, SAFLanguageEnum.safLan_Message)
+                mErrorDescription = mSAFConnect.Parent.Translate("Code", SAFLanguageEnum.SAFLanguageCurrent, SAFLanguageEnum.SAFLanguageDefault) & _
+                   mSAFConnect.Parent.Translate("Err_MustHaveAValue", SAFLanguageEnum.SAFLanguageCurrent, SAFLanguageEnum.SAFLanguageDefault)
                 Return False
             End If
 
@@ -118,18 +118,18 @@ Public Class ERJob : Implements ISAFObject
         Next
 
         'Write the log
-        If mSAFConnect.GetAudit(0, "REGISTER", CType(Me, ISAFObject).SAFType, 0, 4) = 4 Then
+        If mSAFConnect.GetAudit(0, "REGISTER", CType(Me, ISAFObject).SAFType, 0, LogActivityEnum.LogActivityAggregate) = LogActivityEnum.LogActivityAggregate Then
             ' TargetID must be numeric, and CLng turns it into a number before it goes into the
             ' query text. Without a numeric TargetID no log is written.
             If IsNumeric(ParamsValue(pParams, "TargetID")) Then
                 rsERPosition = mSAFConnect.Parent.InitObject("SELECT Code FROM " & _
                    CType(Me, ISAFObject).SAFType & " WHERE ID=" & CLng(ParamsValue(pParams, "TargetID")), _
-                   "", "", "", SAFRecordSetType.safRSReadOnly)
+                   "", "", "", SAFRecordSetType.SAFRecordSetReadOnly)
 
                 ' The log records the target's code, so nothing is logged when the target row is
                 ' not found.
                 If Not rsERPosition.EOF Then
-                    mSAFConnect.WriteLog(LogActionEnum.safLog_CreateObject, _
+                    mSAFConnect.WriteLog(LogActionEnum.LogActionUpdate, _
                        CType(Me, ISAFObject).SAFType, ParamsValue(pParams, "TargetID"), CType(Me, ISAFObject).SAFType & " Aggregated/Updated", _
                        rsERPosition.Field("code"), 0)
                 End If
@@ -173,7 +173,7 @@ Public Class ERJob : Implements ISAFObject
     ''' <summary>
     ''' Rebuilds the whole field list from scratch, so any field not added here is lost. ID is the
     ''' primary key, and DXCODE and CODE carry secondary indexes that must stay in step with the
-    ''' unique indexes listed under safAtDefaultIndex.
+    ''' unique indexes listed under SAFObjectAttributeIndexes.
     ''' </summary>
     Private Sub InitFields()
 
@@ -188,9 +188,9 @@ Public Class ERJob : Implements ISAFObject
             With curField
                 .Name = "ID"
                 .FType = SAFDataType.safDTInteger
-                .Attributes(ISAFFieldAttributeEnum.VerbAttrib_CONST) = True
-                .Attributes(ISAFFieldAttributeEnum.VerbAttrib_UNIQUES) = True
-                .IndexType = IndexTypeEnum.safIdxPrimary
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeAutoIncrement) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+                .IndexType = IndexTypeEnum.IndexPrimary
             End With
             .Add(curField)
 
@@ -200,7 +200,7 @@ Public Class ERJob : Implements ISAFObject
             With curField
                 .Name = "SYS_FLAGS"
                 .FType = SAFDataType.safDTLong
-                .Attributes(ISAFFieldAttributeEnum.VerbAttrib_UNIQUES) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
             End With
             .Add(curField)
 
@@ -211,7 +211,7 @@ Public Class ERJob : Implements ISAFObject
                 .Name = "RECORD_STATE"
                 .FType = SAFDataType.safDTChar
                 .Size = 1
-                .Attributes(ISAFFieldAttributeEnum.VerbAttrib_SYSTEM) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
             End With
             .Add(curField)
 
@@ -220,7 +220,7 @@ Public Class ERJob : Implements ISAFObject
             With curField
                 .Name = "TS"
                 .FType = SAFDataType.safDTDatetime
-                .Attributes(ISAFFieldAttributeEnum.VerbAttrib_UNIQUES) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
             End With
             .Add(curField)
 
@@ -230,8 +230,8 @@ Public Class ERJob : Implements ISAFObject
                 .Name = "NAME"
                 .FType = SAFDataType.safDTChar
                 .Size = 127
-                .Attributes(ISAFFieldAttributeEnum.VerbAttrib_COMPULSORY) = True
-                .Attributes(ISAFFieldAttributeEnum.VerbAttrib_SYSTEM) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRequired) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
             End With
             .Add(curField)
 
@@ -241,9 +241,9 @@ Public Class ERJob : Implements ISAFObject
                 .Name = "DXCODE"
                 .FType = SAFDataType.safDTChar
                 .Size = 127
-                .Attributes(ISAFFieldAttributeEnum.VerbAttrib_COMPULSORY) = True
-                .Attributes(ISAFFieldAttributeEnum.VerbAttrib_SYSTEM) = True
-                .IndexType = IndexTypeEnum.safIdxSecondary
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRequired) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
+                .IndexType = IndexTypeEnum.IndexUnique
             End With
             .Add(curField)
 
@@ -253,9 +253,9 @@ Public Class ERJob : Implements ISAFObject
                 .Name = "CODE"
                 .FType = SAFDataType.safDTChar
                 .Size = 127
-                .Attributes(ISAFFieldAttributeEnum.VerbAttrib_COMPULSORY) = True
-                .Attributes(ISAFFieldAttributeEnum.VerbAttrib_SYSTEM) = True
-                .IndexType = IndexTypeEnum.safIdxSecondary
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRequired) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
+                .IndexType = IndexTypeEnum.IndexUnique
             End With
             .Add(curField)
 
@@ -267,7 +267,7 @@ Public Class ERJob : Implements ISAFObject
                 .Name = "ERPOSITION"
                 .FType = SAFDataType.safDTObject
                 .LinkObject = "ERPOSITION"
-                .LinkAttributes = LinkAttributeEnum.safLINK_copy
+                .LinkAttributes = LinkAttributeEnum.LinkReverse
                 .LinkQuery = "IDWRJOB=<?>"
                 With .LinkProperty
                     .Name = "IDWRJOB"
@@ -283,9 +283,9 @@ Public Class ERJob : Implements ISAFObject
             With curField
                 .Name = "ERPOSITION_WRJOB"
                 .FType = SAFDataType.safDTObject
-                .Attributes(ISAFFieldAttributeEnum.VerbAttrib_UNDERLINE) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRetrieveOnly) = True
                 .LinkObject = "ERPOSITION"
-                .LinkAttributes = LinkAttributeEnum.safLINK_copy
+                .LinkAttributes = LinkAttributeEnum.LinkReverse
                 .LinkQuery = "IDWRJOB=<?>"
                 With .LinkProperty
                     .Name = "IDWRJOB"
@@ -295,7 +295,7 @@ Public Class ERJob : Implements ISAFObject
             .Add(curField)
 
         End With
-        mData.Attributes(ISAFObjectAttributeEnum.safAtInitialOrder) = "SELECT * FROM WRJob"
+        mData.Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeStorageQuery) = "SELECT * FROM WRJob"
 
         mData.Query = "SELECT * FROM ERJOB"
     End Sub
@@ -351,7 +351,7 @@ Public Class ERJob : Implements ISAFObject
         ISAFObject_Requery = mData.Requery(memberQuery, deep, localQuery)
     End Function
 
-    Private Function ISAFObject_Find(ByVal vFind As String, Optional ByVal direction As SAFTypeLibNET.SAFFindDirectionEnum = SAFTypeLibNET.SAFFindDirectionEnum.safFindForward) As Boolean Implements SAFTypeLibNET.ISAFObject.Find
+    Private Function ISAFObject_Find(ByVal vFind As String, Optional ByVal direction As SAFTypeLibNET.SAFFindDirectionEnum = SAFTypeLibNET.SAFFindDirectionEnum.SAFFindForward) As Boolean Implements SAFTypeLibNET.ISAFObject.Find
         ISAFObject_Find = mData.Find(vFind, direction)
     End Function
 
@@ -392,7 +392,7 @@ Public Class ERJob : Implements ISAFObject
 
                 ' Aggregation is switched on before the related record is written through the link
                 ' field.
-                mData.Attributes(ISAFObjectAttributeEnum.safAtAGGREGATION) = True
+                mData.Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeSubPropertyAccess) = True
 
                 ' The name is split at the first dot only. For "A.B.C", the field "B.C" is set on
                 ' the object held in A.
@@ -462,7 +462,7 @@ Public Class ERJob : Implements ISAFObject
             Select Case index
                 ' Clustered and primary index on ID, plus one unique index each on DXCODE and
                 ' CODE. These back the duplicate check made during Update.
-                Case ISAFObjectAttributeEnum.safAtDefaultIndex
+                Case ISAFObjectAttributeEnum.SAFObjectAttributeIndexes
                     oParams = mSAFConnect.Parent.newISAFParams
                     ParamsValue(oParams, "Clustered") = "ID"
                     ParamsValue(oParams, "Primary") = "ID"
@@ -472,7 +472,7 @@ Public Class ERJob : Implements ISAFObject
                     ParamsValue(oParams, "U_ERJob_CODE", "Field_1") = "CODE"
 
                     ISAFObject_Attributes = oParams
-                Case ISAFObjectAttributeEnum.safAtDependantFields
+                Case ISAFObjectAttributeEnum.SAFObjectAttributeChildren
                     ' Bounds of (2, 2) give three rows of three columns: table, linking column,
                     ' flag. Adding a dependant table means raising the first bound.
                     Dim AFields(,) As Object
@@ -494,7 +494,7 @@ Public Class ERJob : Implements ISAFObject
 
                 ' Returns the message kept by IsValid, not the one Update stores on the data
                 ' layer.
-                Case ISAFObjectAttributeEnum.safAtErrorDescription
+                Case ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription
 
                     ISAFObject_Attributes = mErrorDescription
 
@@ -503,7 +503,7 @@ Public Class ERJob : Implements ISAFObject
 
                 Case ISAFObjectAttributeEnum.safAtWantsUndo
                     ISAFObject_Attributes = False
-                Case ISAFObjectAttributeEnum.safAtUIFlags
+                Case ISAFObjectAttributeEnum.SAFObjectAttributeClassID
                     ISAFObject_Attributes = 3087
                 Case Else
                     ISAFObject_Attributes = mData.Attributes(index)

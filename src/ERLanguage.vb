@@ -25,7 +25,7 @@ Public Class ERLanguage
          ' Generic framework errors are checked first, so their message takes precedence over the
          ' code check.
          If Not mData.IsValid Then
-            mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeAllErrors) '- generic errors are handled here
+            mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription) '- generic errors are handled here
             Return False
          End If
          ' With no current record there is nothing to check, so the record counts as valid.
@@ -101,8 +101,8 @@ Public Class ERLanguage
          .Name = "ID"
          .FType = SAFDataType.SAFDataTypeLong
          .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeAutoIncrement) = True
-         .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeKeyed) = True
-         .IndexType = IndexTypeEnum.IndexTypeUnique
+         .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+         .IndexType = IndexTypeEnum.IndexPrimary
       End With
       l_Fields.Add(l_field)
 
@@ -110,7 +110,7 @@ Public Class ERLanguage
       With l_field
          .Name = "SYS_FLAGS"
          .FType = SAFDataType.SAFDataTypeInteger
-         .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeKeyed) = True
+         .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
       End With
       l_Fields.Add(l_field)
 
@@ -119,15 +119,15 @@ Public Class ERLanguage
          .Name = "RECORD_STATE"
          .FType = SAFDataType.SAFDataTypeString
          .Size = 1
-         .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeBinary) = True
+         .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
       End With
       l_Fields.Add(l_field)
 
       l_field = l_Fields.newField
       With l_field
          .Name = "TS"
-         .FType = SAFDataType.SAFDataTypeOLE
-         .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeKeyed) = True
+         .FType = SAFDataType.SAFDate
+         .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
       End With
       l_Fields.Add(l_field)
 
@@ -137,7 +137,7 @@ Public Class ERLanguage
          .FType = SAFDataType.SAFDataTypeString
          .Size = 127
          .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRequired) = True
-         .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeBinary) = True
+         .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
       End With
       l_Fields.Add(l_field)
 
@@ -147,10 +147,10 @@ Public Class ERLanguage
          .FType = SAFDataType.SAFDataTypeString
          .Size = 127
          .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRequired) = True
-         .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeBinary) = True
+         .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
          ' DXCODE and CODE are indexed without case. This matches Option Compare Text and the
          ' unique indexes declared in Attributes.
-         .IndexType = IndexTypeEnum.IndexTypeNoCase
+         .IndexType = IndexTypeEnum.IndexUnique
       End With
       l_Fields.Add(l_field)
 
@@ -160,8 +160,8 @@ Public Class ERLanguage
          .FType = SAFDataType.SAFDataTypeString
          .Size = 127
          .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRequired) = True
-         .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeBinary) = True
-         .IndexType = IndexTypeEnum.IndexTypeNoCase
+         .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
+         .IndexType = IndexTypeEnum.IndexUnique
       End With
       l_Fields.Add(l_field)
 
@@ -206,8 +206,8 @@ Public Class ERLanguage
       Dim locErr As String = CheckUniqueFields(mData)
       If locErr <> "" Then
          Call ISAFObject_CancelUpdate()
-         mData.Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeErrorFlag) = False
-         mData.Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeAllErrors) = locErr
+         mData.Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeValid) = False
+         mData.Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription) = locErr
          Return False
       Else
          Return mData.Update()
@@ -253,7 +253,7 @@ Public Class ERLanguage
       Return mData.Requery(memberQuery, deep, localQuery)
    End Function
 
-   Private Function ISAFObject_Find(ByVal vFind As String, Optional ByVal direction As SAFFindDirectionEnum = SAFFindDirectionEnum.SAFFindDirectionNone) As Boolean Implements ISAFObject.Find
+   Private Function ISAFObject_Find(ByVal vFind As String, Optional ByVal direction As SAFFindDirectionEnum = SAFFindDirectionEnum.SAFFindForward) As Boolean Implements ISAFObject.Find
       Return mData.Find(vFind, direction)
    End Function
 
@@ -291,7 +291,7 @@ Public Class ERLanguage
             ' so "A.B.C" sets field "B.C" on sub-object "A".
             If InStr(1, pIndex, ".", CompareMethod.Binary) > 0 Then
                ' subField assignment. Only update the subfield object
-               mData.let_Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeSuspendSubFieldClear, True)
+               mData.let_Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeSubPropertyAccess, True)
                Dim p As Integer
                p = InStr(1, pIndex, ".", CompareMethod.Binary) '- find dot symbol index
                Dim l_SubObject As ISAFObject
@@ -356,7 +356,7 @@ Public Class ERLanguage
    Private Property ISAFObject_Attributes(ByVal index As ISAFObjectAttributeEnum) As Object Implements ISAFObject.Attributes
       Get
          Select Case index
-            Case ISAFObjectAttributeEnum.SAFObjectAttributeLinkProperties
+            Case ISAFObjectAttributeEnum.SAFObjectAttributeIndexes
                '- Managing Link Properties
                '- Managing Clustered Index
                Dim l_Params As ISAFParams = mSAFConnect.Parent.newISAFParams
@@ -378,13 +378,13 @@ Public Class ERLanguage
                l_ret(0, 1) = "IDERLANGUAGE" '- Child parent ID
                l_ret(0, 2) = True
                Return l_ret
-            Case ISAFObjectAttributeEnum.SAFObjectAttributeAllErrors
+            Case ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription
                Return mErrorDescription
             Case ISAFObjectAttributeEnum.SAFObjectAttributeDBType
                Return False '- Static
             Case ISAFObjectAttributeEnum.SAFObjectAttributeAggregate
                Return False '- NO
-            Case ISAFObjectAttributeEnum.SAFObjectAttributeTableOptions
+            Case ISAFObjectAttributeEnum.SAFObjectAttributeClassID
                '-Table option
                Return 3088
             Case Else

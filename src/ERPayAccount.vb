@@ -21,7 +21,7 @@ Partial Public Class ERPayAccount
     Private mData As ISAFObject
     Private mParent As ISAFObject
     ''' <summary>
-    ''' Set only by IsValid and returned by Attributes(sfErrorDescription).
+    ''' Set only by IsValid and returned by Attributes(SAFObjectAttributeErrorDescription).
     ''' </summary>
     Private mErrorDescription As String = ""
 
@@ -53,9 +53,9 @@ Partial Public Class ERPayAccount
         ' is not reached.
         If s <> "" Then
             CancelUpdate()
-            mData.let_Attributes(ISAFObjectAttributeEnum.sfUpdateStatus, False)
+            mData.let_Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeValid, False)
             Update = False
-            mData.let_Attributes(ISAFObjectAttributeEnum.sfErrorDescription, s)
+            mData.let_Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription, s)
             Exit Function
         End If
 
@@ -69,9 +69,9 @@ Partial Public Class ERPayAccount
 
             ' Checks this layer if validation is specified
             If Not mData.IsValid Then
-                ' The inner object's error text is copied so that Attributes(sfErrorDescription)
+                ' The inner object's error text is copied so that Attributes(SAFObjectAttributeErrorDescription)
                 ' returns it. IsValid stays False.
-                mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.sfErrorDescription)
+                mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription)
                 Exit Property
             End If
             ' With no current record there is nothing to check, so the object counts as valid.
@@ -86,8 +86,8 @@ Partial Public Class ERPayAccount
                 ' by the translated must-have-value text. IsDBNull is tested first, and OrElse
                 ' keeps the string comparison from running on DBNull.
                 mErrorDescription = _
-                mSAFConnect.Parent.Translate("Code", 2) & _
-                mSAFConnect.Parent.Translate("Err_MustHaveAValue", 2)
+                mSAFConnect.Parent.Translate("Code", SAFLanguageEnum.SAFLanguageCurrent) & _
+                mSAFConnect.Parent.Translate("Err_MustHaveAValue", SAFLanguageEnum.SAFLanguageCurrent)
                 Exit Property
             End If
 
@@ -120,17 +120,17 @@ Partial Public Class ERPayAccount
             End If
         Next
 
-        ' The log entry is written only when auditing for this type returns sfAggregate, and it is
-        ' written whether or not any record was merged. It is logged as sfUpdate against the
+        ' The log entry is written only when auditing for this type returns LogActivityAggregate, and it is
+        ' written whether or not any record was merged. It is logged as LogActionUpdate against the
         ' target record, passing that record's Code.
         If mSAFConnect.GetAudit(0, "REGISTER", SAFType) = _
-         LogActionEnum.sfAggregate Then
+         LogActivityEnum.LogActivityAggregate Then
             lData = mSAFConnect.Parent.InitObject( _
              "SELECT Code FROM " & SAFType & _
              " WHERE ID=" & Val(ParamsValue(pParams, "TargetID")))
             ' A TargetID that matches no record writes no log entry.
             If Not lData.EOF Then
-                mSAFConnect.WriteLog(LogActionEnum.sfUpdate, SAFType, _
+                mSAFConnect.WriteLog(LogActionEnum.LogActionUpdate, SAFType, _
                   ParamsValue(pParams, "TargetID"), SAFType & " Aggregated/Updated", _
                   lData.Field("code"))
             End If
@@ -177,16 +177,16 @@ Partial Public Class ERPayAccount
         With oField
             .Name = "ID"
             .FType = sfInt
-            .Attributes(ISAFFieldAttributeEnum.sfReadOnly) = True
-            .Attributes(ISAFFieldAttributeEnum.sfVirtual) = True
-            .IndexType = IndexTypeEnum.sfPrimaryIndex
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeAutoIncrement) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+            .IndexType = IndexTypeEnum.IndexPrimary
         End With
         oFields.Add(oField)
         oField = oFields.newField
         With oField
             .Name = "SYS_FLAGS"
             .FType = sfShort
-            .Attributes(ISAFFieldAttributeEnum.sfVirtual) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
         End With
         oFields.Add(oField)
         oField = oFields.newField
@@ -194,7 +194,7 @@ Partial Public Class ERPayAccount
             .Name = "RECORD_STATE"
             .FType = sfString
             .Size = 1
-            .Attributes(ISAFFieldAttributeEnum.sfMandatory) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
         End With
         oFields.Add(oField)
         oField = oFields.newField
@@ -202,28 +202,28 @@ Partial Public Class ERPayAccount
             .Name = "TYPE"
             .FType = sfString
             .Size = 1
-            .Attributes(ISAFFieldAttributeEnum.sfMandatory) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
         End With
         oFields.Add(oField)
         oField = oFields.newField
         With oField
             .Name = "TS"
             .FType = sfDateTime
-            .Attributes(ISAFFieldAttributeEnum.sfVirtual) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
         End With
         oFields.Add(oField)
         oField = oFields.newField
         With oField
             .Name = "TARIFF"
             .FType = sfDouble
-            .Attributes(ISAFFieldAttributeEnum.sfMandatory) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
         End With
         oFields.Add(oField)
         oField = oFields.newField
         With oField
             .Name = "SCHEDULERATIO"
             .FType = sfCurrency
-            .Attributes(ISAFFieldAttributeEnum.sfMandatory) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
         End With
         oFields.Add(oField)
         oField = oFields.newField
@@ -231,15 +231,15 @@ Partial Public Class ERPayAccount
             .Name = "SAFINDEX"
             .FType = sfString
             .Size = 127
-            .Attributes(ISAFFieldAttributeEnum.sfUnique) = True
-            .Attributes(ISAFFieldAttributeEnum.sfMandatory) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRequired) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
         End With
         oFields.Add(oField)
         oField = oFields.newField
         With oField
             .Name = "NOTSAVEWORKTIME"
             .FType = sfBoolean
-            .Attributes(ISAFFieldAttributeEnum.sfMandatory) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
         End With
         oFields.Add(oField)
         oField = oFields.newField
@@ -247,16 +247,16 @@ Partial Public Class ERPayAccount
             .Name = "NAME"
             .FType = sfString
             .Size = 127
-            .Attributes(ISAFFieldAttributeEnum.sfUnique) = True
-            .Attributes(ISAFFieldAttributeEnum.sfMandatory) = True
-            .IndexType = IndexTypeEnum.sfSecondaryIndex
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRequired) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
+            .IndexType = IndexTypeEnum.IndexNonUnique
         End With
         oFields.Add(oField)
         oField = oFields.newField
         With oField
             .Name = "MINVALUE"
             .FType = sfCurrency
-            .Attributes(ISAFFieldAttributeEnum.sfMandatory) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
         End With
         oFields.Add(oField)
         oField = oFields.newField
@@ -264,8 +264,8 @@ Partial Public Class ERPayAccount
             .Name = "EXPORTCODE"
             .FType = sfString
             .Size = 127
-            .Attributes(ISAFFieldAttributeEnum.sfUnique) = True
-            .Attributes(ISAFFieldAttributeEnum.sfMandatory) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRequired) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
         End With
         oFields.Add(oField)
         oField = oFields.newField
@@ -273,16 +273,16 @@ Partial Public Class ERPayAccount
             .Name = "DXCODE"
             .FType = sfString
             .Size = 127
-            .Attributes(ISAFFieldAttributeEnum.sfUnique) = True
-            .Attributes(ISAFFieldAttributeEnum.sfMandatory) = True
-            .IndexType = IndexTypeEnum.sfLogicalIndex
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRequired) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
+            .IndexType = IndexTypeEnum.IndexUnique
         End With
         oFields.Add(oField)
         oField = oFields.newField
         With oField
             .Name = "COUNTEXTRAHOURS"
             .FType = sfBoolean
-            .Attributes(ISAFFieldAttributeEnum.sfMandatory) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
         End With
         oFields.Add(oField)
         oField = oFields.newField
@@ -290,16 +290,16 @@ Partial Public Class ERPayAccount
             .Name = "CODE"
             .FType = sfString
             .Size = 127
-            .Attributes(ISAFFieldAttributeEnum.sfUnique) = True
-            .Attributes(ISAFFieldAttributeEnum.sfMandatory) = True
-            .IndexType = IndexTypeEnum.sfLogicalIndex
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRequired) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
+            .IndexType = IndexTypeEnum.IndexUnique
         End With
         oFields.Add(oField)
         oField = oFields.newField
         With oField
             .Name = "ACCOUNTREGISTERS"
             .FType = sfBoolean
-            .Attributes(ISAFFieldAttributeEnum.sfMandatory) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
         End With
         oFields.Add(oField)
         ' These ID columns are virtual associate fields, and the link fields below read them by
@@ -308,188 +308,188 @@ Partial Public Class ERPayAccount
         With oField
             .Name = "IDGAREGISTER1"
             .FType = sfInt
-            .Attributes(ISAFFieldAttributeEnum.sfVirtual) = True
-            .Attributes(ISAFFieldAttributeEnum.sfAssociate) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
         End With
         oFields.Add(oField)
         oField = oFields.newField
         With oField
             .Name = "IDGAREGISTER2"
             .FType = sfInt
-            .Attributes(ISAFFieldAttributeEnum.sfVirtual) = True
-            .Attributes(ISAFFieldAttributeEnum.sfAssociate) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
         End With
         oFields.Add(oField)
         oField = oFields.newField
         With oField
             .Name = "IDGAREGISTER3"
             .FType = sfInt
-            .Attributes(ISAFFieldAttributeEnum.sfVirtual) = True
-            .Attributes(ISAFFieldAttributeEnum.sfAssociate) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
         End With
         oFields.Add(oField)
         oField = oFields.newField
         With oField
             .Name = "IDGAREGISTER4"
             .FType = sfInt
-            .Attributes(ISAFFieldAttributeEnum.sfVirtual) = True
-            .Attributes(ISAFFieldAttributeEnum.sfAssociate) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
         End With
         oFields.Add(oField)
         oField = oFields.newField
         With oField
             .Name = "IDGAREGISTER5"
             .FType = sfInt
-            .Attributes(ISAFFieldAttributeEnum.sfVirtual) = True
-            .Attributes(ISAFFieldAttributeEnum.sfAssociate) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
         End With
         oFields.Add(oField)
         oField = oFields.newField
         With oField
             .Name = "IDGBREGISTER1"
             .FType = sfInt
-            .Attributes(ISAFFieldAttributeEnum.sfVirtual) = True
-            .Attributes(ISAFFieldAttributeEnum.sfAssociate) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
         End With
         oFields.Add(oField)
         oField = oFields.newField
         With oField
             .Name = "IDGBREGISTER2"
             .FType = sfInt
-            .Attributes(ISAFFieldAttributeEnum.sfVirtual) = True
-            .Attributes(ISAFFieldAttributeEnum.sfAssociate) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
         End With
         oFields.Add(oField)
         oField = oFields.newField
         With oField
             .Name = "IDGBREGISTER3"
             .FType = sfInt
-            .Attributes(ISAFFieldAttributeEnum.sfVirtual) = True
-            .Attributes(ISAFFieldAttributeEnum.sfAssociate) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
         End With
         oFields.Add(oField)
         oField = oFields.newField
         With oField
             .Name = "IDGBREGISTER5"
             .FType = sfInt
-            .Attributes(ISAFFieldAttributeEnum.sfVirtual) = True
-            .Attributes(ISAFFieldAttributeEnum.sfAssociate) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
         End With
         oFields.Add(oField)
         oField = oFields.newField
         With oField
             .Name = "IDGBREGISTER4"
             .FType = sfInt
-            .Attributes(ISAFFieldAttributeEnum.sfVirtual) = True
-            .Attributes(ISAFFieldAttributeEnum.sfAssociate) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
         End With
         oFields.Add(oField)
         oField = oFields.newField
         With oField
             .Name = "IDEXPENSEACCOUNT"
             .FType = sfInt
-            .Attributes(ISAFFieldAttributeEnum.sfVirtual) = True
-            .Attributes(ISAFFieldAttributeEnum.sfAssociate) = True
-            .IndexType = IndexTypeEnum.sfSecondaryIndex
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
+            .IndexType = IndexTypeEnum.IndexNonUnique
         End With
         oFields.Add(oField)
         oField = oFields.newField
         With oField
             .Name = "IDBRACCOUNT"
             .FType = sfInt
-            .Attributes(ISAFFieldAttributeEnum.sfVirtual) = True
-            .Attributes(ISAFFieldAttributeEnum.sfAssociate) = True
-            .IndexType = IndexTypeEnum.sfSecondaryIndex
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
+            .IndexType = IndexTypeEnum.IndexNonUnique
         End With
         oFields.Add(oField)
         oField = oFields.newField
         With oField
             .Name = "IDGRCOMPANY"
             .FType = sfInt
-            .Attributes(ISAFFieldAttributeEnum.sfVirtual) = True
-            .Attributes(ISAFFieldAttributeEnum.sfAssociate) = True
-            .IndexType = IndexTypeEnum.sfSecondaryIndex
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
+            .IndexType = IndexTypeEnum.IndexNonUnique
         End With
         oFields.Add(oField)
         oField = oFields.newField
         With oField
             .Name = "IDWORKER"
             .FType = sfInt
-            .Attributes(ISAFFieldAttributeEnum.sfVirtual) = True
-            .Attributes(ISAFFieldAttributeEnum.sfAssociate) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
         End With
         oFields.Add(oField)
         oField = oFields.newField
         With oField
             .Name = "IDGRDEPARTMENT"
             .FType = sfInt
-            .Attributes(ISAFFieldAttributeEnum.sfVirtual) = True
-            .Attributes(ISAFFieldAttributeEnum.sfAssociate) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
         End With
         oFields.Add(oField)
         oField = oFields.newField
         With oField
             .Name = "IDGRPROJECT"
             .FType = sfInt
-            .Attributes(ISAFFieldAttributeEnum.sfVirtual) = True
-            .Attributes(ISAFFieldAttributeEnum.sfAssociate) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
         End With
         oFields.Add(oField)
         oField = oFields.newField
         With oField
             .Name = "IDDRSTORE"
             .FType = sfInt
-            .Attributes(ISAFFieldAttributeEnum.sfVirtual) = True
-            .Attributes(ISAFFieldAttributeEnum.sfAssociate) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
         End With
         oFields.Add(oField)
         oField = oFields.newField
         With oField
             .Name = "IDGRARTICLE"
             .FType = sfInt
-            .Attributes(ISAFFieldAttributeEnum.sfVirtual) = True
-            .Attributes(ISAFFieldAttributeEnum.sfAssociate) = True
-            .IndexType = IndexTypeEnum.sfSecondaryIndex
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
+            .IndexType = IndexTypeEnum.IndexNonUnique
         End With
         oFields.Add(oField)
         oField = oFields.newField
         With oField
             .Name = "IDWRINCOME"
             .FType = sfInt
-            .Attributes(ISAFFieldAttributeEnum.sfVirtual) = True
-            .Attributes(ISAFFieldAttributeEnum.sfAssociate) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
         End With
         oFields.Add(oField)
         oField = oFields.newField
         With oField
             .Name = "IDWROECD"
             .FType = sfInt
-            .Attributes(ISAFFieldAttributeEnum.sfVirtual) = True
-            .Attributes(ISAFFieldAttributeEnum.sfAssociate) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
         End With
         oFields.Add(oField)
         oField = oFields.newField
         With oField
             .Name = "IDWRFORMULA"
             .FType = sfInt
-            .Attributes(ISAFFieldAttributeEnum.sfVirtual) = True
-            .Attributes(ISAFFieldAttributeEnum.sfAssociate) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
         End With
         oFields.Add(oField)
         oField = oFields.newField
         With oField
             .Name = "IDDAYFORMULA"
             .FType = sfInt
-            .Attributes(ISAFFieldAttributeEnum.sfVirtual) = True
-            .Attributes(ISAFFieldAttributeEnum.sfAssociate) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
         End With
         oFields.Add(oField)
         oField = oFields.newField
         With oField
             .Name = "IDHOURFORMULA"
             .FType = sfInt
-            .Attributes(ISAFFieldAttributeEnum.sfVirtual) = True
-            .Attributes(ISAFFieldAttributeEnum.sfAssociate) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
         End With
         oFields.Add(oField)
         ' For each simple link, LinkProperty pairs the target's column (Name) with a column of
@@ -500,7 +500,7 @@ Partial Public Class ERPayAccount
             .Name = "GAREGISTER1"
             .FType = sfLink
             .LinkObject = "GAREGISTER1"
-            .LinkAttributes = LinkAttributeEnum.sfSimpleLink
+            .LinkAttributes = LinkAttributeEnum.LinkForward
             .LinkQuery = "ID=<?>"
             With .LinkProperty
                 .Name = "ID"
@@ -513,7 +513,7 @@ Partial Public Class ERPayAccount
             .Name = "GAREGISTER2"
             .FType = sfLink
             .LinkObject = "GAREGISTER2"
-            .LinkAttributes = LinkAttributeEnum.sfSimpleLink
+            .LinkAttributes = LinkAttributeEnum.LinkForward
             .LinkQuery = "ID=<?>"
             With .LinkProperty
                 .Name = "ID"
@@ -526,7 +526,7 @@ Partial Public Class ERPayAccount
             .Name = "GAREGISTER3"
             .FType = sfLink
             .LinkObject = "GAREGISTER3"
-            .LinkAttributes = LinkAttributeEnum.sfSimpleLink
+            .LinkAttributes = LinkAttributeEnum.LinkForward
             .LinkQuery = "ID=<?>"
             With .LinkProperty
                 .Name = "ID"
@@ -539,7 +539,7 @@ Partial Public Class ERPayAccount
             .Name = "GAREGISTER4"
             .FType = sfLink
             .LinkObject = "GAREGISTER4"
-            .LinkAttributes = LinkAttributeEnum.sfSimpleLink
+            .LinkAttributes = LinkAttributeEnum.LinkForward
             .LinkQuery = "ID=<?>"
             With .LinkProperty
                 .Name = "ID"
@@ -552,7 +552,7 @@ Partial Public Class ERPayAccount
             .Name = "GAREGISTER5"
             .FType = sfLink
             .LinkObject = "GAREGISTER5"
-            .LinkAttributes = LinkAttributeEnum.sfSimpleLink
+            .LinkAttributes = LinkAttributeEnum.LinkForward
             .LinkQuery = "ID=<?>"
             With .LinkProperty
                 .Name = "ID"
@@ -565,7 +565,7 @@ Partial Public Class ERPayAccount
             .Name = "GBREGISTER1"
             .FType = sfLink
             .LinkObject = "GBREGISTER1"
-            .LinkAttributes = LinkAttributeEnum.sfSimpleLink
+            .LinkAttributes = LinkAttributeEnum.LinkForward
             .LinkQuery = "ID=<?>"
             With .LinkProperty
                 .Name = "ID"
@@ -578,7 +578,7 @@ Partial Public Class ERPayAccount
             .Name = "GBREGISTER2"
             .FType = sfLink
             .LinkObject = "GBREGISTER2"
-            .LinkAttributes = LinkAttributeEnum.sfSimpleLink
+            .LinkAttributes = LinkAttributeEnum.LinkForward
             .LinkQuery = "ID=<?>"
             With .LinkProperty
                 .Name = "ID"
@@ -591,7 +591,7 @@ Partial Public Class ERPayAccount
             .Name = "GBREGISTER3"
             .FType = sfLink
             .LinkObject = "GBREGISTER3"
-            .LinkAttributes = LinkAttributeEnum.sfSimpleLink
+            .LinkAttributes = LinkAttributeEnum.LinkForward
             .LinkQuery = "ID=<?>"
             With .LinkProperty
                 .Name = "ID"
@@ -604,7 +604,7 @@ Partial Public Class ERPayAccount
             .Name = "GBREGISTER5"
             .FType = sfLink
             .LinkObject = "GBREGISTER5"
-            .LinkAttributes = LinkAttributeEnum.sfSimpleLink
+            .LinkAttributes = LinkAttributeEnum.LinkForward
             .LinkQuery = "ID=<?>"
             With .LinkProperty
                 .Name = "ID"
@@ -617,7 +617,7 @@ Partial Public Class ERPayAccount
             .Name = "GBREGISTER4"
             .FType = sfLink
             .LinkObject = "GBREGISTER4"
-            .LinkAttributes = LinkAttributeEnum.sfSimpleLink
+            .LinkAttributes = LinkAttributeEnum.LinkForward
             .LinkQuery = "ID=<?>"
             With .LinkProperty
                 .Name = "ID"
@@ -628,15 +628,13 @@ Partial Public Class ERPayAccount
         ' The four array links below load dependent rows whose column holds this record's ID,
         ' since each LinkProperty Value is "ID". WRPAYACCOUNTDEP is linked twice, through
         ' IDDEPPAYACCOUNT and through IDWRPAYACCOUNT. These links match the first four rows of
-        ' sfUpdateRelations.
+        ' SAFObjectAttributeChildren.
         oField = oFields.newField
         With oField
             .Name = "WRPAYACCOUNTCATREL"
             .FType = sfLink
             .LinkObject = "WRPAYACCOUNTCATREL"
-            .LinkAttributes = LinkAttributeEnum.sfArray _
-             Or LinkAttributeEnum.sfUpdateExternal _
-             Or LinkAttributeEnum.sfComplexLink
+            .LinkAttributes = LinkAttributeEnum.LinkReverse
             .LinkQuery = "IDWRPAYACCOUNT=<?>"
             With .LinkProperty
                 .Name = "IDWRPAYACCOUNT"
@@ -649,9 +647,7 @@ Partial Public Class ERPayAccount
             .Name = "NOTCOUNT"
             .FType = sfLink
             .LinkObject = "WRPAYACCOUNTREL"
-            .LinkAttributes = LinkAttributeEnum.sfArray _
-             Or LinkAttributeEnum.sfUpdateExternal _
-             Or LinkAttributeEnum.sfComplexLink
+            .LinkAttributes = LinkAttributeEnum.LinkReverse
             .LinkQuery = "IDNOTCOUNTWRPAYACCOUNT=<?>"
             With .LinkProperty
                 .Name = "IDNOTCOUNTWRPAYACCOUNT"
@@ -664,9 +660,7 @@ Partial Public Class ERPayAccount
             .Name = "WRPAYACCOUNTDEP"
             .FType = sfLink
             .LinkObject = "WRPAYACCOUNTDEP"
-            .LinkAttributes = LinkAttributeEnum.sfArray _
-             Or LinkAttributeEnum.sfUpdateExternal _
-             Or LinkAttributeEnum.sfComplexLink
+            .LinkAttributes = LinkAttributeEnum.LinkReverse
             .LinkQuery = "IDDEPPAYACCOUNT=<?>"
             With .LinkProperty
                 .Name = "IDDEPPAYACCOUNT"
@@ -679,9 +673,7 @@ Partial Public Class ERPayAccount
             .Name = "DEPPAYACCOUNTS"
             .FType = sfLink
             .LinkObject = "WRPAYACCOUNTDEP"
-            .LinkAttributes = LinkAttributeEnum.sfArray _
-             Or LinkAttributeEnum.sfUpdateExternal _
-             Or LinkAttributeEnum.sfComplexLink
+            .LinkAttributes = LinkAttributeEnum.LinkReverse
             .LinkQuery = "IDWRPAYACCOUNT=<?>"
             With .LinkProperty
                 .Name = "IDWRPAYACCOUNT"
@@ -696,7 +688,7 @@ Partial Public Class ERPayAccount
             .Name = "EXPENSEACCOUNT"
             .FType = sfLink
             .LinkObject = "BRACCOUNT"
-            .LinkAttributes = LinkAttributeEnum.sfSimpleLink
+            .LinkAttributes = LinkAttributeEnum.LinkForward
             .LinkQuery = "ID=<?>"
             With .LinkProperty
                 .Name = "ID"
@@ -709,7 +701,7 @@ Partial Public Class ERPayAccount
             .Name = "BRACCOUNT"
             .FType = sfLink
             .LinkObject = "BRACCOUNT"
-            .LinkAttributes = LinkAttributeEnum.sfSimpleLink
+            .LinkAttributes = LinkAttributeEnum.LinkForward
             .LinkQuery = "ID=<?>"
             With .LinkProperty
                 .Name = "ID"
@@ -722,7 +714,7 @@ Partial Public Class ERPayAccount
             .Name = "GRCOMPANY"
             .FType = sfLink
             .LinkObject = "GRCOMPANY"
-            .LinkAttributes = LinkAttributeEnum.sfSimpleLink
+            .LinkAttributes = LinkAttributeEnum.LinkForward
             .LinkQuery = "ID=<?>"
             With .LinkProperty
                 .Name = "ID"
@@ -735,7 +727,7 @@ Partial Public Class ERPayAccount
             .Name = "WORKER"
             .FType = sfLink
             .LinkObject = "EREMPLOYEE"
-            .LinkAttributes = LinkAttributeEnum.sfSimpleLink
+            .LinkAttributes = LinkAttributeEnum.LinkForward
             .LinkQuery = "ID=<?>"
             With .LinkProperty
                 .Name = "ID"
@@ -748,7 +740,7 @@ Partial Public Class ERPayAccount
             .Name = "GRDEPARTMENT"
             .FType = sfLink
             .LinkObject = "GRDEPARTMENT"
-            .LinkAttributes = LinkAttributeEnum.sfSimpleLink
+            .LinkAttributes = LinkAttributeEnum.LinkForward
             .LinkQuery = "ID=<?>"
             With .LinkProperty
                 .Name = "ID"
@@ -761,7 +753,7 @@ Partial Public Class ERPayAccount
             .Name = "GRPROJECT"
             .FType = sfLink
             .LinkObject = "GRPROJECT"
-            .LinkAttributes = LinkAttributeEnum.sfSimpleLink
+            .LinkAttributes = LinkAttributeEnum.LinkForward
             .LinkQuery = "ID=<?>"
             With .LinkProperty
                 .Name = "ID"
@@ -774,7 +766,7 @@ Partial Public Class ERPayAccount
             .Name = "DRSTORE"
             .FType = sfLink
             .LinkObject = "DRSTORE"
-            .LinkAttributes = LinkAttributeEnum.sfSimpleLink
+            .LinkAttributes = LinkAttributeEnum.LinkForward
             .LinkQuery = "ID=<?>"
             With .LinkProperty
                 .Name = "ID"
@@ -787,7 +779,7 @@ Partial Public Class ERPayAccount
             .Name = "GRARTICLE"
             .FType = sfLink
             .LinkObject = "GRARTICLE"
-            .LinkAttributes = LinkAttributeEnum.sfSimpleLink
+            .LinkAttributes = LinkAttributeEnum.LinkForward
             .LinkQuery = "ID=<?>"
             With .LinkProperty
                 .Name = "ID"
@@ -800,7 +792,7 @@ Partial Public Class ERPayAccount
             .Name = "WRINCOME"
             .FType = sfLink
             .LinkObject = "WRINCOME"
-            .LinkAttributes = LinkAttributeEnum.sfSimpleLink
+            .LinkAttributes = LinkAttributeEnum.LinkForward
             .LinkQuery = "ID=<?>"
             With .LinkProperty
                 .Name = "ID"
@@ -813,7 +805,7 @@ Partial Public Class ERPayAccount
             .Name = "WROECD"
             .FType = sfLink
             .LinkObject = "WROECD"
-            .LinkAttributes = LinkAttributeEnum.sfSimpleLink
+            .LinkAttributes = LinkAttributeEnum.LinkForward
             .LinkQuery = "ID=<?>"
             With .LinkProperty
                 .Name = "ID"
@@ -826,7 +818,7 @@ Partial Public Class ERPayAccount
             .Name = "WRFORMULA"
             .FType = sfLink
             .LinkObject = "WRFORMULA"
-            .LinkAttributes = LinkAttributeEnum.sfSimpleLink
+            .LinkAttributes = LinkAttributeEnum.LinkForward
             .LinkQuery = "ID=<?>"
             With .LinkProperty
                 .Name = "ID"
@@ -841,7 +833,7 @@ Partial Public Class ERPayAccount
             .Name = "DAYFORMULA"
             .FType = sfLink
             .LinkObject = "WRFORMULA"
-            .LinkAttributes = LinkAttributeEnum.sfSimpleLink
+            .LinkAttributes = LinkAttributeEnum.LinkForward
             .LinkQuery = "ID=<?>"
             With .LinkProperty
                 .Name = "ID"
@@ -854,7 +846,7 @@ Partial Public Class ERPayAccount
             .Name = "HOURFORMULA"
             .FType = sfLink
             .LinkObject = "WRFORMULA"
-            .LinkAttributes = LinkAttributeEnum.sfSimpleLink
+            .LinkAttributes = LinkAttributeEnum.LinkForward
             .LinkQuery = "ID=<?>"
             With .LinkProperty
                 .Name = "ID"
@@ -865,7 +857,7 @@ Partial Public Class ERPayAccount
 
         ' The create statement reads WRPayAccount, while Query reads ERPAYACCOUNT. Each is used
         ' exactly as written.
-        mData.Attributes(ISAFObjectAttributeEnum.sfCreateSQL) = _
+        mData.Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeStorageQuery) = _
          "SELECT * FROM WRPayAccount"
         mData.Query = "SELECT * FROM ERPAYACCOUNT"
     End Sub
@@ -927,7 +919,7 @@ Partial Public Class ERPayAccount
     End Function
     Private Function Find( _
           ByVal vFind As String, _
-          Optional ByVal direction As SAFFindDirectionEnum = sfTop) As Boolean _
+          Optional ByVal direction As SAFFindDirectionEnum = SAFFindForward) As Boolean _
           Implements ISAFObject.Find
         Return mData.Find(vFind, direction)
     End Function
@@ -974,9 +966,9 @@ Partial Public Class ERPayAccount
                 Dim i As Integer
                 ' A dotted name such as "WORKER.NAME" writes into a linked object. The part before
                 ' the first dot ("WORKER") picks the link field, and the rest ("NAME") is the
-                ' field set on it. sfDeep is switched on first and is left on afterwards.
+                ' field set on it. SAFObjectAttributeSubPropertyAccess is switched on first and is left on afterwards.
                 If InStr(1, pIndex, ".", CompareMethod.Binary) > 0 Then
-                    mData.let_Attributes(ISAFObjectAttributeEnum.sfDeep, True)
+                    mData.let_Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeSubPropertyAccess, True)
                     i = InStr(1, pIndex, ".", CompareMethod.Binary)
                     ' Only the first dot splits the name. For "A.B.C", the object in field A
                     ' receives "B.C" unsplit.
@@ -1035,7 +1027,7 @@ Partial Public Class ERPayAccount
     Private Property Attributes(ByVal index As ISAFObjectAttributeEnum) As Object Implements ISAFObject.Attributes
         Get
             Select Case index
-                Case ISAFObjectAttributeEnum.sfClustered
+                Case ISAFObjectAttributeEnum.SAFObjectAttributeIndexes
                     ' The index list is built anew on each read. Keys starting with U_ carry
                     ' Unique = True and keys starting with I_ do not. Field_1 names the indexed
                     ' column. The entries cover the fields given an IndexType in InitFields: NAME,
@@ -1054,7 +1046,7 @@ Partial Public Class ERPayAccount
                     ParamsValue(lParams, "I_ERPayAccount_IDGRCOMPANY", "Field_1") = "IDGRCOMPANY"
                     ParamsValue(lParams, "I_ERPayAccount_IDGRARTICLE", "Field_1") = "IDGRARTICLE"
                     Return lParams
-                Case ISAFObjectAttributeEnum.sfUpdateRelations
+                Case ISAFObjectAttributeEnum.SAFObjectAttributeChildren
                     ' Nineteen rows, numbered 0 to 18. Each row holds a table name, a column in
                     ' that table, and a flag. The bounds in Dim must grow with every added row.
                     ' The first four rows match the array links built in InitFields. The same
@@ -1119,7 +1111,7 @@ Partial Public Class ERPayAccount
                     info(18, 1) = "IDWRPAYACCOUNT"
                     info(18, 2) = False
                     Return info
-                Case ISAFObjectAttributeEnum.sfErrorDescription
+                Case ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription
                     ' Returns the text set by IsValid, not the inner object's error attribute.
                     Return mErrorDescription
                 Case ISAFObjectAttributeEnum.sfUseBilled

@@ -41,7 +41,7 @@ Public Class ERPerson
         If Not IsDBNull(mData.Field("IDEREmployee")) AndAlso CInt(mData.Field("IDEREmployee")) Then
             ' CInt and then CStr turn the id into plain integer text before it is joined into the
             ' SQL.
-            vRecord = mSAFConnect.Parent.InitObject("SELECT Code, DXCode FROM EREmployee WHERE ID=" & CStr(CInt(mData.Field("IDEREmployee"))), "", "", "", SAFRecordSetType.saftypeStatic)
+            vRecord = mSAFConnect.Parent.InitObject("SELECT Code, DXCode FROM EREmployee WHERE ID=" & CStr(CInt(mData.Field("IDEREmployee"))), "", "", "", SAFRecordSetType.SAFRecordSetReadOnly)
             ' When no employee row has that id, Code and DXCode keep their current values.
             If Not vRecord.EOF Then
                 ' The person's codes follow the employee's and overwrite whatever was entered on
@@ -63,7 +63,7 @@ Public Class ERPerson
 			' The base object's checks run first. Its description is copied into mErrorDescription
 			' because the ValidationDes getter below returns that field, not mData's.
 			If Not mData.IsValid Then
-				mErrorDescription = CStr(mData.Attributes(ISAFObjectAttributeEnum.saobjAttrValidationDes))
+				mErrorDescription = CStr(mData.Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription))
 				ISAFObject_IsValid = False
 				Exit Property
 			End If
@@ -80,14 +80,14 @@ Public Class ERPerson
 			If IsDBNull(mData.Field("Code")) OrElse CStr(mData.Field("Code")) = "" Then
 				' The message is the translated field name followed by the translated "must have a
 				' value" text.
-				mErrorDescription = mSAFConnect.Parent.Translate("Code", SAFLanguageEnum.saflangBulgarian, SAFLanguageEnum.saflangEnglish) & mSAFConnect.Parent.Translate("Err_MustHaveAValue", SAFLanguageEnum.saflangBulgarian, SAFLanguageEnum.saflangEnglish)
+				mErrorDescription = mSAFConnect.Parent.Translate("Code", SAFLanguageEnum.SAFLanguageCurrent, SAFLanguageEnum.SAFLanguageDefault) & mSAFConnect.Parent.Translate("Err_MustHaveAValue", SAFLanguageEnum.SAFLanguageCurrent, SAFLanguageEnum.SAFLanguageDefault)
 				ISAFObject_IsValid = False
 				Exit Property
 			End If
 			
 			
 			If CStr(mData.Field("ERecord_state")) <> "A" And CInt(mSAFConnect.Parent.Attributes(SAFServerAttributeEnum.SrvAttr_PersonnelUsersCount)) < CInt(mSAFConnect.Parent.Attributes(SAFServerAttributeEnum.SrvAttr_PersonnelUsersMaxCount)) Then
-				mErrorDescription = mSAFConnect.Parent.Translate("Err_PersonnelUsersCount", SAFLanguageEnum.saflangBulgarian, SAFLanguageEnum.saflangEnglish)
+				mErrorDescription = mSAFConnect.Parent.Translate("Err_PersonnelUsersCount", SAFLanguageEnum.SAFLanguageCurrent, SAFLanguageEnum.SAFLanguageDefault)
 				ISAFObject_IsValid = False
 				Exit Property
 			End If
@@ -125,11 +125,11 @@ Public Class ERPerson
 					.Name = "EREMPLOYEECATREL" '- Име на полето
 					.FType = SAFDataType.saftypeObject '- Тип на полето
 					.LinkObject = "EREMPLOYEECATREL" '- Име на обекта към който сочи
-					.LinkAttributes = LinkAttributeEnum.linkEmbeded
+					.LinkAttributes = LinkAttributeEnum.LinkReverse
 					' Rows here are matched on this person's IDEREMPLOYEE value, not on the
 					' person's own ID.
 					.LinkQuery = "IDEREMPLOYEE=<?>" '- Задължителен Query
-					.Attributes(ISAFFieldAttributeEnum.safColUpdatable) = True
+					.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeEmbedded) = True
 					.LinkProperty.Name = "IDEREMPLOYEE"
 					.LinkProperty.Value = "IDEREMPLOYEE" '- Променлива /поле/ от които се взима стойността за Property-то
 				End With
@@ -152,7 +152,7 @@ Public Class ERPerson
 
         ' The condition 0=1 is never true, so the object opens without loading any rows before
         ' MakeReport runs.
-        rs = mSAFConnect.Parent.InitObject("EPEmplExp", "", "0=1", "", SAFRecordSetType.saftypeForwardOnly)
+        rs = mSAFConnect.Parent.InitObject("EPEmplExp", "", "0=1", "", SAFRecordSetType.SAFRecordSetForwardOnly)
 
         rs.Execute("MakeReport", pParams, 0)
 
@@ -209,10 +209,10 @@ Public Class ERPerson
 		With fld
 			.Name = "ID" '- Име на полето
 			.FType = SAFDataType.saftypeLong '- Тип на полето
-			.Attributes(ISAFFieldAttributeEnum.saflShowInList) = True '-Показва полето в списък
-			.Attributes(ISAFFieldAttributeEnum.saflUpdated) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeAutoIncrement) = True '-Показва полето в списък
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
 			' ID is clustered, which matches "Clustered" = "ID" in NewRecordParams.
-			.IndexType = IndexTypeEnum.IndexClustered '-Индекс 0-няма,1-уникален,2-клъстер,3-уникален и клъстер
+			.IndexType = IndexTypeEnum.IndexPrimary '-Индекс 0-няма,1-уникален,2-клъстер,3-уникален и клъстер
 		End With
 		olfields.Add(fld)
 		
@@ -220,7 +220,7 @@ Public Class ERPerson
 		With fld
 			.Name = "SYS_FLAGS" '- Име на полето
 			.FType = SAFDataType.saftypeInteger '- Тип на полето
-			.Attributes(ISAFFieldAttributeEnum.saflUpdated) = True '-обновяемо
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True '-обновяемо
 		End With
 		olfields.Add(fld)
 		
@@ -229,7 +229,7 @@ Public Class ERPerson
 			.Name = "RECORD_STATE" '- Име на полето 
 			.FType = SAFDataType.saftypegString '- Тип на полето
 			.Size = 1 '- Размер
-			.Attributes(ISAFFieldAttributeEnum.saflLocked) = True '- Заключено поле
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True '- Заключено поле
 		End With
 		olfields.Add(fld)
 		
@@ -238,8 +238,8 @@ Public Class ERPerson
 			.Name = "ACCOUNTOWNER" '- Име на полето
 			.FType = SAFDataType.saftypegString '- Тип на полето
 			.Size = 127 '- Размер
-			.Attributes(ISAFFieldAttributeEnum.saflNeedTranslate) = True
-			.Attributes(ISAFFieldAttributeEnum.saflLocked) = True '- Заключено поле
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRequired) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True '- Заключено поле
 		End With
 		olfields.Add(fld)
 		
@@ -248,8 +248,8 @@ Public Class ERPerson
 			.Name = "ACCOUNTOWNER2" '- Име на полето
 			.FType = SAFDataType.saftypegString '- Тип на полето
 			.Size = 127 '- Размер
-			.Attributes(ISAFFieldAttributeEnum.saflNeedTranslate) = True
-			.Attributes(ISAFFieldAttributeEnum.saflLocked) = True '- Заключено поле
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRequired) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True '- Заключено поле
 		End With
 		olfields.Add(fld)
 		
@@ -258,8 +258,8 @@ Public Class ERPerson
 			.Name = "ACCOUNTOWNER3" '- Име на полето
 			.FType = SAFDataType.saftypegString '- Тип на полето
 			.Size = 127 '- Размер
-			.Attributes(ISAFFieldAttributeEnum.saflNeedTranslate) = True
-			.Attributes(ISAFFieldAttributeEnum.saflLocked) = True '- Заключено поле
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRequired) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True '- Заключено поле
 		End With
 		olfields.Add(fld)
 		
@@ -268,7 +268,7 @@ Public Class ERPerson
 			.Name = "BANKACCNO" '- Име на полето 
 			.FType = SAFDataType.saftypegString '- Тип на полето
 			.Size = 35 '- Размер
-			.Attributes(ISAFFieldAttributeEnum.saflLocked) = True '- Заключено поле
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True '- Заключено поле
 		End With
 		olfields.Add(fld)
 		
@@ -277,7 +277,7 @@ Public Class ERPerson
 			.Name = "BANKACCNO2" '- Име на полето 
 			.FType = SAFDataType.saftypegString '- Тип на полето
 			.Size = 35 '- Размер
-			.Attributes(ISAFFieldAttributeEnum.saflLocked) = True '- Заключено поле
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True '- Заключено поле
 		End With
 		olfields.Add(fld)
 		
@@ -286,7 +286,7 @@ Public Class ERPerson
 			.Name = "BANKACCNO3" '- Име на полето 
 			.FType = SAFDataType.saftypegString '- Тип на полето
 			.Size = 35 '- Размер
-			.Attributes(ISAFFieldAttributeEnum.saflLocked) = True '- Заключено поле
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True '- Заключено поле
 		End With
 		olfields.Add(fld)
 		
@@ -294,7 +294,7 @@ Public Class ERPerson
 		With fld
 			.Name = "CDOCDATE" '- Име на полето 
 			.FType = SAFDataType.saftypeDate '- Тип на полето
-			.Attributes(ISAFFieldAttributeEnum.saflLocked) = True '- Заключено поле
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True '- Заключено поле
 		End With
 		olfields.Add(fld)
 		
@@ -303,8 +303,8 @@ Public Class ERPerson
 			.Name = "CODE" '- Име на полето
 			.FType = SAFDataType.saftypegString '- Тип на полето
 			.Size = 127 '- Размер
-			.Attributes(ISAFFieldAttributeEnum.saflNeedTranslate) = True
-			.Attributes(ISAFFieldAttributeEnum.saflLocked) = True '- Заключено поле
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRequired) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True '- Заключено поле
 			' CODE is unique and, through IsValid, required. OnUpdate may replace it with the
 			' linked employee's code.
 			.IndexType = IndexTypeEnum.IndexUnique '-Индекс 0-няма,1-уникален,2-клъстер,3-уникален и клъстер
@@ -316,7 +316,7 @@ Public Class ERPerson
 			.Name = "COUNTRYCODE" '- Име на полето 
 			.FType = SAFDataType.saftypegString '- Тип на полето
 			.Size = 3 '- Размер
-			.Attributes(ISAFFieldAttributeEnum.saflLocked) = True '- Заключено поле
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True '- Заключено поле
 		End With
 		olfields.Add(fld)
 		
@@ -324,7 +324,7 @@ Public Class ERPerson
 		With fld
 			.Name = "COUNTSOCIALSPAYMENT" '- Име на полето 
 			.FType = SAFDataType.saftypeBoolean '- Тип на полето
-			.Attributes(ISAFFieldAttributeEnum.saflLocked) = True '- Заключено поле
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True '- Заключено поле
 		End With
 		olfields.Add(fld)
 		
@@ -332,7 +332,7 @@ Public Class ERPerson
 		With fld
 			.Name = "DATEBIRTH" '- Име на полето 
 			.FType = SAFDataType.saftypeDate '- Тип на полето
-			.Attributes(ISAFFieldAttributeEnum.saflLocked) = True '- Заключено поле
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True '- Заключено поле
 		End With
 		olfields.Add(fld)
 		
@@ -340,7 +340,7 @@ Public Class ERPerson
 		With fld
 			.Name = "DESCRIPTION" '- Име на полето 
 			.FType = SAFDataType.saftypeMemo1 '- Тип на полето
-			.Attributes(ISAFFieldAttributeEnum.saflLocked) = True '- Заключено поле
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True '- Заключено поле
 		End With
 		olfields.Add(fld)
 		
@@ -349,8 +349,8 @@ Public Class ERPerson
 			.Name = "DXCODE" '- Име на полето
 			.FType = SAFDataType.saftypegString '- Тип на полето
 			.Size = 127 '- Размер
-			.Attributes(ISAFFieldAttributeEnum.saflNeedTranslate) = True
-			.Attributes(ISAFFieldAttributeEnum.saflLocked) = True '- Заключено поле
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRequired) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True '- Заключено поле
 			' DXCODE is unique but not required, because IsValid checks only Code.
 			.IndexType = IndexTypeEnum.IndexUnique '-Индекс 0-няма,1-уникален,2-клъстер,3-уникален и клъстер
 		End With
@@ -361,8 +361,8 @@ Public Class ERPerson
 			.Name = "E_MAIL" '- Име на полето
 			.FType = SAFDataType.saftypegString '- Тип на полето
 			.Size = 127 '- Размер
-			.Attributes(ISAFFieldAttributeEnum.saflNeedTranslate) = True
-			.Attributes(ISAFFieldAttributeEnum.saflLocked) = True '- Заключено поле
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRequired) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True '- Заключено поле
 		End With
 		olfields.Add(fld)
 		
@@ -370,7 +370,7 @@ Public Class ERPerson
 		With fld
 			.Name = "EMAILEDTS" '- Име на полето 
 			.FType = SAFDataType.saftypeDate '- Тип на полето
-			.Attributes(ISAFFieldAttributeEnum.saflLocked) = True '- Заключено поле
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True '- Заключено поле
 		End With
 		olfields.Add(fld)
 		
@@ -378,7 +378,7 @@ Public Class ERPerson
 		With fld
 			.Name = "EMPLFREEZEDATE" '- Име на полето 
 			.FType = SAFDataType.saftypeDate '- Тип на полето
-			.Attributes(ISAFFieldAttributeEnum.saflLocked) = True '- Заключено поле
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True '- Заключено поле
 		End With
 		olfields.Add(fld)
 		
@@ -387,8 +387,8 @@ Public Class ERPerson
 			.Name = "EMPLREGCODE" '- Име на полето
 			.FType = SAFDataType.saftypegString '- Тип на полето
 			.Size = 127 '- Размер
-			.Attributes(ISAFFieldAttributeEnum.saflNeedTranslate) = True
-			.Attributes(ISAFFieldAttributeEnum.saflLocked) = True '- Заключено поле
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRequired) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True '- Заключено поле
 		End With
 		olfields.Add(fld)
 		
@@ -399,7 +399,7 @@ Public Class ERPerson
 			.Name = "ERECORD_STATE" '- Име на полето 
 			.FType = SAFDataType.saftypegString '- Тип на полето
 			.Size = 1 '- Размер
-			.Attributes(ISAFFieldAttributeEnum.saflUpdated) = True '-обновяемо
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True '-обновяемо
 		End With
 		olfields.Add(fld)
 		
@@ -407,7 +407,7 @@ Public Class ERPerson
 		With fld
 			.Name = "EXPERIENCED" '- Име на полето 
 			.FType = SAFDataType.saftypeInteger '- Тип на полето
-			.Attributes(ISAFFieldAttributeEnum.saflLocked) = True '- Заключено поле
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True '- Заключено поле
 		End With
 		olfields.Add(fld)
 		
@@ -415,7 +415,7 @@ Public Class ERPerson
 		With fld
 			.Name = "EXPERIENCEEND" '- Име на полето 
 			.FType = SAFDataType.saftypeDate '- Тип на полето
-			.Attributes(ISAFFieldAttributeEnum.saflLocked) = True '- Заключено поле
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True '- Заключено поле
 		End With
 		olfields.Add(fld)
 		
@@ -423,7 +423,7 @@ Public Class ERPerson
 		With fld
 			.Name = "EXPERIENCEM" '- Име на полето 
 			.FType = SAFDataType.saftypeInteger '- Тип на полето
-			.Attributes(ISAFFieldAttributeEnum.saflLocked) = True '- Заключено поле
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True '- Заключено поле
 		End With
 		olfields.Add(fld)
 		
@@ -431,7 +431,7 @@ Public Class ERPerson
 		With fld
 			.Name = "EXPERIENCEY" '- Име на полето 
 			.FType = SAFDataType.saftypeInteger '- Тип на полето
-			.Attributes(ISAFFieldAttributeEnum.saflLocked) = True '- Заключено поле
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True '- Заключено поле
 		End With
 		olfields.Add(fld)
 		
@@ -440,8 +440,8 @@ Public Class ERPerson
 			.Name = "EXPORTCODE" '- Име на полето
 			.FType = SAFDataType.saftypegString '- Тип на полето
 			.Size = 127 '- Размер
-			.Attributes(ISAFFieldAttributeEnum.saflNeedTranslate) = True
-			.Attributes(ISAFFieldAttributeEnum.saflLocked) = True '- Заключено поле
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRequired) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True '- Заключено поле
 		End With
 		olfields.Add(fld)
 		
@@ -450,7 +450,7 @@ Public Class ERPerson
 			.Name = "FILELINK" '- Име на полето 
 			.FType = SAFDataType.saftypegString '- Тип на полето
 			.Size = 255 '- Размер
-			.Attributes(ISAFFieldAttributeEnum.saflLocked) = True '- Заключено поле
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True '- Заключено поле
 		End With
 		olfields.Add(fld)
 		
@@ -458,7 +458,7 @@ Public Class ERPerson
 		With fld
 			.Name = "ICDATEEXPIRY" '- Име на полето 
 			.FType = SAFDataType.saftypeDate '- Тип на полето
-			.Attributes(ISAFFieldAttributeEnum.saflLocked) = True '- Заключено поле
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True '- Заключено поле
 		End With
 		olfields.Add(fld)
 		
@@ -466,7 +466,7 @@ Public Class ERPerson
 		With fld
 			.Name = "ICDATEISSUE" '- Име на полето 
 			.FType = SAFDataType.saftypeDate '- Тип на полето
-			.Attributes(ISAFFieldAttributeEnum.saflLocked) = True '- Заключено поле
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True '- Заключено поле
 		End With
 		olfields.Add(fld)
 		
@@ -475,8 +475,8 @@ Public Class ERPerson
 			.Name = "ICISSUEDBY" '- Име на полето
 			.FType = SAFDataType.saftypegString '- Тип на полето
 			.Size = 127 '- Размер
-			.Attributes(ISAFFieldAttributeEnum.saflNeedTranslate) = True
-			.Attributes(ISAFFieldAttributeEnum.saflLocked) = True '- Заключено поле
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRequired) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True '- Заключено поле
 		End With
 		olfields.Add(fld)
 		
@@ -485,8 +485,8 @@ Public Class ERPerson
 			.Name = "ICNAME" '- Име на полето
 			.FType = SAFDataType.saftypegString '- Тип на полето
 			.Size = 127 '- Размер
-			.Attributes(ISAFFieldAttributeEnum.saflNeedTranslate) = True
-			.Attributes(ISAFFieldAttributeEnum.saflLocked) = True '- Заключено поле
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRequired) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True '- Заключено поле
 		End With
 		olfields.Add(fld)
 		
@@ -495,8 +495,8 @@ Public Class ERPerson
 			.Name = "ICNUMBER" '- Име на полето
 			.FType = SAFDataType.saftypegString '- Тип на полето
 			.Size = 127 '- Размер
-			.Attributes(ISAFFieldAttributeEnum.saflNeedTranslate) = True
-			.Attributes(ISAFFieldAttributeEnum.saflLocked) = True '- Заключено поле
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRequired) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True '- Заключено поле
 		End With
 		olfields.Add(fld)
 		
@@ -504,7 +504,7 @@ Public Class ERPerson
 		With fld
 			.Name = "ISFIRED" '- Име на полето 
 			.FType = SAFDataType.saftypeBoolean '- Тип на полето
-			.Attributes(ISAFFieldAttributeEnum.saflLocked) = True '- Заключено поле
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True '- Заключено поле
 		End With
 		olfields.Add(fld)
 		
@@ -515,7 +515,7 @@ Public Class ERPerson
 			' Boolean defaults are given as the text "TRUE". Of the boolean fields, only
 			' ISRESIDENT, ISTAXFREEINCOME and LABOURCONTRACT get a default.
 			.DefaultValue = "TRUE" '- Дефаулт стойност
-			.Attributes(ISAFFieldAttributeEnum.saflLocked) = True '- Заключено поле
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True '- Заключено поле
 		End With
 		olfields.Add(fld)
 		
@@ -524,7 +524,7 @@ Public Class ERPerson
 			.Name = "ISTAXFREEINCOME" '- Име на полето
 			.FType = SAFDataType.saftypeBoolean '- Тип на полето
 			.DefaultValue = "TRUE" '- Дефаулт стойност
-			.Attributes(ISAFFieldAttributeEnum.saflLocked) = True '- Заключено поле
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True '- Заключено поле
 		End With
 		olfields.Add(fld)
 		
@@ -533,8 +533,8 @@ Public Class ERPerson
 			.Name = "JOBCODE" '- Име на полето
 			.FType = SAFDataType.saftypegString '- Тип на полето
 			.Size = 127 '- Размер
-			.Attributes(ISAFFieldAttributeEnum.saflNeedTranslate) = True
-			.Attributes(ISAFFieldAttributeEnum.saflLocked) = True '- Заключено поле
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRequired) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True '- Заключено поле
 		End With
 		olfields.Add(fld)
 		
@@ -543,7 +543,7 @@ Public Class ERPerson
 			.Name = "LABOURCONTRACT" '- Име на полето
 			.FType = SAFDataType.saftypeBoolean '- Тип на полето
 			.DefaultValue = "TRUE" '- Дефаулт стойност
-			.Attributes(ISAFFieldAttributeEnum.saflLocked) = True '- Заключено поле
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True '- Заключено поле
 		End With
 		olfields.Add(fld)
 		
@@ -551,7 +551,7 @@ Public Class ERPerson
 		With fld
 			.Name = "NOPAYOUT" '- Име на полето 
 			.FType = SAFDataType.saftypeBoolean '- Тип на полето
-			.Attributes(ISAFFieldAttributeEnum.saflLocked) = True '- Заключено поле
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True '- Заключено поле
 		End With
 		olfields.Add(fld)
 		
@@ -559,7 +559,7 @@ Public Class ERPerson
 		With fld
 			.Name = "PAIDLEAVEWITHWAGES" '- Име на полето 
 			.FType = SAFDataType.saftypeBoolean '- Тип на полето
-			.Attributes(ISAFFieldAttributeEnum.saflLocked) = True '- Заключено поле
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True '- Заключено поле
 		End With
 		olfields.Add(fld)
 		
@@ -568,7 +568,7 @@ Public Class ERPerson
 			.Name = "RESIDENCEPERMITCNTR" '- Име на полето 
 			.FType = SAFDataType.saftypegString '- Тип на полето
 			.Size = 3 '- Размер
-			.Attributes(ISAFFieldAttributeEnum.saflLocked) = True '- Заключено поле
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True '- Заключено поле
 		End With
 		olfields.Add(fld)
 		
@@ -576,7 +576,7 @@ Public Class ERPerson
 		With fld
 			.Name = "RESIDENCEPERMITDATE" '- Име на полето 
 			.FType = SAFDataType.saftypeDate '- Тип на полето
-			.Attributes(ISAFFieldAttributeEnum.saflLocked) = True '- Заключено поле
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True '- Заключено поле
 		End With
 		olfields.Add(fld)
 		
@@ -585,7 +585,7 @@ Public Class ERPerson
 			.Name = "SEX" '- Име на полето 
 			.FType = SAFDataType.saftypegString '- Тип на полето
 			.Size = 1 '- Размер
-			.Attributes(ISAFFieldAttributeEnum.saflLocked) = True '- Заключено поле
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True '- Заключено поле
 		End With
 		olfields.Add(fld)
 		
@@ -593,7 +593,7 @@ Public Class ERPerson
 		With fld
 			.Name = "TARIFF" '- Име на полето 
 			.FType = SAFDataType.saftypeCurrency '- Тип на полето
-			.Attributes(ISAFFieldAttributeEnum.saflLocked) = True '- Заключено поле
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True '- Заключено поле
 		End With
 		olfields.Add(fld)
 		
@@ -602,7 +602,7 @@ Public Class ERPerson
 			.Name = "TARIFFTYPE" '- Име на полето 
 			.FType = SAFDataType.saftypegString '- Тип на полето
 			.Size = 1 '- Размер
-			.Attributes(ISAFFieldAttributeEnum.saflLocked) = True '- Заключено поле
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True '- Заключено поле
 		End With
 		olfields.Add(fld)
 		
@@ -610,7 +610,7 @@ Public Class ERPerson
 		With fld
 			.Name = "TRIALPERIODEND" '- Име на полето 
 			.FType = SAFDataType.saftypeDate '- Тип на полето
-			.Attributes(ISAFFieldAttributeEnum.saflLocked) = True '- Заключено поле
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True '- Заключено поле
 		End With
 		olfields.Add(fld)
 		
@@ -618,7 +618,7 @@ Public Class ERPerson
 		With fld
 			.Name = "TS" '- Име на полето
 			.FType = SAFDataType.saftypeDate '- Тип на полето
-			.Attributes(ISAFFieldAttributeEnum.saflUpdated) = True '-обновяемо
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True '-обновяемо
 		End With
 		olfields.Add(fld)
 		
@@ -627,8 +627,8 @@ Public Class ERPerson
 			.Name = "UNIONNAME" '- Име на полето
 			.FType = SAFDataType.saftypegString '- Тип на полето
 			.Size = 127 '- Размер
-			.Attributes(ISAFFieldAttributeEnum.saflNeedTranslate) = True
-			.Attributes(ISAFFieldAttributeEnum.saflLocked) = True '- Заключено поле
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRequired) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True '- Заключено поле
 		End With
 		olfields.Add(fld)
 		
@@ -637,8 +637,8 @@ Public Class ERPerson
 			.Name = "UNIONREGNO" '- Име на полето
 			.FType = SAFDataType.saftypegString '- Тип на полето
 			.Size = 127 '- Размер
-			.Attributes(ISAFFieldAttributeEnum.saflNeedTranslate) = True
-			.Attributes(ISAFFieldAttributeEnum.saflLocked) = True '- Заключено поле
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRequired) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True '- Заключено поле
 		End With
 		olfields.Add(fld)
 		
@@ -646,7 +646,7 @@ Public Class ERPerson
 		With fld
 			.Name = "VACATIONBEGIN" '- Име на полето 
 			.FType = SAFDataType.saftypeDate '- Тип на полето
-			.Attributes(ISAFFieldAttributeEnum.saflLocked) = True '- Заключено поле
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True '- Заключено поле
 		End With
 		olfields.Add(fld)
 		
@@ -654,7 +654,7 @@ Public Class ERPerson
 		With fld
 			.Name = "WORKBEGINDATE" '- Име на полето 
 			.FType = SAFDataType.saftypeDate '- Тип на полето
-			.Attributes(ISAFFieldAttributeEnum.saflLocked) = True '- Заключено поле
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True '- Заключено поле
 		End With
 		olfields.Add(fld)
 		
@@ -663,7 +663,7 @@ Public Class ERPerson
 			.Name = "WORKBEGINFILE" '- Име на полето 
 			.FType = SAFDataType.saftypegString '- Тип на полето
 			.Size = 255 '- Размер
-			.Attributes(ISAFFieldAttributeEnum.saflLocked) = True '- Заключено поле
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True '- Заключено поле
 		End With
 		olfields.Add(fld)
 		
@@ -672,8 +672,8 @@ Public Class ERPerson
 			.Name = "WORKBEGININFO" '- Име на полето
 			.FType = SAFDataType.saftypegString '- Тип на полето
 			.Size = 127 '- Размер
-			.Attributes(ISAFFieldAttributeEnum.saflNeedTranslate) = True
-			.Attributes(ISAFFieldAttributeEnum.saflLocked) = True '- Заключено поле
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRequired) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True '- Заключено поле
 		End With
 		olfields.Add(fld)
 		
@@ -681,7 +681,7 @@ Public Class ERPerson
 		With fld
 			.Name = "WORKDAYHOURS" '- Име на полето 
 			.FType = SAFDataType.saftypeDouble '- Тип на полето
-			.Attributes(ISAFFieldAttributeEnum.saflLocked) = True '- Заключено поле
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True '- Заключено поле
 		End With
 		olfields.Add(fld)
 		
@@ -690,8 +690,8 @@ Public Class ERPerson
 			.Name = "WORKDAYS" '- Име на полето
 			.FType = SAFDataType.saftypegString '- Тип на полето
 			.Size = 127 '- Размер
-			.Attributes(ISAFFieldAttributeEnum.saflNeedTranslate) = True
-			.Attributes(ISAFFieldAttributeEnum.saflLocked) = True '- Заключено поле
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRequired) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True '- Заключено поле
 		End With
 		olfields.Add(fld)
 		
@@ -699,7 +699,7 @@ Public Class ERPerson
 		With fld
 			.Name = "WORKENDDATE" '- Име на полето 
 			.FType = SAFDataType.saftypeDate '- Тип на полето
-			.Attributes(ISAFFieldAttributeEnum.saflLocked) = True '- Заключено поле
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True '- Заключено поле
 		End With
 		olfields.Add(fld)
 		
@@ -708,7 +708,7 @@ Public Class ERPerson
 			.Name = "WORKENDFILE" '- Име на полето 
 			.FType = SAFDataType.saftypegString '- Тип на полето
 			.Size = 255 '- Размер
-			.Attributes(ISAFFieldAttributeEnum.saflLocked) = True '- Заключено поле
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True '- Заключено поле
 		End With
 		olfields.Add(fld)
 		
@@ -717,8 +717,8 @@ Public Class ERPerson
 			.Name = "WORKENDINFO" '- Име на полето
 			.FType = SAFDataType.saftypegString '- Тип на полето
 			.Size = 127 '- Размер
-			.Attributes(ISAFFieldAttributeEnum.saflNeedTranslate) = True
-			.Attributes(ISAFFieldAttributeEnum.saflLocked) = True '- Заключено поле
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRequired) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True '- Заключено поле
 		End With
 		olfields.Add(fld)
 		
@@ -726,7 +726,7 @@ Public Class ERPerson
 		With fld
 			.Name = "WORKLOAD" '- Име на полето 
 			.FType = SAFDataType.saftypePercent '- Тип на полето
-			.Attributes(ISAFFieldAttributeEnum.saflLocked) = True '- Заключено поле
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True '- Заключено поле
 		End With
 		olfields.Add(fld)
 		
@@ -734,7 +734,7 @@ Public Class ERPerson
 		With fld
 			.Name = "WORKPERMITDATE" '- Име на полето 
 			.FType = SAFDataType.saftypeDate '- Тип на полето
-			.Attributes(ISAFFieldAttributeEnum.saflLocked) = True '- Заключено поле
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True '- Заключено поле
 		End With
 		olfields.Add(fld)
 		
@@ -743,8 +743,8 @@ Public Class ERPerson
 			.Name = "WORKTIMETYPE" '- Име на полето
 			.FType = SAFDataType.saftypegString '- Тип на полето
 			.Size = 127 '- Размер
-			.Attributes(ISAFFieldAttributeEnum.saflNeedTranslate) = True
-			.Attributes(ISAFFieldAttributeEnum.saflLocked) = True '- Заключено поле
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRequired) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True '- Заключено поле
 		End With
 		olfields.Add(fld)
 		
@@ -753,9 +753,9 @@ Public Class ERPerson
 		With fld
 			.Name = "IDEREMPLOYEE" '- Име на полето 
 			.FType = SAFDataType.saftypeLong '- Тип на полето
-			.Attributes(ISAFFieldAttributeEnum.saflUpdated) = True
-			.Attributes(ISAFFieldAttributeEnum.saflNullable) = True '- Може да бъде NULL
-			.IndexType = IndexTypeEnum.IndexAsc '-Индекс 0-няма,1-уникален,2-клъстер,3-уникален и клъстер
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True '- Може да бъде NULL
+			.IndexType = IndexTypeEnum.IndexNonUnique '-Индекс 0-няма,1-уникален,2-клъстер,3-уникален и клъстер
 		End With
 		olfields.Add(fld)
 		
@@ -763,8 +763,8 @@ Public Class ERPerson
 		With fld
 			.Name = "IDWRJOB" '- Име на полето 
 			.FType = SAFDataType.saftypeLong '- Тип на полето
-			.Attributes(ISAFFieldAttributeEnum.saflUpdated) = True
-			.Attributes(ISAFFieldAttributeEnum.saflNullable) = True '- Може да бъде NULL
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True '- Може да бъде NULL
 		End With
 		olfields.Add(fld)
 		
@@ -772,8 +772,8 @@ Public Class ERPerson
 		With fld
 			.Name = "IDERPOSITION" '- Име на полето 
 			.FType = SAFDataType.saftypeLong '- Тип на полето
-			.Attributes(ISAFFieldAttributeEnum.saflUpdated) = True
-			.Attributes(ISAFFieldAttributeEnum.saflNullable) = True '- Може да бъде NULL
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True '- Може да бъде NULL
 		End With
 		olfields.Add(fld)
 		
@@ -781,9 +781,9 @@ Public Class ERPerson
 		With fld
 			.Name = "IDERDIVISION" '- Име на полето 
 			.FType = SAFDataType.saftypeLong '- Тип на полето
-			.Attributes(ISAFFieldAttributeEnum.saflUpdated) = True
-			.Attributes(ISAFFieldAttributeEnum.saflNullable) = True '- Може да бъде NULL
-			.IndexType = IndexTypeEnum.IndexAsc '-Индекс 0-няма,1-уникален,2-клъстер,3-уникален и клъстер
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True '- Може да бъде NULL
+			.IndexType = IndexTypeEnum.IndexNonUnique '-Индекс 0-няма,1-уникален,2-клъстер,3-уникален и клъстер
 		End With
 		olfields.Add(fld)
 		
@@ -791,8 +791,8 @@ Public Class ERPerson
 		With fld
 			.Name = "IDWREDUCATION" '- Име на полето 
 			.FType = SAFDataType.saftypeLong '- Тип на полето
-			.Attributes(ISAFFieldAttributeEnum.saflUpdated) = True
-			.Attributes(ISAFFieldAttributeEnum.saflNullable) = True '- Може да бъде NULL
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True '- Може да бъде NULL
 		End With
 		olfields.Add(fld)
 		
@@ -800,8 +800,8 @@ Public Class ERPerson
 		With fld
 			.Name = "IDSAFFILE" '- Име на полето 
 			.FType = SAFDataType.saftypeLong '- Тип на полето
-			.Attributes(ISAFFieldAttributeEnum.saflUpdated) = True
-			.Attributes(ISAFFieldAttributeEnum.saflNullable) = True '- Може да бъде NULL
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True '- Може да бъде NULL
 		End With
 		olfields.Add(fld)
 		
@@ -809,9 +809,9 @@ Public Class ERPerson
 		With fld
 			.Name = "IDWORKER" '- Име на полето 
 			.FType = SAFDataType.saftypeLong '- Тип на полето
-			.Attributes(ISAFFieldAttributeEnum.saflUpdated) = True
-			.Attributes(ISAFFieldAttributeEnum.saflNullable) = True '- Може да бъде NULL
-			.IndexType = IndexTypeEnum.IndexAsc '-Индекс 0-няма,1-уникален,2-клъстер,3-уникален и клъстер
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True '- Може да бъде NULL
+			.IndexType = IndexTypeEnum.IndexNonUnique '-Индекс 0-няма,1-уникален,2-клъстер,3-уникален и клъстер
 		End With
 		olfields.Add(fld)
 		
@@ -819,8 +819,8 @@ Public Class ERPerson
 		With fld
 			.Name = "IDGAREGISTER1" '- Име на полето 
 			.FType = SAFDataType.saftypeLong '- Тип на полето
-			.Attributes(ISAFFieldAttributeEnum.saflUpdated) = True
-			.Attributes(ISAFFieldAttributeEnum.saflNullable) = True '- Може да бъде NULL
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True '- Може да бъде NULL
 		End With
 		olfields.Add(fld)
 		
@@ -828,8 +828,8 @@ Public Class ERPerson
 		With fld
 			.Name = "IDGAREGISTER2" '- Име на полето 
 			.FType = SAFDataType.saftypeLong '- Тип на полето
-			.Attributes(ISAFFieldAttributeEnum.saflUpdated) = True
-			.Attributes(ISAFFieldAttributeEnum.saflNullable) = True '- Може да бъде NULL
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True '- Може да бъде NULL
 		End With
 		olfields.Add(fld)
 		
@@ -837,8 +837,8 @@ Public Class ERPerson
 		With fld
 			.Name = "IDGAREGISTER3" '- Име на полето 
 			.FType = SAFDataType.saftypeLong '- Тип на полето
-			.Attributes(ISAFFieldAttributeEnum.saflUpdated) = True
-			.Attributes(ISAFFieldAttributeEnum.saflNullable) = True '- Може да бъде NULL
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True '- Може да бъде NULL
 		End With
 		olfields.Add(fld)
 		
@@ -846,8 +846,8 @@ Public Class ERPerson
 		With fld
 			.Name = "IDGAREGISTER4" '- Име на полето 
 			.FType = SAFDataType.saftypeLong '- Тип на полето
-			.Attributes(ISAFFieldAttributeEnum.saflUpdated) = True
-			.Attributes(ISAFFieldAttributeEnum.saflNullable) = True '- Може да бъде NULL
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True '- Може да бъде NULL
 		End With
 		olfields.Add(fld)
 		
@@ -855,8 +855,8 @@ Public Class ERPerson
 		With fld
 			.Name = "IDGAREGISTER5" '- Име на полето 
 			.FType = SAFDataType.saftypeLong '- Тип на полето
-			.Attributes(ISAFFieldAttributeEnum.saflUpdated) = True
-			.Attributes(ISAFFieldAttributeEnum.saflNullable) = True '- Може да бъде NULL
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True '- Може да бъде NULL
 		End With
 		olfields.Add(fld)
 		
@@ -864,8 +864,8 @@ Public Class ERPerson
 		With fld
 			.Name = "IDGBREGISTER1" '- Име на полето 
 			.FType = SAFDataType.saftypeLong '- Тип на полето
-			.Attributes(ISAFFieldAttributeEnum.saflUpdated) = True
-			.Attributes(ISAFFieldAttributeEnum.saflNullable) = True '- Може да бъде NULL
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True '- Може да бъде NULL
 		End With
 		olfields.Add(fld)
 		
@@ -873,8 +873,8 @@ Public Class ERPerson
 		With fld
 			.Name = "IDGBREGISTER2" '- Име на полето 
 			.FType = SAFDataType.saftypeLong '- Тип на полето
-			.Attributes(ISAFFieldAttributeEnum.saflUpdated) = True
-			.Attributes(ISAFFieldAttributeEnum.saflNullable) = True '- Може да бъде NULL
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True '- Може да бъде NULL
 		End With
 		olfields.Add(fld)
 		
@@ -882,8 +882,8 @@ Public Class ERPerson
 		With fld
 			.Name = "IDGBREGISTER3" '- Име на полето 
 			.FType = SAFDataType.saftypeLong '- Тип на полето
-			.Attributes(ISAFFieldAttributeEnum.saflUpdated) = True
-			.Attributes(ISAFFieldAttributeEnum.saflNullable) = True '- Може да бъде NULL
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True '- Може да бъде NULL
 		End With
 		olfields.Add(fld)
 		
@@ -891,8 +891,8 @@ Public Class ERPerson
 		With fld
 			.Name = "IDGBREGISTER4" '- Име на полето 
 			.FType = SAFDataType.saftypeLong '- Тип на полето
-			.Attributes(ISAFFieldAttributeEnum.saflUpdated) = True
-			.Attributes(ISAFFieldAttributeEnum.saflNullable) = True '- Може да бъде NULL
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True '- Може да бъде NULL
 		End With
 		olfields.Add(fld)
 		
@@ -900,8 +900,8 @@ Public Class ERPerson
 		With fld
 			.Name = "IDGBREGISTER5" '- Име на полето 
 			.FType = SAFDataType.saftypeLong '- Тип на полето
-			.Attributes(ISAFFieldAttributeEnum.saflUpdated) = True
-			.Attributes(ISAFFieldAttributeEnum.saflNullable) = True '- Може да бъде NULL
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True '- Може да бъде NULL
 		End With
 		olfields.Add(fld)
 		
@@ -909,9 +909,9 @@ Public Class ERPerson
 		With fld
 			.Name = "IDDRSTORE" '- Име на полето 
 			.FType = SAFDataType.saftypeLong '- Тип на полето
-			.Attributes(ISAFFieldAttributeEnum.saflUpdated) = True
-			.Attributes(ISAFFieldAttributeEnum.saflNullable) = True '- Може да бъде NULL
-			.IndexType = IndexTypeEnum.IndexAsc '-Индекс 0-няма,1-уникален,2-клъстер,3-уникален и клъстер
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True '- Може да бъде NULL
+			.IndexType = IndexTypeEnum.IndexNonUnique '-Индекс 0-няма,1-уникален,2-клъстер,3-уникален и клъстер
 		End With
 		olfields.Add(fld)
 		
@@ -919,9 +919,9 @@ Public Class ERPerson
 		With fld
 			.Name = "IDGRDEPARTMENT" '- Име на полето 
 			.FType = SAFDataType.saftypeLong '- Тип на полето
-			.Attributes(ISAFFieldAttributeEnum.saflUpdated) = True
-			.Attributes(ISAFFieldAttributeEnum.saflNullable) = True '- Може да бъде NULL
-			.IndexType = IndexTypeEnum.IndexAsc '-Индекс 0-няма,1-уникален,2-клъстер,3-уникален и клъстер
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True '- Може да бъде NULL
+			.IndexType = IndexTypeEnum.IndexNonUnique '-Индекс 0-няма,1-уникален,2-клъстер,3-уникален и клъстер
 		End With
 		olfields.Add(fld)
 		
@@ -929,9 +929,9 @@ Public Class ERPerson
 		With fld
 			.Name = "IDGRPROJECT" '- Име на полето 
 			.FType = SAFDataType.saftypeLong '- Тип на полето
-			.Attributes(ISAFFieldAttributeEnum.saflUpdated) = True
-			.Attributes(ISAFFieldAttributeEnum.saflNullable) = True '- Може да бъде NULL
-			.IndexType = IndexTypeEnum.IndexAsc '-Индекс 0-няма,1-уникален,2-клъстер,3-уникален и клъстер
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True '- Може да бъде NULL
+			.IndexType = IndexTypeEnum.IndexNonUnique '-Индекс 0-няма,1-уникален,2-клъстер,3-уникален и клъстер
 		End With
 		olfields.Add(fld)
 		
@@ -939,9 +939,9 @@ Public Class ERPerson
 		With fld
 			.Name = "IDEXPENSEACCOUNT" '- Име на полето 
 			.FType = SAFDataType.saftypeLong '- Тип на полето
-			.Attributes(ISAFFieldAttributeEnum.saflUpdated) = True
-			.Attributes(ISAFFieldAttributeEnum.saflNullable) = True '- Може да бъде NULL
-			.IndexType = IndexTypeEnum.IndexAsc '-Индекс 0-няма,1-уникален,2-клъстер,3-уникален и клъстер
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True '- Може да бъде NULL
+			.IndexType = IndexTypeEnum.IndexNonUnique '-Индекс 0-няма,1-уникален,2-клъстер,3-уникален и клъстер
 		End With
 		olfields.Add(fld)
 		
@@ -949,9 +949,9 @@ Public Class ERPerson
 		With fld
 			.Name = "IDGRCOMPANY" '- Име на полето 
 			.FType = SAFDataType.saftypeLong '- Тип на полето
-			.Attributes(ISAFFieldAttributeEnum.saflUpdated) = True
-			.Attributes(ISAFFieldAttributeEnum.saflNullable) = True '- Може да бъде NULL
-			.IndexType = IndexTypeEnum.IndexAsc '-Индекс 0-няма,1-уникален,2-клъстер,3-уникален и клъстер
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True '- Може да бъде NULL
+			.IndexType = IndexTypeEnum.IndexNonUnique '-Индекс 0-няма,1-уникален,2-клъстер,3-уникален и клъстер
 		End With
 		olfields.Add(fld)
 		
@@ -959,8 +959,8 @@ Public Class ERPerson
 		With fld
 			.Name = "IDGRBANK" '- Име на полето 
 			.FType = SAFDataType.saftypeLong '- Тип на полето
-			.Attributes(ISAFFieldAttributeEnum.saflUpdated) = True
-			.Attributes(ISAFFieldAttributeEnum.saflNullable) = True '- Може да бъде NULL
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True '- Може да бъде NULL
 		End With
 		olfields.Add(fld)
 		
@@ -968,8 +968,8 @@ Public Class ERPerson
 		With fld
 			.Name = "IDGRBANK2" '- Име на полето 
 			.FType = SAFDataType.saftypeLong '- Тип на полето
-			.Attributes(ISAFFieldAttributeEnum.saflUpdated) = True
-			.Attributes(ISAFFieldAttributeEnum.saflNullable) = True '- Може да бъде NULL
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True '- Може да бъде NULL
 		End With
 		olfields.Add(fld)
 		
@@ -977,8 +977,8 @@ Public Class ERPerson
 		With fld
 			.Name = "IDGRBANK3" '- Име на полето 
 			.FType = SAFDataType.saftypeLong '- Тип на полето
-			.Attributes(ISAFFieldAttributeEnum.saflUpdated) = True
-			.Attributes(ISAFFieldAttributeEnum.saflNullable) = True '- Може да бъде NULL
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True '- Може да бъде NULL
 		End With
 		olfields.Add(fld)
 		
@@ -986,8 +986,8 @@ Public Class ERPerson
 		With fld
 			.Name = "IDWRSCHEDULE" '- Име на полето 
 			.FType = SAFDataType.saftypeLong '- Тип на полето
-			.Attributes(ISAFFieldAttributeEnum.saflUpdated) = True
-			.Attributes(ISAFFieldAttributeEnum.saflNullable) = True '- Може да бъде NULL
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True '- Може да бъде NULL
 		End With
 		olfields.Add(fld)
 		
@@ -995,8 +995,8 @@ Public Class ERPerson
 		With fld
 			.Name = "IDEREMPLOYMENTACT" '- Име на полето 
 			.FType = SAFDataType.saftypeLong '- Тип на полето
-			.Attributes(ISAFFieldAttributeEnum.saflUpdated) = True
-			.Attributes(ISAFFieldAttributeEnum.saflNullable) = True '- Може да бъде NULL
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True '- Може да бъде NULL
 		End With
 		olfields.Add(fld)
 		
@@ -1004,9 +1004,9 @@ Public Class ERPerson
 		With fld
 			.Name = "IDEREMPLFREEZE" '- Име на полето 
 			.FType = SAFDataType.saftypeLong '- Тип на полето
-			.Attributes(ISAFFieldAttributeEnum.saflUpdated) = True
-			.Attributes(ISAFFieldAttributeEnum.saflNullable) = True '- Може да бъде NULL
-			.IndexType = IndexTypeEnum.IndexAsc '-Индекс 0-няма,1-уникален,2-клъстер,3-уникален и клъстер
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True '- Може да бъде NULL
+			.IndexType = IndexTypeEnum.IndexNonUnique '-Индекс 0-няма,1-уникален,2-клъстер,3-уникален и клъстер
 		End With
 		olfields.Add(fld)
 		
@@ -1014,8 +1014,8 @@ Public Class ERPerson
 		With fld
 			.Name = "IDWRPAYHOLDBACK" '- Име на полето 
 			.FType = SAFDataType.saftypeLong '- Тип на полето
-			.Attributes(ISAFFieldAttributeEnum.saflUpdated) = True
-			.Attributes(ISAFFieldAttributeEnum.saflNullable) = True '- Може да бъде NULL
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True '- Може да бъде NULL
 		End With
 		olfields.Add(fld)
 		
@@ -1023,8 +1023,8 @@ Public Class ERPerson
 		With fld
 			.Name = "IDWRPAYHOLDBACK2" '- Име на полето 
 			.FType = SAFDataType.saftypeLong '- Тип на полето
-			.Attributes(ISAFFieldAttributeEnum.saflUpdated) = True
-			.Attributes(ISAFFieldAttributeEnum.saflNullable) = True '- Може да бъде NULL
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True '- Може да бъде NULL
 		End With
 		olfields.Add(fld)
 		
@@ -1032,8 +1032,8 @@ Public Class ERPerson
 		With fld
 			.Name = "IDWRPAYHOLDBACK3" '- Име на полето 
 			.FType = SAFDataType.saftypeLong '- Тип на полето
-			.Attributes(ISAFFieldAttributeEnum.saflUpdated) = True
-			.Attributes(ISAFFieldAttributeEnum.saflNullable) = True '- Може да бъде NULL
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True '- Може да бъде NULL
 		End With
 		olfields.Add(fld)
 		
@@ -1058,7 +1058,7 @@ Public Class ERPerson
 			.Name = "WRJOB" '- Име на полето
 			.FType = SAFDataType.saftypeObject '- Тип на полето
 			.LinkObject = "WRJOB" '- Име на обекта към който сочи
-			.LinkAttributes = LinkAttributeEnum.linkCalculated '- Аттрибут на линка
+			.LinkAttributes = LinkAttributeEnum.LinkForward '- Аттрибут на линка
 			.LinkQuery = "ID=<?>" '- Задължителен Query
 			With .LinkProperty
 				.Name = "ID"
@@ -1073,9 +1073,9 @@ Public Class ERPerson
 		With fld
 			.Name = "ERJOB" '- Име на полето
 			.FType = SAFDataType.saftypeObject '- Тип на полето
-			.Attributes(ISAFFieldAttributeEnum.saflPrimary) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRetrieveOnly) = True
 			.LinkObject = "ERJOB" '- Име на обекта към който сочи
-			.LinkAttributes = LinkAttributeEnum.linkCalculated '- Аттрибут на линка
+			.LinkAttributes = LinkAttributeEnum.LinkForward '- Аттрибут на линка
 			.LinkQuery = "ID=<?>" '- Задължителен Query
 			With .LinkProperty
 				.Name = "ID"
@@ -1089,7 +1089,7 @@ Public Class ERPerson
 			.Name = "ERPOSITION" '- Име на полето
 			.FType = SAFDataType.saftypeObject '- Тип на полето
 			.LinkObject = "ERPOSITION" '- Име на обекта към който сочи
-			.LinkAttributes = LinkAttributeEnum.linkCalculated '- Аттрибут на линка
+			.LinkAttributes = LinkAttributeEnum.LinkForward '- Аттрибут на линка
 			.LinkQuery = "ID=<?>" '- Задължителен Query
 			With .LinkProperty
 				.Name = "ID"
@@ -1121,7 +1121,7 @@ Public Class ERPerson
 			.Name = "ERDIVISION" '- Име на полето
 			.FType = SAFDataType.saftypeObject '- Тип на полето
 			.LinkObject = "ERDIVISION" '- Име на обекта към който сочи
-			.LinkAttributes = LinkAttributeEnum.linkCalculated '- Аттрибут на линка
+			.LinkAttributes = LinkAttributeEnum.LinkForward '- Аттрибут на линка
 			.LinkQuery = "ID=<?>" '- Задължителен Query
 			With .LinkProperty
 				.Name = "ID"
@@ -1135,9 +1135,9 @@ Public Class ERPerson
 		With fld
 			.Name = "WRDIVISION" '- Име на полето
 			.FType = SAFDataType.saftypeObject '- Тип на полето
-			.Attributes(ISAFFieldAttributeEnum.saflPrimary) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRetrieveOnly) = True
 			.LinkObject = "WRDIVISION" '- Име на обекта към който сочи
-			.LinkAttributes = LinkAttributeEnum.linkCalculated '- Аттрибут на линка
+			.LinkAttributes = LinkAttributeEnum.LinkForward '- Аттрибут на линка
 			.LinkQuery = "ID=<?>" '- Задължителен Query
 			With .LinkProperty
 				.Name = "ID"
@@ -1263,7 +1263,7 @@ Public Class ERPerson
 			.Name = "WREDUCATION" '- Име на полето
 			.FType = SAFDataType.saftypeObject '- Тип на полето
 			.LinkObject = "WREDUCATION" '- Име на обекта към който сочи
-			.LinkAttributes = LinkAttributeEnum.linkCalculated '- Аттрибут на линка
+			.LinkAttributes = LinkAttributeEnum.LinkForward '- Аттрибут на линка
 			.LinkQuery = "ID=<?>" '- Задължителен Query
 			With .LinkProperty
 				.Name = "ID"
@@ -1277,7 +1277,7 @@ Public Class ERPerson
 			.Name = "SAFFILE" '- Име на полето
 			.FType = SAFDataType.saftypeObject '- Тип на полето
 			.LinkObject = "SAFFILE" '- Име на обекта към който сочи
-			.LinkAttributes = LinkAttributeEnum.linkCalculated '- Аттрибут на линка
+			.LinkAttributes = LinkAttributeEnum.LinkForward '- Аттрибут на линка
 			.LinkQuery = "ID=<?>" '- Задължителен Query
 			With .LinkProperty
 				.Name = "ID"
@@ -1335,7 +1335,7 @@ Public Class ERPerson
 			.Name = "WDOCUMENTROW" '- Име на полето
 			.FType = SAFDataType.saftypeObject '- Тип на полето
 			.LinkObject = "WDOCUMENTROW" '- Име на обекта към който сочи
-			.LinkAttributes = LinkAttributeEnum.linkEmbeded '- Аттрибут на линка
+			.LinkAttributes = LinkAttributeEnum.LinkReverse '- Аттрибут на линка
 			.LinkQuery = "IDWRPERSON=<?>" '- Задължителен Query
 			With .LinkProperty
 				.Name = "IDWRPERSON"
@@ -1351,7 +1351,7 @@ Public Class ERPerson
 			.Name = "WORKER" '- Име на полето
 			.FType = SAFDataType.saftypeObject '- Тип на полето
 			.LinkObject = "EREMPLOYEE" '- Име на обекта към който сочи
-			.LinkAttributes = LinkAttributeEnum.linkCalculated '- Аттрибут на линка
+			.LinkAttributes = LinkAttributeEnum.LinkForward '- Аттрибут на линка
 			.LinkQuery = "ID=<?>" '- Задължителен Query
 			With .LinkProperty
 				.Name = "ID"
@@ -1407,7 +1407,7 @@ Public Class ERPerson
 			.Name = "GAREGISTER1" '- Име на полето
 			.FType = SAFDataType.saftypeObject '- Тип на полето
 			.LinkObject = "GAREGISTER1" '- Име на обекта към който сочи
-			.LinkAttributes = LinkAttributeEnum.linkCalculated '- Аттрибут на линка
+			.LinkAttributes = LinkAttributeEnum.LinkForward '- Аттрибут на линка
 			.LinkQuery = "ID=<?>" '- Задължителен Query
 			With .LinkProperty
 				.Name = "ID"
@@ -1421,7 +1421,7 @@ Public Class ERPerson
 			.Name = "GAREGISTER2" '- Име на полето
 			.FType = SAFDataType.saftypeObject '- Тип на полето
 			.LinkObject = "GAREGISTER2" '- Име на обекта към който сочи
-			.LinkAttributes = LinkAttributeEnum.linkCalculated '- Аттрибут на линка
+			.LinkAttributes = LinkAttributeEnum.LinkForward '- Аттрибут на линка
 			.LinkQuery = "ID=<?>" '- Задължителен Query
 			With .LinkProperty
 				.Name = "ID"
@@ -1435,7 +1435,7 @@ Public Class ERPerson
 			.Name = "GAREGISTER3" '- Име на полето
 			.FType = SAFDataType.saftypeObject '- Тип на полето
 			.LinkObject = "GAREGISTER3" '- Име на обекта към който сочи
-			.LinkAttributes = LinkAttributeEnum.linkCalculated '- Аттрибут на линка
+			.LinkAttributes = LinkAttributeEnum.LinkForward '- Аттрибут на линка
 			.LinkQuery = "ID=<?>" '- Задължителен Query
 			With .LinkProperty
 				.Name = "ID"
@@ -1449,7 +1449,7 @@ Public Class ERPerson
 			.Name = "GAREGISTER4" '- Име на полето
 			.FType = SAFDataType.saftypeObject '- Тип на полето
 			.LinkObject = "GAREGISTER4" '- Име на обекта към който сочи
-			.LinkAttributes = LinkAttributeEnum.linkCalculated '- Аттрибут на линка
+			.LinkAttributes = LinkAttributeEnum.LinkForward '- Аттрибут на линка
 			.LinkQuery = "ID=<?>" '- Задължителен Query
 			With .LinkProperty
 				.Name = "ID"
@@ -1463,7 +1463,7 @@ Public Class ERPerson
 			.Name = "GAREGISTER5" '- Име на полето
 			.FType = SAFDataType.saftypeObject '- Тип на полето
 			.LinkObject = "GAREGISTER5" '- Име на обекта към който сочи
-			.LinkAttributes = LinkAttributeEnum.linkCalculated '- Аттрибут на линка
+			.LinkAttributes = LinkAttributeEnum.LinkForward '- Аттрибут на линка
 			.LinkQuery = "ID=<?>" '- Задължителен Query
 			With .LinkProperty
 				.Name = "ID"
@@ -1477,7 +1477,7 @@ Public Class ERPerson
 			.Name = "GBREGISTER1" '- Име на полето
 			.FType = SAFDataType.saftypeObject '- Тип на полето
 			.LinkObject = "GBREGISTER1" '- Име на обекта към който сочи
-			.LinkAttributes = LinkAttributeEnum.linkCalculated '- Аттрибут на линка
+			.LinkAttributes = LinkAttributeEnum.LinkForward '- Аттрибут на линка
 			.LinkQuery = "ID=<?>" '- Задължителен Query
 			With .LinkProperty
 				.Name = "ID"
@@ -1491,7 +1491,7 @@ Public Class ERPerson
 			.Name = "GBREGISTER2" '- Име на полето
 			.FType = SAFDataType.saftypeObject '- Тип на полето
 			.LinkObject = "GBREGISTER2" '- Име на обекта към който сочи
-			.LinkAttributes = LinkAttributeEnum.linkCalculated '- Аттрибут на линка
+			.LinkAttributes = LinkAttributeEnum.LinkForward '- Аттрибут на линка
 			.LinkQuery = "ID=<?>" '- Задължителен Query
 			With .LinkProperty
 				.Name = "ID"
@@ -1505,7 +1505,7 @@ Public Class ERPerson
 			.Name = "GBREGISTER3" '- Име на полето
 			.FType = SAFDataType.saftypeObject '- Тип на полето
 			.LinkObject = "GBREGISTER3" '- Име на обекта към който сочи
-			.LinkAttributes = LinkAttributeEnum.linkCalculated '- Аттрибут на линка
+			.LinkAttributes = LinkAttributeEnum.LinkForward '- Аттрибут на линка
 			.LinkQuery = "ID=<?>" '- Задължителен Query
 			With .LinkProperty
 				.Name = "ID"
@@ -1519,7 +1519,7 @@ Public Class ERPerson
 			.Name = "GBREGISTER4" '- Име на полето
 			.FType = SAFDataType.saftypeObject '- Тип на полето
 			.LinkObject = "GBREGISTER4" '- Име на обекта към който сочи
-			.LinkAttributes = LinkAttributeEnum.linkCalculated '- Аттрибут на линка
+			.LinkAttributes = LinkAttributeEnum.LinkForward '- Аттрибут на линка
 			.LinkQuery = "ID=<?>" '- Задължителен Query
 			With .LinkProperty
 				.Name = "ID"
@@ -1533,7 +1533,7 @@ Public Class ERPerson
 			.Name = "GBREGISTER5" '- Име на полето
 			.FType = SAFDataType.saftypeObject '- Тип на полето
 			.LinkObject = "GBREGISTER5" '- Име на обекта към който сочи
-			.LinkAttributes = LinkAttributeEnum.linkCalculated '- Аттрибут на линка
+			.LinkAttributes = LinkAttributeEnum.LinkForward '- Аттрибут на линка
 			.LinkQuery = "ID=<?>" '- Задължителен Query
 			With .LinkProperty
 				.Name = "ID"
@@ -1547,7 +1547,7 @@ Public Class ERPerson
 			.Name = "DRSTORE" '- Име на полето
 			.FType = SAFDataType.saftypeObject '- Тип на полето
 			.LinkObject = "DRSTORE" '- Име на обекта към който сочи
-			.LinkAttributes = LinkAttributeEnum.linkCalculated '- Аттрибут на линка
+			.LinkAttributes = LinkAttributeEnum.LinkForward '- Аттрибут на линка
 			.LinkQuery = "ID=<?>" '- Задължителен Query
 			With .LinkProperty
 				.Name = "ID"
@@ -1561,7 +1561,7 @@ Public Class ERPerson
 			.Name = "GRDEPARTMENT" '- Име на полето
 			.FType = SAFDataType.saftypeObject '- Тип на полето
 			.LinkObject = "GRDEPARTMENT" '- Име на обекта към който сочи
-			.LinkAttributes = LinkAttributeEnum.linkCalculated '- Аттрибут на линка
+			.LinkAttributes = LinkAttributeEnum.LinkForward '- Аттрибут на линка
 			.LinkQuery = "ID=<?>" '- Задължителен Query
 			With .LinkProperty
 				.Name = "ID"
@@ -1575,7 +1575,7 @@ Public Class ERPerson
 			.Name = "GRPROJECT" '- Име на полето
 			.FType = SAFDataType.saftypeObject '- Тип на полето
 			.LinkObject = "GRPROJECT" '- Име на обекта към който сочи
-			.LinkAttributes = LinkAttributeEnum.linkCalculated '- Аттрибут на линка
+			.LinkAttributes = LinkAttributeEnum.LinkForward '- Аттрибут на линка
 			.LinkQuery = "ID=<?>" '- Задължителен Query
 			With .LinkProperty
 				.Name = "ID"
@@ -1590,7 +1590,7 @@ Public Class ERPerson
 			.Name = "EXPENSEACCOUNT" '- Име на полето
 			.FType = SAFDataType.saftypeObject '- Тип на полето
 			.LinkObject = "BRACCOUNT" '- Име на обекта към който сочи
-			.LinkAttributes = LinkAttributeEnum.linkCalculated '- Аттрибут на линка
+			.LinkAttributes = LinkAttributeEnum.LinkForward '- Аттрибут на линка
 			.LinkQuery = "ID=<?>" '- Задължителен Query
 			With .LinkProperty
 				.Name = "ID"
@@ -1604,7 +1604,7 @@ Public Class ERPerson
 			.Name = "GRCOMPANY" '- Име на полето
 			.FType = SAFDataType.saftypeObject '- Тип на полето
 			.LinkObject = "GRCOMPANY" '- Име на обекта към който сочи
-			.LinkAttributes = LinkAttributeEnum.linkCalculated '- Аттрибут на линка
+			.LinkAttributes = LinkAttributeEnum.LinkForward '- Аттрибут на линка
 			.LinkQuery = "ID=<?>" '- Задължителен Query
 			With .LinkProperty
 				.Name = "ID"
@@ -1618,7 +1618,7 @@ Public Class ERPerson
 			.Name = "GRBANK" '- Име на полето
 			.FType = SAFDataType.saftypeObject '- Тип на полето
 			.LinkObject = "GRBANK" '- Име на обекта към който сочи
-			.LinkAttributes = LinkAttributeEnum.linkCalculated '- Аттрибут на линка
+			.LinkAttributes = LinkAttributeEnum.LinkForward '- Аттрибут на линка
 			.LinkQuery = "ID=<?>" '- Задължителен Query
 			With .LinkProperty
 				.Name = "ID"
@@ -1634,7 +1634,7 @@ Public Class ERPerson
 			.Name = "GRBANK2" '- Име на полето
 			.FType = SAFDataType.saftypeObject '- Тип на полето
 			.LinkObject = "GRBANK" '- Име на обекта към който сочи
-			.LinkAttributes = LinkAttributeEnum.linkCalculated '- Аттрибут на линка
+			.LinkAttributes = LinkAttributeEnum.LinkForward '- Аттрибут на линка
 			.LinkQuery = "ID=<?>" '- Задължителен Query
 			With .LinkProperty
 				.Name = "ID"
@@ -1648,7 +1648,7 @@ Public Class ERPerson
 			.Name = "GRBANK3" '- Име на полето
 			.FType = SAFDataType.saftypeObject '- Тип на полето
 			.LinkObject = "GRBANK" '- Име на обекта към който сочи
-			.LinkAttributes = LinkAttributeEnum.linkCalculated '- Аттрибут на линка
+			.LinkAttributes = LinkAttributeEnum.LinkForward '- Аттрибут на линка
 			.LinkQuery = "ID=<?>" '- Задължителен Query
 			With .LinkProperty
 				.Name = "ID"
@@ -1662,7 +1662,7 @@ Public Class ERPerson
 			.Name = "WRSCHEDULE" '- Име на полето
 			.FType = SAFDataType.saftypeObject '- Тип на полето
 			.LinkObject = "WRSCHEDULE" '- Име на обекта към който сочи
-			.LinkAttributes = LinkAttributeEnum.linkCalculated '- Аттрибут на линка
+			.LinkAttributes = LinkAttributeEnum.LinkForward '- Аттрибут на линка
 			.LinkQuery = "ID=<?>" '- Задължителен Query
 			With .LinkProperty
 				.Name = "ID"
@@ -1690,7 +1690,7 @@ Public Class ERPerson
 			.Name = "WRSCHEDULEPERSON" '- Име на полето
 			.FType = SAFDataType.saftypeObject '- Тип на полето
 			.LinkObject = "WRSCHEDULEPERSON" '- Име на обекта към който сочи
-			.LinkAttributes = LinkAttributeEnum.linkEmbeded '- Аттрибут на линка
+			.LinkAttributes = LinkAttributeEnum.LinkReverse '- Аттрибут на линка
 			.LinkQuery = "IDWRPERSON=<?>" '- Задължителен Query
 			With .LinkProperty
 				.Name = "IDWRPERSON"
@@ -1704,7 +1704,7 @@ Public Class ERPerson
 			.Name = "WRSCHEDULEREC" '- Име на полето
 			.FType = SAFDataType.saftypeObject '- Тип на полето
 			.LinkObject = "WRSCHEDULEREC" '- Име на обекта към който сочи
-			.LinkAttributes = LinkAttributeEnum.linkEmbeded '- Аттрибут на линка
+			.LinkAttributes = LinkAttributeEnum.LinkReverse '- Аттрибут на линка
 			.LinkQuery = "IDWRPERSON=<?>" '- Задължителен Query
 			With .LinkProperty
 				.Name = "IDWRPERSON"
@@ -1718,7 +1718,7 @@ Public Class ERPerson
 			.Name = "EREMPLOYMENTACT" '- Име на полето
 			.FType = SAFDataType.saftypeObject '- Тип на полето
 			.LinkObject = "EREMPLOYMENTACT" '- Име на обекта към който сочи
-			.LinkAttributes = LinkAttributeEnum.linkCalculated '- Аттрибут на линка
+			.LinkAttributes = LinkAttributeEnum.LinkForward '- Аттрибут на линка
 			.LinkQuery = "ID=<?>" '- Задължителен Query
 			With .LinkProperty
 				.Name = "ID"
@@ -1732,7 +1732,7 @@ Public Class ERPerson
 			.Name = "EREMPLFREEZE" '- Име на полето
 			.FType = SAFDataType.saftypeObject '- Тип на полето
 			.LinkObject = "EREMPLFREEZE" '- Име на обекта към който сочи
-			.LinkAttributes = LinkAttributeEnum.linkCalculated '- Аттрибут на линка
+			.LinkAttributes = LinkAttributeEnum.LinkForward '- Аттрибут на линка
 			.LinkQuery = "ID=<?>" '- Задължителен Query
 			With .LinkProperty
 				.Name = "ID"
@@ -1746,9 +1746,9 @@ Public Class ERPerson
 		With fld
 			.Name = "WRPOSITION" '- Име на полето
 			.FType = SAFDataType.saftypeObject '- Тип на полето
-			.Attributes(ISAFFieldAttributeEnum.saflPrimary) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRetrieveOnly) = True
 			.LinkObject = "WRPOSITION" '- Име на обекта към който сочи
-			.LinkAttributes = LinkAttributeEnum.linkCalculated '- Аттрибут на линка
+			.LinkAttributes = LinkAttributeEnum.LinkForward '- Аттрибут на линка
 			.LinkQuery = "ID=<?>" '- Задължителен Query
 			With .LinkProperty
 				.Name = "ID"
@@ -1762,9 +1762,9 @@ Public Class ERPerson
 		With fld
 			.Name = "WREMPLFREEZE" '- Име на полето
 			.FType = SAFDataType.saftypeObject '- Тип на полето
-			.Attributes(ISAFFieldAttributeEnum.saflPrimary) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRetrieveOnly) = True
 			.LinkObject = "WREMPLFREEZE" '- Име на обекта към който сочи
-			.LinkAttributes = LinkAttributeEnum.linkCalculated '- Аттрибут на линка
+			.LinkAttributes = LinkAttributeEnum.LinkForward '- Аттрибут на линка
 			.LinkQuery = "ID=<?>" '- Задължителен Query
 			With .LinkProperty
 				.Name = "ID"
@@ -1778,9 +1778,9 @@ Public Class ERPerson
 		With fld
 			.Name = "WREMPLOYMENTACT" '- Име на полето
 			.FType = SAFDataType.saftypeObject '- Тип на полето
-			.Attributes(ISAFFieldAttributeEnum.saflPrimary) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRetrieveOnly) = True
 			.LinkObject = "WREMPLOYMENTACT" '- Име на обекта към който сочи
-			.LinkAttributes = LinkAttributeEnum.linkCalculated '- Аттрибут на линка
+			.LinkAttributes = LinkAttributeEnum.LinkForward '- Аттрибут на линка
 			.LinkQuery = "ID=<?>" '- Задължителен Query
 			With .LinkProperty
 				.Name = "ID"
@@ -1794,7 +1794,7 @@ Public Class ERPerson
 			.Name = "WRPAYHOLDBACK" '- Име на полето
 			.FType = SAFDataType.saftypeObject '- Тип на полето
 			.LinkObject = "WRPAYHOLDBACK" '- Име на обекта към който сочи
-			.LinkAttributes = LinkAttributeEnum.linkCalculated '- Аттрибут на линка
+			.LinkAttributes = LinkAttributeEnum.LinkForward '- Аттрибут на линка
 			.LinkQuery = "ID=<?>" '- Задължителен Query
 			With .LinkProperty
 				.Name = "ID"
@@ -1810,7 +1810,7 @@ Public Class ERPerson
 			.Name = "WRPAYHOLDBACK2" '- Име на полето
 			.FType = SAFDataType.saftypeObject '- Тип на полето
 			.LinkObject = "WRPAYHOLDBACK" '- Име на обекта към който сочи
-			.LinkAttributes = LinkAttributeEnum.linkCalculated '- Аттрибут на линка
+			.LinkAttributes = LinkAttributeEnum.LinkForward '- Аттрибут на линка
 			.LinkQuery = "ID=<?>" '- Задължителен Query
 			With .LinkProperty
 				.Name = "ID"
@@ -1824,7 +1824,7 @@ Public Class ERPerson
 			.Name = "WRPAYHOLDBACK3" '- Име на полето
 			.FType = SAFDataType.saftypeObject '- Тип на полето
 			.LinkObject = "WRPAYHOLDBACK" '- Име на обекта към който сочи
-			.LinkAttributes = LinkAttributeEnum.linkCalculated '- Аттрибут на линка
+			.LinkAttributes = LinkAttributeEnum.LinkForward '- Аттрибут на линка
 			.LinkQuery = "ID=<?>" '- Задължителен Query
 			With .LinkProperty
 				.Name = "ID"
@@ -1861,14 +1861,14 @@ Public Class ERPerson
 		End With
 		olfields.Add(fld)
 		
-		' The _WRPERSON fields repeat links to objects above with saflPrimary set. Here
+		' The _WRPERSON fields repeat links to objects above with SAFFieldAttributeRetrieveOnly set. Here
 		' WRPERSONWORK uses linkMultiField2, where the earlier WRPERSONWORK field uses
 		' linkMultiField.
 		fld = olfields.NewField()
 		With fld
 			.Name = "WRPERSONWORK_WRPERSON" '- Име на полето
 			.FType = SAFDataType.saftypeObject '- Тип на полето
-			.Attributes(ISAFFieldAttributeEnum.saflPrimary) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRetrieveOnly) = True
 			.LinkObject = "WRPERSONWORK" '- Име на обекта към който сочи
 			.LinkAttributes = LinkAttributeEnum.linkIndependent + LinkAttributeEnum.linkMultiField2 '- Аттрибут на линка
 			.LinkQuery = "IDWRPERSON=<?>" '- Задължителен Query
@@ -1883,7 +1883,7 @@ Public Class ERPerson
 		With fld
 			.Name = "WRPERSONDEPENDENT_WRPERSON" '- Име на полето
 			.FType = SAFDataType.saftypeObject '- Тип на полето
-			.Attributes(ISAFFieldAttributeEnum.saflPrimary) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRetrieveOnly) = True
 			.LinkObject = "WRPERSONDEPENDENT" '- Име на обекта към който сочи
 			.LinkAttributes = LinkAttributeEnum.linkIndependent + LinkAttributeEnum.linkMultiField2 '- Аттрибут на линка
 			.LinkQuery = "IDWRPERSON=<?>" '- Задължителен Query
@@ -1898,7 +1898,7 @@ Public Class ERPerson
 		With fld
 			.Name = "ERPERSONSANCTION_WRPERSON" '- Име на полето
 			.FType = SAFDataType.saftypeObject '- Тип на полето
-			.Attributes(ISAFFieldAttributeEnum.saflPrimary) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRetrieveOnly) = True
 			.LinkObject = "ERPERSONSANCTION" '- Име на обекта към който сочи
 			.LinkAttributes = LinkAttributeEnum.linkIndependent + LinkAttributeEnum.linkMultiField2 '- Аттрибут на линка
 			.LinkQuery = "IDWRPERSON=<?>" '- Задължителен Query
@@ -1913,7 +1913,7 @@ Public Class ERPerson
 		With fld
 			.Name = "ERPERSONLANGUAGE_WRPERSON" '- Име на полето
 			.FType = SAFDataType.saftypeObject '- Тип на полето
-			.Attributes(ISAFFieldAttributeEnum.saflPrimary) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRetrieveOnly) = True
 			.LinkObject = "ERPERSONLANGUAGE" '- Име на обекта към който сочи
 			.LinkAttributes = LinkAttributeEnum.linkIndependent + LinkAttributeEnum.linkMultiField2 '- Аттрибут на линка
 			.LinkQuery = "IDWRPERSON=<?>" '- Задължителен Query
@@ -1928,7 +1928,7 @@ Public Class ERPerson
 		With fld
 			.Name = "ERPERSONACTIVITY_WRPERSON" '- Име на полето
 			.FType = SAFDataType.saftypeObject '- Тип на полето
-			.Attributes(ISAFFieldAttributeEnum.saflPrimary) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRetrieveOnly) = True
 			.LinkObject = "ERPERSONACTIVITY" '- Име на обекта към който сочи
 			.LinkAttributes = LinkAttributeEnum.linkIndependent + LinkAttributeEnum.linkMultiField2 '- Аттрибут на линка
 			.LinkQuery = "IDWRPERSON=<?>" '- Задължителен Query
@@ -1943,7 +1943,7 @@ Public Class ERPerson
 		With fld
 			.Name = "ERPERSONDOCUMENT_WRPERSON" '- Име на полето
 			.FType = SAFDataType.saftypeObject '- Тип на полето
-			.Attributes(ISAFFieldAttributeEnum.saflPrimary) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRetrieveOnly) = True
 			.LinkObject = "ERPERSONDOCUMENT" '- Име на обекта към който сочи
 			.LinkAttributes = LinkAttributeEnum.linkIndependent + LinkAttributeEnum.linkMultiField2 '- Аттрибут на линка
 			.LinkQuery = "IDWRPERSON=<?>" '- Задължителен Query
@@ -1961,7 +1961,7 @@ Public Class ERPerson
 			' the WR objects.
 			.Name = "ERPERSONDISABILITY_WRPERSON" '- Име на полето
 			.FType = SAFDataType.saftypeObject '- Тип на полето
-			.Attributes(ISAFFieldAttributeEnum.saflPrimary) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRetrieveOnly) = True
 			.LinkObject = "ERPERSONDISABILITY" '- Име на обекта към който сочи
 			.LinkAttributes = LinkAttributeEnum.linkIndependent + LinkAttributeEnum.linkMultiField '- Аттрибут на линка
 			.LinkQuery = "IDWRPERSON=<?>" '- Задължителен Query
@@ -1976,7 +1976,7 @@ Public Class ERPerson
 		With fld
 			.Name = "ERPERSONVACATION_WRPERSON" '- Име на полето
 			.FType = SAFDataType.saftypeObject '- Тип на полето
-			.Attributes(ISAFFieldAttributeEnum.saflPrimary) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRetrieveOnly) = True
 			.LinkObject = "ERPERSONVACATION" '- Име на обекта към който сочи
 			.LinkAttributes = LinkAttributeEnum.linkIndependent + LinkAttributeEnum.linkMultiField '- Аттрибут на линка
 			.LinkQuery = "IDWRPERSON=<?>" '- Задължителен Query
@@ -1991,7 +1991,7 @@ Public Class ERPerson
 		With fld
 			.Name = "ERPERSONVBALANCE_WRPERSON" '- Име на полето
 			.FType = SAFDataType.saftypeObject '- Тип на полето
-			.Attributes(ISAFFieldAttributeEnum.saflPrimary) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRetrieveOnly) = True
 			.LinkObject = "ERPERSONVBALANCE" '- Име на обекта към който сочи
 			.LinkAttributes = LinkAttributeEnum.linkIndependent + LinkAttributeEnum.linkMultiField '- Аттрибут на линка
 			.LinkQuery = "IDWRPERSON=<?>" '- Задължителен Query
@@ -2006,7 +2006,7 @@ Public Class ERPerson
 		With fld
 			.Name = "WRPERSONEDUCATION_WRPERSON" '- Име на полето
 			.FType = SAFDataType.saftypeObject '- Тип на полето
-			.Attributes(ISAFFieldAttributeEnum.saflPrimary) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRetrieveOnly) = True
 			.LinkObject = "WRPERSONEDUCATION" '- Име на обекта към който сочи
 			.LinkAttributes = LinkAttributeEnum.linkIndependent + LinkAttributeEnum.linkMultiField2 '- Аттрибут на линка
 			.LinkQuery = "IDWRPERSON=<?>" '- Задължителен Query
@@ -2021,7 +2021,7 @@ Public Class ERPerson
 		With fld
 			.Name = "ERPERSONTRAINING_WRPERSON" '- Име на полето
 			.FType = SAFDataType.saftypeObject '- Тип на полето
-			.Attributes(ISAFFieldAttributeEnum.saflPrimary) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRetrieveOnly) = True
 			.LinkObject = "ERPERSONTRAINING" '- Име на обекта към който сочи
 			.LinkAttributes = LinkAttributeEnum.linkIndependent + LinkAttributeEnum.linkMultiField2 '- Аттрибут на линка
 			.LinkQuery = "IDWRPERSON=<?>" '- Задължителен Query
@@ -2036,7 +2036,7 @@ Public Class ERPerson
 		With fld
 			.Name = "ERPERSONSUPPLIES_WRPERSON" '- Име на полето
 			.FType = SAFDataType.saftypeObject '- Тип на полето
-			.Attributes(ISAFFieldAttributeEnum.saflPrimary) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRetrieveOnly) = True
 			.LinkObject = "ERPERSONSUPPLIES" '- Име на обекта към който сочи
 			.LinkAttributes = LinkAttributeEnum.linkIndependent + LinkAttributeEnum.linkMultiField2 '- Аттрибут на линка
 			.LinkQuery = "IDWRPERSON=<?>" '- Задължителен Query
@@ -2047,7 +2047,7 @@ Public Class ERPerson
 		End With
 		olfields.Add(fld)
 		
-		mData.Attributes(ISAFObjectAttributeEnum.saObjAttrFindFields) = "SELECT * FROM WRPerson" '- Шаблон за търсене в обикновенo търсене
+		mData.Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeStorageQuery) = "SELECT * FROM WRPerson" '- Шаблон за търсене в обикновенo търсене
 		mData.Query = "SELECT * FROM ERPERSON"
 	End Sub
 
@@ -2088,8 +2088,8 @@ Public Class ERPerson
             ' On a clash the pending edit is cancelled and mData.Update never runs, so nothing is
             ' written. The text is left in mData's validation description.
             ISAFObject_CancelUpdate()
-            mData.Attributes(ISAFObjectAttributeEnum.saObjAttrValid) = False
-            mData.Attributes(ISAFObjectAttributeEnum.saObjAttrValidationDes) = vRs
+            mData.Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeValid) = False
+            mData.Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription) = vRs
             Return False
         End If
         vRet = mData.Update()
@@ -2135,7 +2135,7 @@ Public Class ERPerson
 		Return mData.Requery(memberQuery, deep, localQuery)
 	End Function
 	
-	Private Function ISAFObject_Find(ByVal vFind As String, Optional ByVal direction As SAFFindDirectionEnum = SAFFindDirectionEnum.saffindForward) As Boolean Implements ISAFObject.Find
+	Private Function ISAFObject_Find(ByVal vFind As String, Optional ByVal direction As SAFFindDirectionEnum = SAFFindDirectionEnum.SAFFindForward) As Boolean Implements ISAFObject.Find
 		Return mData.Find(vFind, direction)
 	End Function
 	
@@ -2172,7 +2172,7 @@ Public Class ERPerson
 			ElseIf InStr(1, pIndex, ".", CompareMethod.Binary) > 0 Then
 				' Calculated fields are switched on before the linked object is read, and they
 				' stay on afterwards.
-				mData.let_Attributes(ISAFObjectAttributeEnum.saObjAttrCalculatedFields, True)
+				mData.let_Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeSubPropertyAccess, True)
 				Dim i As Integer
 				Dim mySAF As SAFTypeLibNET.ISAFObject
 				i = InStr(1, pIndex, ".", CompareMethod.Binary)
@@ -2239,10 +2239,10 @@ Public Class ERPerson
             Dim vFindFields As ISAFParams
             Dim vIndex(,) As Object
             Select Case index
-                Case ISAFObjectAttributeEnum.saObjAttrNewRecordParams
+                Case ISAFObjectAttributeEnum.SAFObjectAttributeIndexes
                     ' Index definitions for a new table: ID is clustered and primary, CODE and
                     ' DXCODE are unique, and there are nine plain indexes. The nine I_ entries are
-                    ' exactly the fields given IndexAsc in InitFields, and the two U_ entries are
+                    ' exactly the fields given IndexNonUnique in InitFields, and the two U_ entries are
                     ' the IndexUnique ones, so change both places together.
                     vFindFields = mSAFConnect.Parent.newISAFParams
                     ParamsValue(vFindFields, "Clustered") = "ID"
@@ -2261,7 +2261,7 @@ Public Class ERPerson
                     ParamsValue(vFindFields, "I_ERPerson_IDGRCOMPANY", "Field_1") = "IDGRCOMPANY"
                     ParamsValue(vFindFields, "I_ERPerson_IDEREMPLFREEZE", "Field_1") = "IDEREMPLFREEZE"
                     ISAFObject_Attributes = vFindFields
-                Case ISAFObjectAttributeEnum.saObjAttrUniqueIndex
+                Case ISAFObjectAttributeEnum.SAFObjectAttributeChildren
                 ' VB bounds are inclusive, so this is 45 rows of 3 columns. Each row holds an
                 ' object name, the column in that object that stores this person's ID, and a flag.
                 ' Adding a row means raising 44, or the new assignment throws. The list also names
@@ -2316,7 +2316,7 @@ Public Class ERPerson
                 vIndex(15, 0) = "WDocumentRow"
                 vIndex(15, 1) = "IDWRPERSON"
                 ' The flag is True only for WDocumentRow, WDocument, WRSchedulePerson and
-                ' WRScheduleRec. Three of these are the linkEmbeded fields in InitFields.
+                ' WRScheduleRec. Three of these are the LinkReverse fields in InitFields.
                 vIndex(15, 2) = True
                 vIndex(16, 0) = "WRPersonTimeSheet"
                 vIndex(16, 1) = "IDWRPERSON"
@@ -2406,7 +2406,7 @@ Public Class ERPerson
                 vIndex(44, 1) = "IDWRPERSON"
                 vIndex(44, 2) = False
                 ISAFObject_Attributes = vIndex
-                Case ISAFObjectAttributeEnum.saObjAttrValidationDes
+                Case ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription
                     ' Returns the text kept by IsValid, not mData's own description.
                     ISAFObject_Attributes = mErrorDescription
                 ' ForeignKeyAutoDelete and AutoTranslate are answered False here whatever mData
@@ -2415,7 +2415,7 @@ Public Class ERPerson
                     ISAFObject_Attributes = False
                 Case ISAFObjectAttributeEnum.saObjAttrAutoTranslate
                     ISAFObject_Attributes = False
-                Case ISAFObjectAttributeEnum.saObjAttrSkipFields
+                Case ISAFObjectAttributeEnum.SAFObjectAttributeClassID
                     ISAFObject_Attributes = 3089
                 Case Else
                     ISAFObject_Attributes = mData.Attributes(index)

@@ -43,7 +43,7 @@ Public Class ERPersonActivity
     ''' <summary>
     ''' Builds the schema once, on first connect. Clear comes first so the definitions start from an
     ''' empty collection. The IndexType settings here must match the index names returned for
-    ''' safAutoincrementAttributes.
+    ''' SAFObjectAttributeIndexes.
     ''' </summary>
     Private Sub InitFields()
         Dim fields As ISAFFields = mData.Fields
@@ -53,16 +53,16 @@ Public Class ERPersonActivity
         With o
             .Name = "ID"
             .FType = SAFDataType.sadInteger
-            .Attributes(ISAFFieldAttributeEnum.safKey) = True
-            .Attributes(ISAFFieldAttributeEnum.safHidden) = True
-            .IndexType = IndexTypeEnum.indexPrimary
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeAutoIncrement) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+            .IndexType = IndexTypeEnum.IndexPrimary
         End With
         fields.Add(o)
         o = fields.newField
         With o
             .Name = "SYS_FLAGS"
             .FType = SAFDataType.sadNumber
-            .Attributes(ISAFFieldAttributeEnum.safHidden) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
         End With
         fields.Add(o)
         o = fields.newField
@@ -70,14 +70,14 @@ Public Class ERPersonActivity
             .Name = "FILELINK"
             .FType = SAFDataType.sadVarChar
             .Size = 255
-            .Attributes(ISAFFieldAttributeEnum.safReadOnly) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
         End With
         fields.Add(o)
         o = fields.newField
         With o
             .Name = "EXPLANATION"
             .FType = SAFDataType.sadMemo
-            .Attributes(ISAFFieldAttributeEnum.safReadOnly) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
         End With
         fields.Add(o)
 
@@ -85,7 +85,7 @@ Public Class ERPersonActivity
         With o
             .Name = "ENDPERIOD"
             .FType = SAFDataType.sadDateTime
-            .Attributes(ISAFFieldAttributeEnum.safReadOnly) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
         End With
         fields.Add(o)
 
@@ -93,7 +93,7 @@ Public Class ERPersonActivity
         With o
             .Name = "ENDDATE"
             .FType = SAFDataType.sadDateTime
-            .Attributes(ISAFFieldAttributeEnum.safReadOnly) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
         End With
         fields.Add(o)
 
@@ -102,8 +102,8 @@ Public Class ERPersonActivity
             .Name = "DOCNO"
             .FType = SAFDataType.sadVarChar
             .Size = 127
-            .Attributes(ISAFFieldAttributeEnum.safMandatory) = True
-            .Attributes(ISAFFieldAttributeEnum.safReadOnly) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRequired) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
         End With
         fields.Add(o)
 
@@ -111,7 +111,7 @@ Public Class ERPersonActivity
         With o
             .Name = "BEGINPERIOD"
             .FType = SAFDataType.sadDateTime
-            .Attributes(ISAFFieldAttributeEnum.safReadOnly) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
         End With
         fields.Add(o)
 
@@ -119,7 +119,7 @@ Public Class ERPersonActivity
         With o
             .Name = "BEGINDATE"
             .FType = SAFDataType.sadDateTime
-            .Attributes(ISAFFieldAttributeEnum.safReadOnly) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
         End With
         fields.Add(o)
 
@@ -127,12 +127,12 @@ Public Class ERPersonActivity
         With o
             .Name = "IDWRPERSON"
             .FType = SAFDataType.sadInteger
-            .Attributes(ISAFFieldAttributeEnum.safHidden) = True
-            .Attributes(ISAFFieldAttributeEnum.safNulls) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
             ' This secondary index corresponds to I_ERPersonActivity_IDWRPERSON in the
             ' autoincrement attributes; IDERACTIVITY is paired the same way below. IDEREMPLOYEE
             ' and IDSAFFILE have no index.
-            .IndexType = IndexTypeEnum.indexSecondary
+            .IndexType = IndexTypeEnum.IndexNonUnique
         End With
         fields.Add(o)
 
@@ -140,9 +140,9 @@ Public Class ERPersonActivity
         With o
             .Name = "IDERACTIVITY"
             .FType = SAFDataType.sadInteger
-            .Attributes(ISAFFieldAttributeEnum.safHidden) = True
-            .Attributes(ISAFFieldAttributeEnum.safNulls) = True
-            .IndexType = IndexTypeEnum.indexSecondary
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
+            .IndexType = IndexTypeEnum.IndexNonUnique
         End With
         fields.Add(o)
 
@@ -150,8 +150,8 @@ Public Class ERPersonActivity
         With o
             .Name = "IDEREMPLOYEE"
             .FType = SAFDataType.sadInteger
-            .Attributes(ISAFFieldAttributeEnum.safHidden) = True
-            .Attributes(ISAFFieldAttributeEnum.safNulls) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
         End With
         fields.Add(o)
 
@@ -159,8 +159,8 @@ Public Class ERPersonActivity
         With o
             .Name = "IDSAFFILE"
             .FType = SAFDataType.sadInteger
-            .Attributes(ISAFFieldAttributeEnum.safHidden) = True
-            .Attributes(ISAFFieldAttributeEnum.safNulls) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
         End With
         fields.Add(o)
 
@@ -171,7 +171,7 @@ Public Class ERPersonActivity
             .Name = "WRPERSON"
             .FType = SAFDataType.sadObject
             .LinkObject = "WRPERSON"
-            .LinkAttributes = LinkAttributeEnum.safLinkSimple
+            .LinkAttributes = LinkAttributeEnum.LinkForward
             .LinkQuery = "ID=<?>"
             With .LinkProperty
                 .Name = "ID"
@@ -186,9 +186,9 @@ Public Class ERPersonActivity
         With o
             .Name = "ERPERSON"
             .FType = SAFDataType.sadObject
-            .Attributes(ISAFFieldAttributeEnum.safLinkReadOnly) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRetrieveOnly) = True
             .LinkObject = "ERPERSON"
-            .LinkAttributes = LinkAttributeEnum.safLinkSimple
+            .LinkAttributes = LinkAttributeEnum.LinkForward
             .LinkQuery = "ID=<?>"
             With .LinkProperty
                 .Name = "ID"
@@ -202,7 +202,7 @@ Public Class ERPersonActivity
             .Name = "ERACTIVITY"
             .FType = SAFDataType.sadObject
             .LinkObject = "ERACTIVITY"
-            .LinkAttributes = LinkAttributeEnum.safLinkSimple
+            .LinkAttributes = LinkAttributeEnum.LinkForward
             .LinkQuery = "ID=<?>"
             With .LinkProperty
                 .Name = "ID"
@@ -216,7 +216,7 @@ Public Class ERPersonActivity
             .Name = "EREMPLOYEE"
             .FType = SAFDataType.sadObject
             .LinkObject = "EREMPLOYEE"
-            .LinkAttributes = LinkAttributeEnum.safLinkSimple
+            .LinkAttributes = LinkAttributeEnum.LinkForward
             .LinkQuery = "ID=<?>"
             With .LinkProperty
                 .Name = "ID"
@@ -230,7 +230,7 @@ Public Class ERPersonActivity
             .Name = "SAFFILE"
             .FType = SAFDataType.sadObject
             .LinkObject = "SAFFILE"
-            .LinkAttributes = LinkAttributeEnum.safLinkSimple
+            .LinkAttributes = LinkAttributeEnum.LinkForward
             .LinkQuery = "ID=<?>"
             With .LinkProperty
                 .Name = "ID"
@@ -338,7 +338,7 @@ Public Class ERPersonActivity
             ElseIf InStr(1, pIndex, ".", CompareMethod.Binary) > 0 Then
                 ' The condensed attribute is switched on before the linked object is resolved. It
                 ' is never switched back here.
-                mData.let_Attributes(ISAFObjectAttributeEnum.safCondensed, True)
+                mData.let_Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeSubPropertyAccess, True)
                 ' Splits at the first dot only. For example, "WRPERSON.A.B" gives pos 9, field
                 ' "WRPERSON" and the remainder "A.B". The part before the dot must name an
                 ' object-typed field, because its value is used as an ISAFObject.
@@ -395,8 +395,8 @@ Public Class ERPersonActivity
             Dim res As Boolean = mData.IsValid
             If Not res Then
                 ' This copies the engine message into mErrorDescription, which is what
-                ' safErrorMessage returns below. The text is kept until the next failed check.
-                mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.safErrorMessage)
+                ' SAFObjectAttributeErrorDescription returns below. The text is kept until the next failed check.
+                mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription)
                 Return False
             End If
             If mData.EOF Then Return True
@@ -419,7 +419,7 @@ Public Class ERPersonActivity
             ' These attributes are answered here and never forwarded. Setting them through the
             ' setter reaches mData, but reads still return the fixed values below.
             Select Case index
-                Case ISAFObjectAttributeEnum.safAutoincrementAttributes
+                Case ISAFObjectAttributeEnum.SAFObjectAttributeIndexes
                     Dim params As ISAFParams = mSAFConnect.Parent.newISAFParams
                     ' Clustered and primary indexes are both on ID. Each named secondary index
                     ' lists its fields as Field_1, Field_2 and so on, and each has one field here.
@@ -428,7 +428,7 @@ Public Class ERPersonActivity
                     ParamsValue(params, "I_ERPersonActivity_IDWRPERSON", "Field_1") = "IDWRPERSON"
                     ParamsValue(params, "I_ERPersonActivity_IDERACTIVITY", "Field_1") = "IDERACTIVITY"
                     Return params
-                Case ISAFObjectAttributeEnum.safAutoversionParams
+                Case ISAFObjectAttributeEnum.SAFObjectAttributeChildren
                     ' This is a one-row, three-column array, because the bounds (0, 2) give
                     ' indexes 0..0 by 0..2. The columns hold an object name, the field in it that
                     ' holds this record's ID, and a flag.
@@ -437,13 +437,13 @@ Public Class ERPersonActivity
                     b(0, 1) = "IDERPERSONACTIVITY"
                     b(0, 2) = False
                     Return b
-                Case ISAFObjectAttributeEnum.safErrorMessage
+                Case ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription
                     Return mErrorDescription
                 Case ISAFObjectAttributeEnum.safNulls
                     Return False
                 Case ISAFObjectAttributeEnum.safUndeletable
                     Return False
-                Case ISAFObjectAttributeEnum.safUnresolvedLink
+                Case ISAFObjectAttributeEnum.SAFObjectAttributeClassID
                     ' A fixed value that is returned as it stands.
                     Return 3090
                 Case Else

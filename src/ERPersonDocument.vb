@@ -59,9 +59,9 @@ Public Class ERPersonDocument
                 .Name = "ID"
                 .FType = SAFDataType.DB_INTEGER
                 ' ID is filled automatically and is never written by updates.
-                .Attributes(ISAFFieldAttributeEnum.SAF_FLD_AUTOINC) = True
-                .Attributes(ISAFFieldAttributeEnum.SAF_FLD_NOUPDATE) = True
-                .IndexType = IndexTypeEnum.UNIQUE_INDEX_TYPE
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeAutoIncrement) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+                .IndexType = IndexTypeEnum.IndexPrimary
             End With
             .Add(F)
 
@@ -69,7 +69,7 @@ Public Class ERPersonDocument
             With F
                 .Name = "SYS_FLAGS"
                 .FType = SAFDataType.DB_LONG
-                .Attributes(ISAFFieldAttributeEnum.SAF_FLD_NOUPDATE) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
             End With
             .Add(F)
 
@@ -80,7 +80,7 @@ Public Class ERPersonDocument
                 ' Strings longer than 255 characters do not fit this field. DOCNO below allows
                 ' 127.
                 .Size = 255
-                .Attributes(ISAFFieldAttributeEnum.SAF_FLD_NOUNLOAD) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
             End With
             .Add(F)
 
@@ -88,7 +88,7 @@ Public Class ERPersonDocument
             With F
                 .Name = "EXPLANATION"
                 .FType = SAFDataType.DB_MEMO
-                .Attributes(ISAFFieldAttributeEnum.SAF_FLD_NOUNLOAD) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
             End With
             .Add(F)
 
@@ -96,7 +96,7 @@ Public Class ERPersonDocument
             With F
                 .Name = "ENDPERIOD"
                 .FType = SAFDataType.DB_DATETIME
-                .Attributes(ISAFFieldAttributeEnum.SAF_FLD_NOUNLOAD) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
             End With
             .Add(F)
 
@@ -106,8 +106,8 @@ Public Class ERPersonDocument
                 .FType = SAFDataType.DB_STRING
                 .Size = 127
                 ' DOCNO is the only field marked required.
-                .Attributes(ISAFFieldAttributeEnum.SAF_FLD_REQUIRED) = True
-                .Attributes(ISAFFieldAttributeEnum.SAF_FLD_NOUNLOAD) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRequired) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
             End With
             .Add(F)
 
@@ -115,7 +115,7 @@ Public Class ERPersonDocument
             With F
                 .Name = "DOCDATE"
                 .FType = SAFDataType.DB_DATETIME
-                .Attributes(ISAFFieldAttributeEnum.SAF_FLD_NOUNLOAD) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
             End With
             .Add(F)
 
@@ -123,7 +123,7 @@ Public Class ERPersonDocument
             With F
                 .Name = "BEGINPERIOD"
                 .FType = SAFDataType.DB_DATETIME
-                .Attributes(ISAFFieldAttributeEnum.SAF_FLD_NOUNLOAD) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
             End With
             .Add(F)
 
@@ -133,9 +133,9 @@ Public Class ERPersonDocument
                 ' hold the keys that the object fields below resolve.
                 .Name = "IDWRPERSON"
                 .FType = SAFDataType.DB_INTEGER
-                .Attributes(ISAFFieldAttributeEnum.SAF_FLD_NOUPDATE) = True
-                .Attributes(ISAFFieldAttributeEnum.SAF_FLD_SYSTEM) = True
-                .IndexType = IndexTypeEnum.NONUNIQUE_INDEX_TYPE
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
+                .IndexType = IndexTypeEnum.IndexNonUnique
             End With
             .Add(F)
 
@@ -143,9 +143,9 @@ Public Class ERPersonDocument
             With F
                 .Name = "IDERDOCUMENT"
                 .FType = SAFDataType.DB_INTEGER
-                .Attributes(ISAFFieldAttributeEnum.SAF_FLD_NOUPDATE) = True
-                .Attributes(ISAFFieldAttributeEnum.SAF_FLD_SYSTEM) = True
-                .IndexType = IndexTypeEnum.NONUNIQUE_INDEX_TYPE
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
+                .IndexType = IndexTypeEnum.IndexNonUnique
             End With
             .Add(F)
 
@@ -153,8 +153,8 @@ Public Class ERPersonDocument
             With F
                 .Name = "IDSAFFILE"
                 .FType = SAFDataType.DB_INTEGER
-                .Attributes(ISAFFieldAttributeEnum.SAF_FLD_NOUPDATE) = True
-                .Attributes(ISAFFieldAttributeEnum.SAF_FLD_SYSTEM) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
             End With
             .Add(F)
 
@@ -165,7 +165,7 @@ Public Class ERPersonDocument
                 .Name = "WRPERSON"
                 .FType = SAFDataType.DB_OBJECT
                 .LinkObject = "WRPERSON"
-                .LinkAttributes = LinkAttributeEnum.SDDBL_ATTR_READONLY
+                .LinkAttributes = LinkAttributeEnum.LinkForward
                 .LinkQuery = "ID=<?>"
                 With .LinkProperty
                     .Name = "ID"
@@ -180,9 +180,9 @@ Public Class ERPersonDocument
                 ' no-insert.
                 .Name = "ERPERSON"
                 .FType = SAFDataType.DB_OBJECT
-                .Attributes(ISAFFieldAttributeEnum.SAF_FLD_NOINSERT) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRetrieveOnly) = True
                 .LinkObject = "ERPERSON"
-                .LinkAttributes = LinkAttributeEnum.SDDBL_ATTR_READONLY
+                .LinkAttributes = LinkAttributeEnum.LinkForward
                 .LinkQuery = "ID=<?>"
                 With .LinkProperty
                     .Name = "ID"
@@ -196,7 +196,7 @@ Public Class ERPersonDocument
                 .Name = "ERDOCUMENT"
                 .FType = SAFDataType.DB_OBJECT
                 .LinkObject = "ERDOCUMENT"
-                .LinkAttributes = LinkAttributeEnum.SDDBL_ATTR_READONLY
+                .LinkAttributes = LinkAttributeEnum.LinkForward
                 .LinkQuery = "ID=<?>"
                 With .LinkProperty
                     .Name = "ID"
@@ -210,7 +210,7 @@ Public Class ERPersonDocument
                 .Name = "SAFFILE"
                 .FType = SAFDataType.DB_OBJECT
                 .LinkObject = "SAFFILE"
-                .LinkAttributes = LinkAttributeEnum.SDDBL_ATTR_READONLY
+                .LinkAttributes = LinkAttributeEnum.LinkForward
                 .LinkQuery = "ID=<?>"
                 With .LinkProperty
                     .Name = "ID"
@@ -283,7 +283,7 @@ Public Class ERPersonDocument
         ISAFObject_Requery = mData.Requery(memberQuery, deep, localQuery)
     End Function
 
-    Private Function ISAFObject_Find(ByVal vFind As String, Optional ByVal direction As SAFFindDirectionEnum = SAFFindDirectionEnum.SAF_NEXT) As Boolean Implements ISAFObject.Find
+    Private Function ISAFObject_Find(ByVal vFind As String, Optional ByVal direction As SAFFindDirectionEnum = SAFFindDirectionEnum.SAFFindForward) As Boolean Implements ISAFObject.Find
         ISAFObject_Find = mData.Find(vFind, direction)
     End Function
 
@@ -322,7 +322,7 @@ Public Class ERPersonDocument
                 ' held in field "SAFFILE". The loaded-fields attribute is set to True before the
                 ' linked object is read.
                 If InStr(1, pIndex, ".") > 0 Then
-                    mData.let_Attributes(ISAFObjectAttributeEnum.SAF_ATTR_LOADED_FIELDS, True)
+                    mData.let_Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeSubPropertyAccess, True)
                     Dim P As Integer = InStr(1, pIndex, ".")
                     Dim O As ISAFObject = CType(mData.Field(Left(pIndex, P - 1)), ISAFObject)
                     O.Field(Mid(pIndex, P + 1)) = Value
@@ -376,9 +376,9 @@ Public Class ERPersonDocument
         Get
             Dim V As Boolean = mData.IsValid
             If Not V Then
-                ' The failure text is kept in mErrorDescription, which SAF_ATTR_ERROR_STRING
+                ' The failure text is kept in mErrorDescription, which SAFObjectAttributeErrorDescription
                 ' returns. It is not cleared when a later check passes.
-                mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.SAF_ATTR_ERROR_STRING)
+                mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription)
                 ISAFObject_IsValid = False
                 Exit Property
             End If
@@ -405,7 +405,7 @@ Public Class ERPersonDocument
             ' These index definitions must match the IndexType settings in InitFields. ID is
             ' unique, clustered and primary. IDWRPERSON and IDERDOCUMENT each get a non-unique
             ' index.
-            Case ISAFObjectAttributeEnum.SAF_ATTR_IND_DEFS
+            Case ISAFObjectAttributeEnum.SAFObjectAttributeIndexes
                 Dim Params As ISAFParams = mSAFConnect.Parent.newISAFParams
 
                 SAFServFunctions.ParamsValue(Params, {"Clustered"}) = "ID"
@@ -414,7 +414,7 @@ Public Class ERPersonDocument
                 SAFServFunctions.ParamsValue(Params, {"I_ERPersonDocument_IDERDOCUMENT", "Field_1"}) = "IDERDOCUMENT"
                 ISAFObject_Attributes = Params
                 Exit Property
-            Case ISAFObjectAttributeEnum.SAF_ATTR_FK_DEFS
+            Case ISAFObjectAttributeEnum.SAFObjectAttributeChildren
                 ' This is a single row of three entries: object name, field name and a flag. Add
                 ' rows by growing the first dimension.
                 Dim V(0, 2) As Object
@@ -423,7 +423,7 @@ Public Class ERPersonDocument
                 V(0, 2) = False
                 ISAFObject_Attributes = V
                 Exit Property
-            Case ISAFObjectAttributeEnum.SAF_ATTR_ERROR_STRING
+            Case ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription
                 ISAFObject_Attributes = mErrorDescription
                 Exit Property
             ' Add and update mode are always reported as False, whatever mData holds.
@@ -433,7 +433,7 @@ Public Class ERPersonDocument
             Case ISAFObjectAttributeEnum.SAF_ATTR_UPD_MODE
                 ISAFObject_Attributes = False
                 Exit Property
-            Case ISAFObjectAttributeEnum.SAF_ATTR_OBJECT_ID
+            Case ISAFObjectAttributeEnum.SAFObjectAttributeClassID
                 ISAFObject_Attributes = 3092
             Case Else
                 ISAFObject_Attributes = mData.Attributes(index)

@@ -49,9 +49,9 @@ Public Class ERPersonLanguage
 		With field
 			.Name = "ID"
 			.FType = SAFDataType.SAFInt4Type
-			.Attributes(ISAFFieldAttributeEnum.SAFFieldPrimaryKey) = True
-			.Attributes(ISAFFieldAttributeEnum.SAFFieldMandatory) = True
-			.IndexType = IndexTypeEnum.SAFPrimaryIndex
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeAutoIncrement) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+			.IndexType = IndexTypeEnum.IndexPrimary
 		End With
 		fields.Add(field)
 
@@ -59,7 +59,7 @@ Public Class ERPersonLanguage
 		With field
 			.Name = "SYS_FLAGS"
 			.FType = SAFDataType.SAFInt2Type
-			.Attributes(ISAFFieldAttributeEnum.SAFFieldMandatory) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
 		End With
 		fields.Add(field)
 
@@ -68,8 +68,8 @@ Public Class ERPersonLanguage
 			.Name = "LEVEL"
 			.FType = SAFDataType.SAFStringType
 			.Size = 127
-			.Attributes(ISAFFieldAttributeEnum.SAFFieldUnique) = True
-			.Attributes(ISAFFieldAttributeEnum.SAFFieldNulls) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRequired) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
 		End With
 		fields.Add(field)
 
@@ -78,7 +78,7 @@ Public Class ERPersonLanguage
 			.Name = "FILELINK"
 			.FType = SAFDataType.SAFStringType
 			.Size = 255
-			.Attributes(ISAFFieldAttributeEnum.SAFFieldNulls) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
 		End With
 		fields.Add(field)
 
@@ -87,8 +87,8 @@ Public Class ERPersonLanguage
 			.Name = "DOCNO"
 			.FType = SAFDataType.SAFStringType
 			.Size = 127
-			.Attributes(ISAFFieldAttributeEnum.SAFFieldUnique) = True
-			.Attributes(ISAFFieldAttributeEnum.SAFFieldNulls) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRequired) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
 		End With
 		fields.Add(field)
 
@@ -96,7 +96,7 @@ Public Class ERPersonLanguage
 		With field
 			.Name = "BEGINDATE"
 			.FType = SAFDataType.SAFDateType
-			.Attributes(ISAFFieldAttributeEnum.SAFFieldNulls) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
 		End With
 		fields.Add(field)
 
@@ -104,9 +104,9 @@ Public Class ERPersonLanguage
 		With field
 			.Name = "IDWRPERSON"
 			.FType = SAFDataType.SAFInt4Type
-			.Attributes(ISAFFieldAttributeEnum.SAFFieldMandatory) = True
-			.Attributes(ISAFFieldAttributeEnum.SAFFieldForeignKey) = True
-			.IndexType = IndexTypeEnum.SAFSimpleIndex
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
+			.IndexType = IndexTypeEnum.IndexNonUnique
 		End With
 		fields.Add(field)
 
@@ -114,9 +114,9 @@ Public Class ERPersonLanguage
 		With field
 			.Name = "IDERLANGUAGE"
 			.FType = SAFDataType.SAFInt4Type
-			.Attributes(ISAFFieldAttributeEnum.SAFFieldMandatory) = True
-			.Attributes(ISAFFieldAttributeEnum.SAFFieldForeignKey) = True
-			.IndexType = IndexTypeEnum.SAFSimpleIndex
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
+			.IndexType = IndexTypeEnum.IndexNonUnique
 		End With
 		fields.Add(field)
 
@@ -124,8 +124,8 @@ Public Class ERPersonLanguage
 		With field
 			.Name = "IDSAFFILE"
 			.FType = SAFDataType.SAFInt4Type
-			.Attributes(ISAFFieldAttributeEnum.SAFFieldMandatory) = True
-			.Attributes(ISAFFieldAttributeEnum.SAFFieldForeignKey) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
 		End With
 		fields.Add(field)
 
@@ -136,7 +136,7 @@ Public Class ERPersonLanguage
 			.Name = "WRPERSON"
 			.FType = SAFDataType.SAFObjectType
 			.LinkObject = "WRPERSON"
-			.LinkAttributes = LinkAttributeEnum.SAFLinkStaticObject
+			.LinkAttributes = LinkAttributeEnum.LinkForward
 			' The linked record's ID is matched against this record's IDWRPERSON value.
 			.LinkQuery = "ID=<?>"
 			.LinkProperty.Name = "ID"
@@ -148,9 +148,9 @@ Public Class ERPersonLanguage
 		With field
 			.Name = "ERPERSON"
 			.FType = SAFDataType.SAFObjectType
-			.Attributes(ISAFFieldAttributeEnum.SAFFieldReadOnly) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
 			.LinkObject = "ERPERSON"
-			.LinkAttributes = LinkAttributeEnum.SAFLinkStaticObject
+			.LinkAttributes = LinkAttributeEnum.LinkForward
 			.LinkQuery = "ID=<?>"
 			.LinkProperty.Name = "ID"
 			.LinkProperty.Value = "IDWRPERSON"
@@ -162,7 +162,7 @@ Public Class ERPersonLanguage
 			.Name = "ERLANGUAGE"
 			.FType = SAFDataType.SAFObjectType
 			.LinkObject = "ERLANGUAGE"
-			.LinkAttributes = LinkAttributeEnum.SAFLinkStaticObject
+			.LinkAttributes = LinkAttributeEnum.LinkForward
 			.LinkQuery = "ID=<?>"
 			.LinkProperty.Name = "ID"
 			.LinkProperty.Value = "IDERLANGUAGE"
@@ -174,7 +174,7 @@ Public Class ERPersonLanguage
 			.Name = "SAFFILE"
 			.FType = SAFDataType.SAFObjectType
 			.LinkObject = "SAFFILE"
-			.LinkAttributes = LinkAttributeEnum.SAFLinkStaticObject
+			.LinkAttributes = LinkAttributeEnum.LinkForward
 			.LinkQuery = "ID=<?>"
 			.LinkProperty.Name = "ID"
 			.LinkProperty.Value = "IDSAFFILE"
@@ -245,7 +245,7 @@ Public Class ERPersonLanguage
 		Return mData.Requery(memberQuery, deep, localQuery)
 	End Function
 
-	Private Function Find(ByVal vFind As String, Optional ByVal direction As SAFFindDirectionEnum = SAFFindDirectionEnum.SAFNext) As Boolean Implements ISAFObject.Find
+	Private Function Find(ByVal vFind As String, Optional ByVal direction As SAFFindDirectionEnum = SAFFindDirectionEnum.SAFFindForward) As Boolean Implements ISAFObject.Find
 		Return mData.Find(vFind, direction)
 	End Function
 
@@ -283,7 +283,7 @@ Public Class ERPersonLanguage
 				If InStr(1, pIndex, ".") > 0 Then
 					' This makes the link field return the linked object itself, which the next
 					' read depends on. Nothing here resets the attribute afterwards.
-					mData.let_Attributes(ISAFObjectAttributeEnum.SAFReturnLinkAsObj, True)
+					mData.let_Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeSubPropertyAccess, True)
 					Dim Pos = InStr(1, pIndex, ".")
 					Dim dummy As ISAFObject = mData.Field(Left(pIndex, Pos - 1))
 					dummy.Field(Mid(pIndex, Pos + 1)) = value
@@ -339,8 +339,8 @@ Public Class ERPersonLanguage
 			Dim ret As Boolean = mData.IsValid
 			If Not ret Then
 				' The framework's error text is copied here so that
-				' Attributes(SAFErrorDescription) can return it.
-				mErrorDescription = CStr(mData.Attributes(ISAFObjectAttributeEnum.SAFErrorDescription))
+				' Attributes(SAFObjectAttributeErrorDescription) can return it.
+				mErrorDescription = CStr(mData.Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription))
 				Return False
 			ElseIf mData.EOF Then
 				Return True
@@ -366,7 +366,7 @@ Public Class ERPersonLanguage
 			Select Case index
 				' A new params object is built on each call. Index entries must name fields
 				' defined in InitFields. IDSAFFILE has no IndexType and is not listed.
-				Case ISAFObjectAttributeEnum.SAFIndexes
+				Case ISAFObjectAttributeEnum.SAFObjectAttributeIndexes
 					indexParams = mSAFConnect.Parent.newISAFParams
 					ParamsValue(indexParams, "Clustered") = "ID"
 					ParamsValue(indexParams, "Primary") = "ID"
@@ -375,13 +375,13 @@ Public Class ERPersonLanguage
 					Return indexParams
 				' This holds the text copied by IsValid on its last failure. A later successful
 				' check does not clear it.
-				Case ISAFObjectAttributeEnum.SAFErrorDescription
+				Case ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription
 					Return mErrorDescription
 				Case ISAFObjectAttributeEnum.SAFSelectable
 					Return False
 				Case ISAFObjectAttributeEnum.SAFDeletable
 					Return False
-				Case ISAFObjectAttributeEnum.SAFObjectClassID
+				Case ISAFObjectAttributeEnum.SAFObjectAttributeClassID
 					Return 3093
 				Case Else
 					Return mData.Attributes(index)

@@ -48,11 +48,10 @@ Public Class ERPersonSanction
 			With f
 				.Name = "ID"
 				.FType = SAFDataType.SAFInteger
-				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFIsVisible) = True
-				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFIsSpecial) = True
-				' ID is declared SAFNonUnique here, while SAFCluster names ID as the clustered and
-				' primary key.
-				.IndexType = IndexTypeEnum.SAFNonUnique
+				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeAutoIncrement) = True
+				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+				' SAFObjectAttributeIndexes names ID as the clustered and primary key.
+				.IndexType = IndexTypeEnum.IndexPrimary
 			End With
 
 			.Add(f)
@@ -62,7 +61,7 @@ Public Class ERPersonSanction
 			With f
 				.Name = "SYS_FLAGS"
 				.FType = SAFDataType.SAFLongInteger
-				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFIsSpecial) = True
+				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
 			End With
 
 			.Add(f)
@@ -73,7 +72,7 @@ Public Class ERPersonSanction
 				.Name = "FILELINK"
 				.FType = SAFDataType.SAFText
 				.Size = 255
-				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFIsEditable) = True
+				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
 			End With
 
 			.Add(f)
@@ -83,7 +82,7 @@ Public Class ERPersonSanction
 			With f
 				.Name = "EXPLANATION"
 				.FType = SAFDataType.SAFLongText
-				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFIsEditable) = True
+				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
 			End With
 
 			.Add(f)
@@ -93,7 +92,7 @@ Public Class ERPersonSanction
 			With f
 				.Name = "ENDDATE"
 				.FType = SAFDataType.SAFDate
-				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFIsEditable) = True
+				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
 			End With
 
 			.Add(f)
@@ -104,8 +103,8 @@ Public Class ERPersonSanction
 				.Name = "DOCNO"
 				.FType = SAFDataType.SAFText
 				.Size = 127
-				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFIsMandatory) = True
-				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFIsEditable) = True
+				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeRequired) = True
+				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
 			End With
 
 			.Add(f)
@@ -115,9 +114,9 @@ Public Class ERPersonSanction
 			With f
 				.Name = "IDWRPERSON"
 				.FType = SAFDataType.SAFInteger
-				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFIsSpecial) = True
-				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFIsInKey) = True
-				.IndexType = IndexTypeEnum.SAFIndexed
+				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
+				.IndexType = IndexTypeEnum.IndexNonUnique
 			End With
 
 			.Add(f)
@@ -127,9 +126,9 @@ Public Class ERPersonSanction
 			With f
 				.Name = "IDERSANCTION"
 				.FType = SAFDataType.SAFInteger
-				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFIsSpecial) = True
-				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFIsInKey) = True
-				.IndexType = IndexTypeEnum.SAFIndexed
+				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
+				.IndexType = IndexTypeEnum.IndexNonUnique
 			End With
 
 			.Add(f)
@@ -141,8 +140,8 @@ Public Class ERPersonSanction
 				.FType = SAFDataType.SAFInteger
 				' IDEREMPLOYEE and IDSAFFILE are key fields but get no IndexType, unlike
 				' IDWRPERSON and IDERSANCTION.
-				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFIsSpecial) = True
-				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFIsInKey) = True
+				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
 			End With
 
 			.Add(f)
@@ -152,8 +151,8 @@ Public Class ERPersonSanction
 			With f
 				.Name = "IDSAFFILE"
 				.FType = SAFDataType.SAFInteger
-				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFIsSpecial) = True
-				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFIsInKey) = True
+				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
 			End With
 
 			.Add(f)
@@ -164,7 +163,7 @@ Public Class ERPersonSanction
 				.Name = "WRPERSON"
 				.FType = SAFDataType.SAFLinkObject
 				.LinkObject = "WRPERSON"
-				.LinkAttributes = SAFTypeLibNET.LinkAttributeEnum.SAFLinkDestroy
+				.LinkAttributes = SAFTypeLibNET.LinkAttributeEnum.LinkForward
 				.LinkQuery = "ID=<?>"
 				' Each link pairs the target's ID with the local field named in Value.
 				With .LinkProperty
@@ -181,9 +180,9 @@ Public Class ERPersonSanction
 				.Name = "ERPERSON"
 				.FType = SAFDataType.SAFLinkObject
 				' ERPERSON uses the same IDWRPERSON key as WRPERSON, but it is marked multilink.
-				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFIsMultilink) = True
+				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeRetrieveOnly) = True
 				.LinkObject = "ERPERSON"
-				.LinkAttributes = SAFTypeLibNET.LinkAttributeEnum.SAFLinkDestroy
+				.LinkAttributes = SAFTypeLibNET.LinkAttributeEnum.LinkForward
 				.LinkQuery = "ID=<?>"
 				With .LinkProperty
 					.Name = "ID"
@@ -199,7 +198,7 @@ Public Class ERPersonSanction
 				.Name = "ERSANCTION"
 				.FType = SAFDataType.SAFLinkObject
 				.LinkObject = "ERSANCTION"
-				.LinkAttributes = SAFTypeLibNET.LinkAttributeEnum.SAFLinkDestroy
+				.LinkAttributes = SAFTypeLibNET.LinkAttributeEnum.LinkForward
 				.LinkQuery = "ID=<?>"
 				With .LinkProperty
 					.Name = "ID"
@@ -215,7 +214,7 @@ Public Class ERPersonSanction
 				.Name = "EREMPLOYEE"
 				.FType = SAFDataType.SAFLinkObject
 				.LinkObject = "EREMPLOYEE"
-				.LinkAttributes = SAFTypeLibNET.LinkAttributeEnum.SAFLinkDestroy
+				.LinkAttributes = SAFTypeLibNET.LinkAttributeEnum.LinkForward
 				.LinkQuery = "ID=<?>"
 				With .LinkProperty
 					.Name = "ID"
@@ -231,7 +230,7 @@ Public Class ERPersonSanction
 				.Name = "SAFFILE"
 				.FType = SAFDataType.SAFLinkObject
 				.LinkObject = "SAFFILE"
-				.LinkAttributes = SAFTypeLibNET.LinkAttributeEnum.SAFLinkDestroy
+				.LinkAttributes = SAFTypeLibNET.LinkAttributeEnum.LinkForward
 				.LinkQuery = "ID=<?>"
 				With .LinkProperty
 					.Name = "ID"
@@ -308,7 +307,7 @@ Public Class ERPersonSanction
 		Return mData.Requery(memberQuery, deep, localQuery)
 	End Function
 
-	Private Function Find(ByVal vFind As String, Optional ByVal direction As SAFFindDirectionEnum = SAFFindDirectionEnum.SAFFindAll) As Boolean Implements ISAFObject.Find
+	Private Function Find(ByVal vFind As String, Optional ByVal direction As SAFFindDirectionEnum = SAFFindDirectionEnum.SAFFindForward) As Boolean Implements ISAFObject.Find
 		Return mData.Find(vFind, direction)
 	End Function
 
@@ -342,9 +341,9 @@ Public Class ERPersonSanction
 			If IsReference(value) AndAlso Not TypeOf value Is String Then
 				mData.Field(pIndex) = value
 			ElseIf InStr(1, pIndex, ".") > 0 Then
-				' SAFDelayUnset is switched on for this object before the value is written into
+				' SAFObjectAttributeSubPropertyAccess is switched on for this object before the value is written into
 				' the linked object.
-				mData.let_Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.SAFDelayUnset, True)
+				mData.let_Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.SAFObjectAttributeSubPropertyAccess, True)
 				Dim i As Integer = InStr(1, pIndex, ".")
 				Dim obj As ISAFObject = mData.Field(Left(pIndex, i - 1))
 				obj.Field(Mid(pIndex, i + 1)) = value
@@ -396,10 +395,10 @@ Public Class ERPersonSanction
 	Private ReadOnly Property IsValid() As Boolean Implements ISAFObject.IsValid
 		Get
 			Dim f As Boolean = mData.IsValid
-			' The failure text is copied so that Attributes(SAFErrorDescription) can return it. It
+			' The failure text is copied so that Attributes(SAFObjectAttributeErrorDescription) can return it. It
 			' is not cleared when a later check passes.
 			If Not f Then
-				mErrorDescription = mData.Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.SAFErrorDescription)
+				mErrorDescription = mData.Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription)
 				Return False
 			ElseIf mData.EOF() Then
 				Return True
@@ -423,16 +422,16 @@ Public Class ERPersonSanction
 			' These attributes are answered here and never reach mData. Every other index falls
 			' through to mData.Attributes.
 			Select Case index
-				Case SAFTypeLibNET.ISAFObjectAttributeEnum.SAFCluster
+				Case SAFTypeLibNET.ISAFObjectAttributeEnum.SAFObjectAttributeIndexes
 					Dim p As ISAFParams
 					p = mSAFConnect.Parent.newISAFParams()
 					SAFServFunctions.ParamsValue(p, New String() {"Clustered"}) = "ID"
 					SAFServFunctions.ParamsValue(p, New String() {"Primary"}) = "ID"
-					' These index names pair with the two fields that InitFields marks SAFIndexed.
+					' These index names pair with the two fields that InitFields marks IndexNonUnique.
 					SAFServFunctions.ParamsValue(p, New String() {"I_ERPersonSanction_IDWRPERSON", "Field_1"}) = "IDWRPERSON"
 					SAFServFunctions.ParamsValue(p, New String() {"I_ERPersonSanction_IDERSANCTION", "Field_1"}) = "IDERSANCTION"
 					Return p
-				Case SAFTypeLibNET.ISAFObjectAttributeEnum.SAFNotify
+				Case SAFTypeLibNET.ISAFObjectAttributeEnum.SAFObjectAttributeChildren
 					Dim a(,) As Object
 
 					' One notify entry, stored as a 1x3 array holding an object name, a field name
@@ -443,7 +442,7 @@ Public Class ERPersonSanction
 					a(0, 2) = False
 
 					Return a
-				Case SAFTypeLibNET.ISAFObjectAttributeEnum.SAFErrorDescription
+				Case SAFTypeLibNET.ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription
 
 					Return mErrorDescription
 
@@ -451,7 +450,7 @@ Public Class ERPersonSanction
 					Return False
 				Case SAFTypeLibNET.ISAFObjectAttributeEnum.SAFIsHidden
 					Return False
-				Case SAFTypeLibNET.ISAFObjectAttributeEnum.SAFInstanceId
+				Case SAFTypeLibNET.ISAFObjectAttributeEnum.SAFObjectAttributeClassID
 					' A fixed value, not taken from mData.
 					Return 3094
 			End Select

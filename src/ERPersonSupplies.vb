@@ -66,17 +66,17 @@ Public Class ERPersonSupplies
             .FType = SAFDataType.ATPostgreLong
             ' ID is neither inserted nor updated from this object; its value comes from the data
             ' layer.
-            .Attributes(ISAFFieldAttributeEnum.FLDATTR_NOINSERT) = True
-            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.FLDATTR_NOUPDATE) = True
-            .IndexType = SAFTypeLibNET.IndexTypeEnum.INDEXTYPE_CLUSTERED
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeAutoIncrement) = True
+            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+            .IndexType = SAFTypeLibNET.IndexTypeEnum.IndexPrimary
         End With
         fields.Add(f)
 
         f = fields.newField
         With f
             .Name = "SYS_FLAGS"
-            .FType = SAFDataType.ATBoolean
-            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.FLDATTR_NOUPDATE) = True
+            .FType = SAFDataType.SAFSmallInt
+            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
         End With
         fields.Add(f)
 
@@ -85,7 +85,7 @@ Public Class ERPersonSupplies
         With f
             .Name = "YEARNUM"
             .FType = SAFDataType.ATPostgreLong
-            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.FLDATTR_INVISIBLE) = True
+            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
         End With
         fields.Add(f)
 
@@ -96,8 +96,8 @@ Public Class ERPersonSupplies
             .Size = 127
             ' TYPE, RECEIVEDOCNO and DELIVERYDOCNO are the only mandatory columns. All three are
             ' VarChar limited to 127 characters.
-            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.FLDATTR_MANDATORY) = True
-            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.FLDATTR_INVISIBLE) = True
+            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeRequired) = True
+            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
         End With
         fields.Add(f)
 
@@ -107,8 +107,8 @@ Public Class ERPersonSupplies
             .Name = "RECEIVEDOCNO"
             .FType = SAFDataType.ATVarChar
             .Size = 127
-            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.FLDATTR_MANDATORY) = True
-            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.FLDATTR_INVISIBLE) = True
+            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeRequired) = True
+            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
         End With
         fields.Add(f)
 
@@ -117,7 +117,7 @@ Public Class ERPersonSupplies
         With f
             .Name = "RECEIVEDATE"
             .FType = SAFDataType.ATDateTime
-            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.FLDATTR_INVISIBLE) = True
+            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
         End With
         fields.Add(f)
 
@@ -126,7 +126,7 @@ Public Class ERPersonSupplies
         With f
             .Name = "IQUANTITY"
             .FType = SAFDataType.ATDecimal
-            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.FLDATTR_INVISIBLE) = True
+            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
         End With
         fields.Add(f)
 
@@ -135,7 +135,7 @@ Public Class ERPersonSupplies
         With f
             .Name = "FQUANTITY"
             .FType = SAFDataType.ATDecimal
-            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.FLDATTR_INVISIBLE) = True
+            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
         End With
         fields.Add(f)
 
@@ -145,7 +145,7 @@ Public Class ERPersonSupplies
             .Name = "FILELINK"
             .FType = SAFDataType.ATVarChar
             .Size = 255
-            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.FLDATTR_INVISIBLE) = True
+            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
         End With
         fields.Add(f)
 
@@ -154,7 +154,7 @@ Public Class ERPersonSupplies
         With f
             .Name = "ENDDATE"
             .FType = SAFDataType.ATDateTime
-            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.FLDATTR_INVISIBLE) = True
+            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
         End With
         fields.Add(f)
 
@@ -163,7 +163,7 @@ Public Class ERPersonSupplies
         With f
             .Name = "DESCRIPTION2"
             .FType = SAFDataType.ATLongVarChar
-            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.FLDATTR_INVISIBLE) = True
+            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
         End With
         fields.Add(f)
 
@@ -172,7 +172,7 @@ Public Class ERPersonSupplies
         With f
             .Name = "DESCRIPTION"
             .FType = SAFDataType.ATLongVarChar
-            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.FLDATTR_INVISIBLE) = True
+            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
         End With
         fields.Add(f)
 
@@ -181,7 +181,7 @@ Public Class ERPersonSupplies
         With f
             .Name = "DEPRECIATEDCOST"
             .FType = SAFDataType.ATCurrency
-            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.FLDATTR_INVISIBLE) = True
+            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
         End With
         fields.Add(f)
 
@@ -190,8 +190,8 @@ Public Class ERPersonSupplies
             .Name = "DELIVERYDOCNO"
             .FType = SAFDataType.ATVarChar
             .Size = 127
-            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.FLDATTR_MANDATORY) = True
-            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.FLDATTR_INVISIBLE) = True
+            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeRequired) = True
+            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
         End With
         fields.Add(f)
 
@@ -199,7 +199,7 @@ Public Class ERPersonSupplies
         With f
             .Name = "DAYCOUNT"
             .FType = SAFDataType.ATPostgreLong
-            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.FLDATTR_INVISIBLE) = True
+            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
         End With
         fields.Add(f)
 
@@ -207,7 +207,7 @@ Public Class ERPersonSupplies
         With f
             .Name = "BEGINDATE"
             .FType = SAFDataType.ATDateTime
-            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.FLDATTR_INVISIBLE) = True
+            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
         End With
         fields.Add(f)
 
@@ -215,7 +215,7 @@ Public Class ERPersonSupplies
         With f
             .Name = "BASICCOST"
             .FType = SAFDataType.ATCurrency
-            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.FLDATTR_INVISIBLE) = True
+            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
         End With
         fields.Add(f)
 
@@ -223,13 +223,13 @@ Public Class ERPersonSupplies
         With f
             .Name = "IDWRPERSON"
             .FType = SAFDataType.ATPostgreLong
-            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.FLDATTR_NOUPDATE) = True
+            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
             ' NOUPDATE and NOCOPY keep each reference column fixed after insert and leave it out
             ' of copies. The same pair is set on every ID* column below.
-            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.FLDATTR_NOCOPY) = True
+            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
             ' This primary index type matches the "I_ERPersonSupplies_IDWRPERSON" entry returned
-            ' for OBJATTR_INDEXES.
-            .IndexType = SAFTypeLibNET.IndexTypeEnum.INDEXTYPE_PRIMARY
+            ' for SAFObjectAttributeIndexes.
+            .IndexType = SAFTypeLibNET.IndexTypeEnum.IndexNonUnique
         End With
         fields.Add(f)
 
@@ -237,8 +237,8 @@ Public Class ERPersonSupplies
         With f
             .Name = "IDRECEIVER"
             .FType = SAFDataType.ATPostgreLong
-            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.FLDATTR_NOUPDATE) = True
-            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.FLDATTR_NOCOPY) = True
+            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
         End With
         fields.Add(f)
 
@@ -246,8 +246,8 @@ Public Class ERPersonSupplies
         With f
             .Name = "IDDELIVERER"
             .FType = SAFDataType.ATPostgreLong
-            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.FLDATTR_NOUPDATE) = True
-            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.FLDATTR_NOCOPY) = True
+            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
         End With
         fields.Add(f)
 
@@ -255,8 +255,8 @@ Public Class ERPersonSupplies
         With f
             .Name = "IDSENDERSTORE"
             .FType = SAFDataType.ATPostgreLong
-            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.FLDATTR_NOUPDATE) = True
-            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.FLDATTR_NOCOPY) = True
+            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
         End With
         fields.Add(f)
 
@@ -264,8 +264,8 @@ Public Class ERPersonSupplies
         With f
             .Name = "IDRECEIVERSTORE"
             .FType = SAFDataType.ATPostgreLong
-            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.FLDATTR_NOUPDATE) = True
-            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.FLDATTR_NOCOPY) = True
+            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
         End With
         fields.Add(f)
 
@@ -273,11 +273,11 @@ Public Class ERPersonSupplies
         With f
             .Name = "IDGRARTICLE"
             .FType = SAFDataType.ATPostgreLong
-            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.FLDATTR_NOUPDATE) = True
-            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.FLDATTR_NOCOPY) = True
+            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
             ' This primary index type matches the "I_ERPersonSupplies_IDGRARTICLE" entry returned
-            ' for OBJATTR_INDEXES.
-            .IndexType = SAFTypeLibNET.IndexTypeEnum.INDEXTYPE_PRIMARY
+            ' for SAFObjectAttributeIndexes.
+            .IndexType = SAFTypeLibNET.IndexTypeEnum.IndexNonUnique
         End With
         fields.Add(f)
 
@@ -285,8 +285,8 @@ Public Class ERPersonSupplies
         With f
             .Name = "IDSAFFILE"
             .FType = SAFDataType.ATPostgreLong
-            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.FLDATTR_NOUPDATE) = True
-            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.FLDATTR_NOCOPY) = True
+            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
         End With
         fields.Add(f)
 
@@ -299,7 +299,7 @@ Public Class ERPersonSupplies
             .Name = "WRPERSON"
             .FType = SAFDataType.ATLink
             .LinkObject = "WRPERSON"
-            .LinkAttributes = LinkAttributeEnum.LINKATTR_FILLALLWAYS
+            .LinkAttributes = LinkAttributeEnum.LinkForward
             .LinkQuery = "ID=<?>"
             With .LinkProperty
                 .Name = "ID"
@@ -317,7 +317,7 @@ Public Class ERPersonSupplies
             .Name = "RECEIVER"
             .FType = SAFDataType.ATLink
             .LinkObject = "EREMPLOYEE"
-            .LinkAttributes = LinkAttributeEnum.LINKATTR_FILLALLWAYS
+            .LinkAttributes = LinkAttributeEnum.LinkForward
             .LinkQuery = "ID=<?>"
             With .LinkProperty
                 .Name = "ID"
@@ -333,7 +333,7 @@ Public Class ERPersonSupplies
             .Name = "DELIVERER"
             .FType = SAFDataType.ATLink
             .LinkObject = "EREMPLOYEE"
-            .LinkAttributes = LinkAttributeEnum.LINKATTR_FILLALLWAYS
+            .LinkAttributes = LinkAttributeEnum.LinkForward
             .LinkQuery = "ID=<?>"
             With .LinkProperty
                 .Name = "ID"
@@ -350,7 +350,7 @@ Public Class ERPersonSupplies
             .Name = "SENDERSTORE"
             .FType = SAFDataType.ATLink
             .LinkObject = "DRSTORE"
-            .LinkAttributes = LinkAttributeEnum.LINKATTR_FILLALLWAYS
+            .LinkAttributes = LinkAttributeEnum.LinkForward
             .LinkQuery = "ID=<?>"
             With .LinkProperty
                 .Name = "ID"
@@ -366,7 +366,7 @@ Public Class ERPersonSupplies
             .Name = "RECEIVERSTORE"
             .FType = SAFDataType.ATLink
             .LinkObject = "DRSTORE"
-            .LinkAttributes = LinkAttributeEnum.LINKATTR_FILLALLWAYS
+            .LinkAttributes = LinkAttributeEnum.LinkForward
             .LinkQuery = "ID=<?>"
             With .LinkProperty
                 .Name = "ID"
@@ -381,7 +381,7 @@ Public Class ERPersonSupplies
             .Name = "GRARTICLE"
             .FType = SAFDataType.ATLink
             .LinkObject = "GRARTICLE"
-            .LinkAttributes = LinkAttributeEnum.LINKATTR_FILLALLWAYS
+            .LinkAttributes = LinkAttributeEnum.LinkForward
             .LinkQuery = "ID=<?>"
             With .LinkProperty
                 .Name = "ID"
@@ -399,9 +399,9 @@ Public Class ERPersonSupplies
             ' out twice.
             .Name = "ERPERSON"
             .FType = SAFDataType.ATLink
-            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.FLDATTR_NOEXPORT) = True
+            .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeRetrieveOnly) = True
             .LinkObject = "ERPERSON"
-            .LinkAttributes = LinkAttributeEnum.LINKATTR_FILLALLWAYS
+            .LinkAttributes = LinkAttributeEnum.LinkForward
             .LinkQuery = "ID=<?>"
             With .LinkProperty
                 .Name = "ID"
@@ -416,7 +416,7 @@ Public Class ERPersonSupplies
             .Name = "SAFFILE"
             .FType = SAFDataType.ATLink
             .LinkObject = "SAFFILE"
-            .LinkAttributes = LinkAttributeEnum.LINKATTR_FILLALLWAYS
+            .LinkAttributes = LinkAttributeEnum.LinkForward
             .LinkQuery = "ID=<?>"
             With .LinkProperty
                 .Name = "ID"
@@ -539,7 +539,7 @@ Public Class ERPersonSupplies
                 If InStr(1, pIndex, ".") > 0 Then
                     ' The fill-link flag is set before the link field is read, so that the read
                     ' returns an object that is filled in. The flag stays set after this call.
-                    mData.Attributes(ISAFObjectAttributeEnum.OBJATTR_FILL_LINK_FIELD) = True
+                    mData.Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeSubPropertyAccess) = True
                     Dim p As Integer
                     p = InStr(1, pIndex, ".")
                     Dim obj As ISAFObject
@@ -594,7 +594,7 @@ Public Class ERPersonSupplies
     End Property
 
     ''' <summary>
-    ''' On failure, the data framework's error text is copied so that OBJATTR_ERRORDESCRIPTION can
+    ''' On failure, the data framework's error text is copied so that SAFObjectAttributeErrorDescription can
     ''' return it. It is never cleared on success, so it keeps the text of the last failure.
     ''' </summary>
     Private ReadOnly Property ISAFObject_IsValid() As Boolean Implements ISAFObject.IsValid
@@ -602,7 +602,7 @@ Public Class ERPersonSupplies
             Dim result As Boolean
             result = mData.IsValid
             If Not result Then
-                mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.OBJATTR_ERRORDESCRIPTION)
+                mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription)
                 Return False
             End If
             If mData.EOF Then
@@ -628,7 +628,7 @@ Public Class ERPersonSupplies
             Select Case index
                 ' The index names and columns here must agree with the IndexType settings in
                 ' InitFields: ID is clustered, and IDWRPERSON and IDGRARTICLE are primary.
-                Case SAFTypeLibNET.ISAFObjectAttributeEnum.OBJATTR_INDEXES
+                Case SAFTypeLibNET.ISAFObjectAttributeEnum.SAFObjectAttributeIndexes
                     Dim params As ISAFParams
                     params = mSAFConnect.Parent.newISAFParams()
                     SAFServFunctions.ParamsValue(params, "Clustered") = "ID"
@@ -638,14 +638,14 @@ Public Class ERPersonSupplies
 
                     Return params
 
-                Case SAFTypeLibNET.ISAFObjectAttributeEnum.OBJATTR_LINKTABLELINES
+                Case SAFTypeLibNET.ISAFObjectAttributeEnum.SAFObjectAttributeChildren
                     ' The bounds (0, 2) give one row of three columns: table name, the column in
                     ' that table that refers to this record, and a flag.
                     Dim params(,) As Object = New Object(0, 2) {}
                     params(0, 0) = "EPPersonRow" : params(0, 1) = "IDERPERSONSUPPLIES" : params(0, 2) = False
                     Return params
 
-                Case SAFTypeLibNET.ISAFObjectAttributeEnum.OBJATTR_ERRORDESCRIPTION
+                Case SAFTypeLibNET.ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription
                     Return mErrorDescription
                 Case SAFTypeLibNET.ISAFObjectAttributeEnum.OBJATTR_FILLINHERITANCE
                     Return False
@@ -653,7 +653,7 @@ Public Class ERPersonSupplies
                 Case SAFTypeLibNET.ISAFObjectAttributeEnum.OBJATTR_MODIFIED
                     Return False
                 ' This fixed code identifies the object type and does not depend on the record.
-                Case SAFTypeLibNET.ISAFObjectAttributeEnum.OBJATTR_SAFCODE
+                Case SAFTypeLibNET.ISAFObjectAttributeEnum.SAFObjectAttributeClassID
                     Return 1038
             End Select
 

@@ -47,7 +47,7 @@ Public Class ERPersonTraining
     ''' <summary>
     ''' Defines the record layout and the base query. It clears the field set first, so running it
     ''' again rebuilds the layout instead of adding duplicate fields. The index names in
-    ''' Attributes(Params) must stay in step with the IndexType values set here.
+    ''' Attributes(SAFObjectAttributeIndexes) must stay in step with the IndexType values set here.
     ''' </summary>
     Private Sub InitFields()
         Dim newField As ISAFField
@@ -60,9 +60,9 @@ Public Class ERPersonTraining
         With newField
             .Name = "ID"
             .FType = SAFDataType.saf_int
-            .Attributes(ISAFFieldAttributeEnum.saf_fld_key) = True
-            .Attributes(ISAFFieldAttributeEnum.saf_fld_hidden) = True
-            .IndexType = IndexTypeEnum.ClusteredIndex
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeAutoIncrement) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+            .IndexType = IndexTypeEnum.IndexPrimary
         End With
         mFields.Add(newField)
 
@@ -70,7 +70,7 @@ Public Class ERPersonTraining
         With newField
             .Name = "SYS_FLAGS"
             .FType = SAFDataType.saf_long
-            .Attributes(ISAFFieldAttributeEnum.saf_fld_hidden) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
         End With
         mFields.Add(newField)
 
@@ -79,8 +79,8 @@ Public Class ERPersonTraining
             .Name = "SPHERE"
             .FType = SAFDataType.saf_char
             .Size = 127
-            .Attributes(ISAFFieldAttributeEnum.saf_fld_required) = True
-            .Attributes(ISAFFieldAttributeEnum.saf_fld_searchmand) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRequired) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
         End With
         mFields.Add(newField)
 
@@ -89,8 +89,8 @@ Public Class ERPersonTraining
             .Name = "SCHOOL"
             .FType = SAFDataType.saf_char
             .Size = 127
-            .Attributes(ISAFFieldAttributeEnum.saf_fld_required) = True
-            .Attributes(ISAFFieldAttributeEnum.saf_fld_searchmand) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRequired) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
         End With
         mFields.Add(newField)
         newField = mFields.newField
@@ -98,16 +98,16 @@ Public Class ERPersonTraining
             .Name = "ORGANIZER"
             .FType = SAFDataType.saf_char
             .Size = 127
-            .Attributes(ISAFFieldAttributeEnum.saf_fld_required) = True
-            .Attributes(ISAFFieldAttributeEnum.saf_fld_searchmand) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRequired) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
         End With
         mFields.Add(newField)
 
         newField = mFields.newField
         With newField
             .Name = "HOURCOUNT"
-            .FType = SAFDataType.saf_money
-            .Attributes(ISAFFieldAttributeEnum.saf_fld_searchmand) = True
+            .FType = SAFDataType.SAFDecimal
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
         End With
         mFields.Add(newField)
         newField = mFields.newField
@@ -115,7 +115,7 @@ Public Class ERPersonTraining
             .Name = "FILELINK"
             .FType = SAFDataType.saf_char
             .Size = 255
-            .Attributes(ISAFFieldAttributeEnum.saf_fld_searchmand) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
         End With
         mFields.Add(newField)
 
@@ -123,8 +123,8 @@ Public Class ERPersonTraining
         newField = mFields.newField
         With newField
             .Name = "EXPLANATION"
-            .FType = SAFDataType.saf_string
-            .Attributes(ISAFFieldAttributeEnum.saf_fld_searchmand) = True
+            .FType = SAFDataType.SAFMemo
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
         End With
         mFields.Add(newField)
 
@@ -132,14 +132,14 @@ Public Class ERPersonTraining
         With newField
             .Name = "ENDPERIOD"
             .FType = SAFDataType.saf_date
-            .Attributes(ISAFFieldAttributeEnum.saf_fld_searchmand) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
         End With
         mFields.Add(newField)
         newField = mFields.newField
         With newField
             .Name = "ENDDATE"
             .FType = SAFDataType.saf_date
-            .Attributes(ISAFFieldAttributeEnum.saf_fld_searchmand) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
         End With
         mFields.Add(newField)
 
@@ -148,8 +148,8 @@ Public Class ERPersonTraining
             .Name = "DOCNO"
             .FType = SAFDataType.saf_char
             .Size = 127
-            .Attributes(ISAFFieldAttributeEnum.saf_fld_required) = True
-            .Attributes(ISAFFieldAttributeEnum.saf_fld_searchmand) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRequired) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
         End With
         mFields.Add(newField)
 
@@ -157,14 +157,14 @@ Public Class ERPersonTraining
         With newField
             .Name = "BEGINPERIOD"
             .FType = SAFDataType.saf_date
-            .Attributes(ISAFFieldAttributeEnum.saf_fld_searchmand) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
         End With
         mFields.Add(newField)
         newField = mFields.newField
         With newField
             .Name = "BEGINDATE"
             .FType = SAFDataType.saf_date
-            .Attributes(ISAFFieldAttributeEnum.saf_fld_searchmand) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
         End With
         mFields.Add(newField)
 
@@ -172,7 +172,7 @@ Public Class ERPersonTraining
         With newField
             .Name = "AMOUNT"
             .FType = SAFDataType.saf_double
-            .Attributes(ISAFFieldAttributeEnum.saf_fld_searchmand) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
         End With
         mFields.Add(newField)
 
@@ -180,9 +180,9 @@ Public Class ERPersonTraining
         With newField
             .Name = "IDWRPERSON"
             .FType = SAFDataType.saf_int
-            .Attributes(ISAFFieldAttributeEnum.saf_fld_hidden) = True
-            .Attributes(ISAFFieldAttributeEnum.saf_fld_unique) = True
-            .IndexType = IndexTypeEnum.IndexedIndex
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
+            .IndexType = IndexTypeEnum.IndexNonUnique
         End With
         mFields.Add(newField)
 
@@ -190,9 +190,9 @@ Public Class ERPersonTraining
         With newField
             .Name = "IDERTRAINING"
             .FType = SAFDataType.saf_int
-            .Attributes(ISAFFieldAttributeEnum.saf_fld_hidden) = True
-            .Attributes(ISAFFieldAttributeEnum.saf_fld_unique) = True
-            .IndexType = IndexTypeEnum.IndexedIndex
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
+            .IndexType = IndexTypeEnum.IndexNonUnique
         End With
         mFields.Add(newField)
 
@@ -200,8 +200,8 @@ Public Class ERPersonTraining
         With newField
             .Name = "IDEREMPLOYEE"
             .FType = SAFDataType.saf_int
-            .Attributes(ISAFFieldAttributeEnum.saf_fld_hidden) = True
-            .Attributes(ISAFFieldAttributeEnum.saf_fld_unique) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
         End With
         mFields.Add(newField)
 
@@ -209,8 +209,8 @@ Public Class ERPersonTraining
         With newField
             .Name = "IDSAFFILE"
             .FType = SAFDataType.saf_int
-            .Attributes(ISAFFieldAttributeEnum.saf_fld_hidden) = True
-            .Attributes(ISAFFieldAttributeEnum.saf_fld_unique) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
         End With
         mFields.Add(newField)
 
@@ -221,7 +221,7 @@ Public Class ERPersonTraining
             .Name = "WRPERSON"
             .FType = SAFDataType.[object]
             .LinkObject = "WRPERSON"
-            .LinkAttributes = LinkAttributeEnum.ReferencedObject
+            .LinkAttributes = LinkAttributeEnum.LinkForward
             .LinkQuery = "ID=<?>"
             With .LinkProperty
                 .Name = "ID"
@@ -235,7 +235,7 @@ Public Class ERPersonTraining
             .Name = "ERTRAINING"
             .FType = SAFDataType.[object]
             .LinkObject = "ERTRAINING"
-            .LinkAttributes = LinkAttributeEnum.ReferencedObject
+            .LinkAttributes = LinkAttributeEnum.LinkForward
             .LinkQuery = "ID=<?>"
             With .LinkProperty
                 .Name = "ID"
@@ -250,9 +250,9 @@ Public Class ERPersonTraining
         With newField
             .Name = "ERPERSON"
             .FType = SAFDataType.[object]
-            .Attributes(ISAFFieldAttributeEnum.saf_fld_virtual) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRetrieveOnly) = True
             .LinkObject = "ERPERSON"
-            .LinkAttributes = LinkAttributeEnum.ReferencedObject
+            .LinkAttributes = LinkAttributeEnum.LinkForward
             .LinkQuery = "ID=<?>"
             With .LinkProperty
                 .Name = "ID"
@@ -266,7 +266,7 @@ Public Class ERPersonTraining
             .Name = "EREMPLOYEE"
             .FType = SAFDataType.[object]
             .LinkObject = "EREMPLOYEE"
-            .LinkAttributes = LinkAttributeEnum.ReferencedObject
+            .LinkAttributes = LinkAttributeEnum.LinkForward
             .LinkQuery = "ID=<?>"
             With .LinkProperty
                 .Name = "ID"
@@ -280,7 +280,7 @@ Public Class ERPersonTraining
             .Name = "SAFFILE"
             .FType = SAFDataType.[object]
             .LinkObject = "SAFFILE"
-            .LinkAttributes = LinkAttributeEnum.ReferencedObject
+            .LinkAttributes = LinkAttributeEnum.LinkForward
             .LinkQuery = "ID=<?>"
             With .LinkProperty
                 .Name = "ID"
@@ -391,10 +391,10 @@ Public Class ERPersonTraining
             Else
                 ' A dotted name writes into a linked object, splitting only at the first dot. For
                 ' "EREMPLOYEE.ID", p is 11, the link field is "EREMPLOYEE" and "ID" is set on that
-                ' object. showLinkedFields is switched on first so the link field returns an
+                ' object. SAFObjectAttributeSubPropertyAccess is switched on first so the link field returns an
                 ' object, and nothing here turns it back off.
                 If InStr(1, pIndex, ".") > 0 Then
-                    mData.let_Attributes(ISAFObjectAttributeEnum.showLinkedFields, True)
+                    mData.let_Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeSubPropertyAccess, True)
                     Dim p As Integer = InStr(1, pIndex, ".")
                     Dim t1 As ISAFObject = mData.Field(Left(pIndex, p - 1))
                     ' Any further dots stay in the name passed to the linked object.
@@ -447,11 +447,11 @@ Public Class ERPersonTraining
 
     ReadOnly Property IsValid() As Boolean Implements ISAFObject.IsValid
         Get
-            ' A failure copies the engine's error text, so Attributes(ErrorDescription) can report
+            ' A failure copies the engine's error text, so Attributes(SAFObjectAttributeErrorDescription) can report
             ' it afterwards.
             IsValid = mData.IsValid
             If Not IsValid Then
-                mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.ErrorDescription)
+                mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription)
             Else
                 If mData.EOF Then
                     IsValid = True
@@ -470,15 +470,15 @@ Public Class ERPersonTraining
     End Property
 
     ''' <summary>
-    ''' Answers Params, MultiValueFields, ErrorDescription, AllowAddNew, AllowUpdate and Type
+    ''' Answers SAFObjectAttributeIndexes, SAFObjectAttributeChildren, SAFObjectAttributeErrorDescription, AllowAddNew, AllowUpdate and SAFObjectAttributeClassID
     ''' itself. Every other attribute is read from mData.
     ''' </summary>
     Property Attributes(ByVal index As ISAFObjectAttributeEnum) As Object Implements ISAFObject.Attributes
         Get
             Select Case index
-                Case ISAFObjectAttributeEnum.Params
+                Case ISAFObjectAttributeEnum.SAFObjectAttributeIndexes
                     ' A new params set is built on every read. ID is both clustered and primary
-                    ' key. The two named indexes cover the fields marked IndexedIndex in
+                    ' key. The two named indexes cover the fields marked IndexNonUnique in
                     ' InitFields. IDEREMPLOYEE and IDSAFFILE get no index here.
                     Dim mParams As ISAFParams = SAFConnect.Parent.newISAFParams
                     SAFServFunctions.ParamsValue(mParams, New String() {"Clustered"}) = "ID"
@@ -486,10 +486,10 @@ Public Class ERPersonTraining
                     SAFServFunctions.ParamsValue(mParams, New String() {"I_ERPersonTraining_IDWRPERSON", "Field_1"}) = "IDWRPERSON"
                     SAFServFunctions.ParamsValue(mParams, New String() {"I_ERPersonTraining_IDERTRAINING", "Field_1"}) = "IDERTRAINING"
                     Return mParams
-                Case ISAFObjectAttributeEnum.MultiValueFields
+                Case ISAFObjectAttributeEnum.SAFObjectAttributeChildren
                     ' A two-dimensional array holding one row of three values.
                     Return New Object(,) {{"EPPersonRow", "IDERPERSONTRAINING", False}}
-                Case ISAFObjectAttributeEnum.ErrorDescription
+                Case ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription
                     Return mErrorDescription
                 ' Both of these are reported False whatever mData holds. The AddNew and Update
                 ' methods still forward to mData.
@@ -498,7 +498,7 @@ Public Class ERPersonTraining
                 Case ISAFObjectAttributeEnum.AllowUpdate
                     Return False
                 ' A fixed constant, not read from mData.
-                Case ISAFObjectAttributeEnum.Type
+                Case ISAFObjectAttributeEnum.SAFObjectAttributeClassID
                     Return 3095
                 Case Else
                     Return mData.Attributes(index)

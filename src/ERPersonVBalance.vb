@@ -21,7 +21,7 @@ Public Class ERPersonVBalance
     Private mParent As ISAFObject
     ''' <summary>
     ''' Last error text captured by IsValid. It stays empty until a validation fails and is returned
-    ''' by Attributes(saErrDescription).
+    ''' by Attributes(SAFObjectAttributeErrorDescription).
     ''' </summary>
     Private mErrorDescription As String = ""
     Private Function ISAFObject_Execute(ByVal name As String, Optional ByRef params As ISAFParams = Nothing, Optional ByVal pID As Integer = 0) As Object Implements ISAFObject.Execute
@@ -48,37 +48,37 @@ Public Class ERPersonVBalance
                 .FType = SAFDataType.saLong
                 ' ID is generated on insert and is the unique key. Callers should not set it on
                 ' new records.
-                .Attributes(ISAFFieldAttributeEnum.saAutoGenerate) = True
-                .Attributes(ISAFFieldAttributeEnum.saKey) = True
-                .IndexType = IndexTypeEnum.saIndexUnique
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeAutoIncrement) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+                .IndexType = IndexTypeEnum.IndexPrimary
             End With
             .Add(vNewField)
             vNewField = .NewField
             With vNewField
                 .Name = "SYS_FLAGS"
                 .FType = SAFDataType.saInteger
-                .Attributes(ISAFFieldAttributeEnum.saKey) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
             End With
             .Add(vNewField)
             vNewField = .NewField
             With vNewField
                 .Name = "VACATIONRESERVE"
                 .FType = SAFDataType.saNumeric
-                .Attributes(ISAFFieldAttributeEnum.saEditable) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
             End With
             .Add(vNewField)
             vNewField = .NewField
             With vNewField
                 .Name = "VACATIONBALANCE"
                 .FType = SAFDataType.saNumeric
-                .Attributes(ISAFFieldAttributeEnum.saEditable) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
             End With
             .Add(vNewField)
             vNewField = .NewField
             With vNewField
                 .Name = "TARIFFVACATION"
                 .FType = SAFDataType.saNumeric
-                .Attributes(ISAFFieldAttributeEnum.saEditable) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
             End With
             .Add(vNewField)
             vNewField = .NewField
@@ -87,56 +87,56 @@ Public Class ERPersonVBalance
                 .FType = SAFDataType.saString
                 .Size = 127
 
-                .Attributes(ISAFFieldAttributeEnum.saNotEmpty) = True
-                .Attributes(ISAFFieldAttributeEnum.saEditable) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRequired) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
             End With
             .Add(vNewField)
             vNewField = .NewField
             With vNewField
                 .Name = "EXPLANATION"
                 .FType = SAFDataType.saMemo
-                .Attributes(ISAFFieldAttributeEnum.saEditable) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
             End With
             .Add(vNewField)
             vNewField = .NewField
             With vNewField
                 .Name = "BEGINDATE"
                 .FType = SAFDataType.saDate
-                .Attributes(ISAFFieldAttributeEnum.saEditable) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
             End With
             .Add(vNewField)
             vNewField = .NewField
             With vNewField
                 .Name = "ADDVACATIONBALANCE"
                 .FType = SAFDataType.saNumeric
-                .Attributes(ISAFFieldAttributeEnum.saEditable) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
             End With
             .Add(vNewField)
             vNewField = .NewField
             With vNewField
                 .Name = "ADDVACATION"
                 .FType = SAFDataType.saNumeric
-                .Attributes(ISAFFieldAttributeEnum.saEditable) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
             End With
             .Add(vNewField)
             vNewField = .NewField
             With vNewField
                 .Name = "IDWRPERSON"
                 .FType = SAFDataType.saLong
-                .Attributes(ISAFFieldAttributeEnum.saKey) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
                 ' Each balance must reference a person and a pay holdback entry. The
                 ' duplicate-allowing index permits many balances per person or holdback.
-                .Attributes(ISAFFieldAttributeEnum.saRequired) = True
-                .IndexType = IndexTypeEnum.saIndexDuplicates
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
+                .IndexType = IndexTypeEnum.IndexNonUnique
             End With
             .Add(vNewField)
             vNewField = .NewField
             With vNewField
                 .Name = "IDWRPAYHOLDBACK"
                 .FType = SAFDataType.saLong
-                .Attributes(ISAFFieldAttributeEnum.saKey) = True
-                .Attributes(ISAFFieldAttributeEnum.saRequired) = True
-                .IndexType = IndexTypeEnum.saIndexDuplicates
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
+                .IndexType = IndexTypeEnum.IndexNonUnique
             End With
             .Add(vNewField)
             vNewField = .NewField
@@ -144,7 +144,7 @@ Public Class ERPersonVBalance
                 .Name = "WRPERSON"
                 .FType = SAFDataType.saLink
                 .LinkObject = "WRPERSON"
-                .LinkAttributes = LinkAttributeEnum.saFillAutomatically
+                .LinkAttributes = LinkAttributeEnum.LinkForward
                 ' The link query fills "<?>" with the value of the local field named in
                 ' LinkProperty.Value. Renaming IDWRPERSON or IDWRPAYHOLDBACK requires changing
                 ' these link properties too.
@@ -160,7 +160,7 @@ Public Class ERPersonVBalance
                 .Name = "WRPAYHOLDBACK"
                 .FType = SAFDataType.saLink
                 .LinkObject = "WRPAYHOLDBACK"
-                .LinkAttributes = LinkAttributeEnum.saFillAutomatically
+                .LinkAttributes = LinkAttributeEnum.LinkForward
                 .LinkQuery = "ID=<?>"
                 With .LinkProperty
                     .Name = "ID"
@@ -174,9 +174,9 @@ Public Class ERPersonVBalance
                 .FType = SAFDataType.saLink
                 ' This second link reuses IDWRPERSON to reach ERPERSON and is read-only in SQL.
                 ' Edits to the person go through WRPERSON.
-                .Attributes(ISAFFieldAttributeEnum.SqlLinkReadOnly) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRetrieveOnly) = True
                 .LinkObject = "ERPERSON"
-                .LinkAttributes = LinkAttributeEnum.saFillAutomatically
+                .LinkAttributes = LinkAttributeEnum.LinkForward
                 .LinkQuery = "ID=<?>"
                 With .LinkProperty
                     .Name = "ID"
@@ -187,7 +187,7 @@ Public Class ERPersonVBalance
         End With
         ' The cursor table and the default query name different tables. The cursor attribute
         ' points at WRPersonVBalance, while reads use ERPERSONVBALANCE.
-        mData.Attributes(ISAFObjectAttributeEnum.saCursorTable) = "SELECT * FROM WRPersonVBalance"
+        mData.Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeStorageQuery) = "SELECT * FROM WRPersonVBalance"
         mData.Query = "SELECT * FROM ERPERSONVBALANCE"
     End Sub
     Private ReadOnly Property ISAFObject_SAFType() As String Implements ISAFObject.SAFType
@@ -233,7 +233,7 @@ Public Class ERPersonVBalance
     Private Function ISAFObject_Requery(Optional ByVal memberQuery As Boolean = True, Optional ByVal deep As Boolean = False, Optional ByVal localQuery As Boolean = False) As Boolean Implements ISAFObject.Requery
         ISAFObject_Requery = mData.Requery(memberQuery, deep, localQuery)
     End Function
-    Private Function ISAFObject_Find(ByVal vFind As String, Optional ByVal direction As SAFFindDirectionEnum = SAFFindDirectionEnum.saFindSection) As Boolean Implements ISAFObject.Find
+    Private Function ISAFObject_Find(ByVal vFind As String, Optional ByVal direction As SAFFindDirectionEnum = SAFFindDirectionEnum.SAFFindForward) As Boolean Implements ISAFObject.Find
         ISAFObject_Find = mData.Find(vFind, direction)
     End Function
     Private Function ISAFObject_ChangeStructure(ByVal newFields As ISAFFields) As Boolean Implements ISAFObject.ChangeStructure
@@ -264,7 +264,7 @@ Public Class ERPersonVBalance
             ElseIf InStr(1, pIndex, ".") > 0 Then
                 ' The sub-object flag is raised before the write, so the change is tracked even
                 ' though it lands on a linked object.
-                mData.let_Attributes(ISAFObjectAttributeEnum.saSubObjectModified, True)
+                mData.let_Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeSubPropertyAccess, True)
                 ' Only the first dot splits the name. For "WRPERSON.X", vPos is 9, the sub-object
                 ' is field "WRPERSON" and field "X" is set on it. For "A.B.C", "B.C" is handed to
                 ' the sub-object.
@@ -315,8 +315,8 @@ Public Class ERPersonVBalance
             ISAFObject_IsValid = mData.IsValid
             If Not ISAFObject_IsValid Then
                 ' The error text is copied here so it can still be read through
-                ' Attributes(saErrDescription) after mData changes.
-                mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.saErrDescription)
+                ' Attributes(SAFObjectAttributeErrorDescription) after mData changes.
+                mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription)
                 ISAFObject_IsValid = False
             ElseIf mData.EOF Then
                 ISAFObject_IsValid = True
@@ -334,7 +334,7 @@ Public Class ERPersonVBalance
     Private Property ISAFObject_Attributes(ByVal index As ISAFObjectAttributeEnum) As Object Implements ISAFObject.Attributes
         Get
             Select Case index
-                Case ISAFObjectAttributeEnum.saSelectParams
+                Case ISAFObjectAttributeEnum.SAFObjectAttributeIndexes
                     ' The index definitions returned here must match the IndexType settings in
                     ' InitFields. ID is both clustered and primary, and the two link keys each get
                     ' their own index.
@@ -344,7 +344,7 @@ Public Class ERPersonVBalance
                     ParamsValue(vParams, "I_ERPersonVBalance_IDWRPERSON", "Field_1") = "IDWRPERSON"
                     ParamsValue(vParams, "I_ERPersonVBalance_IDWRPAYHOLDBACK", "Field_1") = "IDWRPAYHOLDBACK"
                     ISAFObject_Attributes = vParams
-                Case ISAFObjectAttributeEnum.saErrDescription
+                Case ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription
                     ISAFObject_Attributes = mErrorDescription
                 ' These cases return fixed values no matter what the setter stores. The setter
                 ' writes to mData, but these getters never read it back.
@@ -352,7 +352,7 @@ Public Class ERPersonVBalance
                     ISAFObject_Attributes = False
                 Case ISAFObjectAttributeEnum.saUseCursor
                     ISAFObject_Attributes = False
-                Case ISAFObjectAttributeEnum.saReadOnly
+                Case ISAFObjectAttributeEnum.SAFObjectAttributeClassID
                     ISAFObject_Attributes = 3097
                 Case Else
                     ISAFObject_Attributes = mData.Attributes(index)

@@ -47,9 +47,9 @@ Public Class ERPersonVacation
 		With field
 			.Name = "ID"
 			.FType = SAFDataType.sdtInteger
-			.Attributes(eFieldPrimaryKey) = True
-			.Attributes(eFieldKeyear) = True
-			.IndexType = IndexTypeEnum.sitClustered
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeAutoIncrement) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+			.IndexType = IndexTypeEnum.IndexPrimary
 		End With
 		fields.Add(field)
 		
@@ -57,7 +57,7 @@ Public Class ERPersonVacation
 		With field
 			.Name = "SYS_FLAGS"
 			.FType = SAFDataType.sdtLong
-			.Attributes(eFieldKeyear) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
 		End With
 		fields.Add(field)
 		
@@ -65,7 +65,7 @@ Public Class ERPersonVacation
 		With field
 			.Name = "YEARNUM"
 			.FType = SAFDataType.sdtLong
-			.Attributes(eFieldUserData) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
 		End With
 		fields.Add(field)
 		
@@ -74,7 +74,7 @@ Public Class ERPersonVacation
 			.Name = "TYPE"
 			.FType = SAFDataType.sdtString
 			.Size = 2
-			.Attributes(eFieldUserData) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
 		End With
 		fields.Add(field)
 		
@@ -83,8 +83,8 @@ Public Class ERPersonVacation
 			.Name = "NAME"
 			.FType = SAFDataType.sdtString
 			.Size = 127
-			.Attributes(eFieldMain) = True
-			.Attributes(eFieldUserData) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRequired) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
 		End With
 		fields.Add(field)
 		
@@ -93,16 +93,16 @@ Public Class ERPersonVacation
 			.Name = "METHOD"
 			.FType = SAFDataType.sdtString
 			.Size = 127
-			.Attributes(eFieldMain) = True
-			.Attributes(eFieldUserData) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRequired) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
 		End With
 		fields.Add(field)
 		
 		field = fields.newField
 		With field
 			.Name = "HOLIDAYSTAKEN"
-			.FType = SAFDataType.sdtNumeric
-			.Attributes(eFieldUserData) = True
+			.FType = SAFDataType.SAFBoolean
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
 		End With
 		fields.Add(field)
 		
@@ -111,7 +111,7 @@ Public Class ERPersonVacation
 			.Name = "FILELINK"
 			.FType = SAFDataType.sdtString
 			.Size = 255
-			.Attributes(eFieldUserData) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
 		End With
 		fields.Add(field)
 		
@@ -119,7 +119,7 @@ Public Class ERPersonVacation
 		With field
 			.Name = "EXPLANATION"
 			.FType = SAFDataType.sdtMemo
-			.Attributes(eFieldUserData) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
 		End With
 		fields.Add(field)
 		
@@ -127,7 +127,7 @@ Public Class ERPersonVacation
 		With field
 			.Name = "ENDDATE"
 			.FType = SAFDataType.sdtDate
-			.Attributes(eFieldUserData) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
 		End With
 		fields.Add(field)
 		
@@ -136,8 +136,8 @@ Public Class ERPersonVacation
 			.Name = "DOCNO"
 			.FType = SAFDataType.sdtString
 			.Size = 127
-			.Attributes(eFieldMain) = True
-			.Attributes(eFieldUserData) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRequired) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
 		End With
 		fields.Add(field)
 		
@@ -145,7 +145,7 @@ Public Class ERPersonVacation
 		With field
 			.Name = "DOCDATE"
 			.FType = SAFDataType.sdtDate
-			.Attributes(eFieldUserData) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
 		End With
 		fields.Add(field)
 		
@@ -153,7 +153,7 @@ Public Class ERPersonVacation
 		With field
 			.Name = "DAYCOUNT"
 			.FType = SAFDataType.sdtDouble
-			.Attributes(eFieldUserData) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
 		End With
 		fields.Add(field)
 		
@@ -161,15 +161,15 @@ Public Class ERPersonVacation
 		With field
 			.Name = "BEGINDATE"
 			.FType = SAFDataType.sdtDate
-			.Attributes(eFieldUserData) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
 		End With
 		fields.Add(field)
 		
 		field = fields.newField
 		With field
 			.Name = "ADDTOWORKINGYEAR"
-			.FType = SAFDataType.sdtNumeric
-			.Attributes(eFieldUserData) = True
+			.FType = SAFDataType.SAFBoolean
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
 		End With
 		fields.Add(field)
 		
@@ -177,7 +177,7 @@ Public Class ERPersonVacation
 		With field
 			.Name = "ACCOUNTBEGDATE"
 			.FType = SAFDataType.sdtDate
-			.Attributes(eFieldUserData) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
 		End With
 		fields.Add(field)
 		
@@ -186,9 +186,9 @@ Public Class ERPersonVacation
 		With field
 			.Name = "IDWRPERSON"
 			.FType = SAFDataType.sdtInteger
-			.Attributes(eFieldKeyear) = True
-			.Attributes(eFieldForeignKey) = True
-			.IndexType = IndexTypeEnum.sitNonClustered
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
+			.IndexType = IndexTypeEnum.IndexNonUnique
 		End With
 		fields.Add(field)
 		
@@ -197,9 +197,9 @@ Public Class ERPersonVacation
 		With field
 			.Name = "IDWRPAYACCOUNT"
 			.FType = SAFDataType.sdtInteger
-			.Attributes(eFieldKeyear) = True
-			.Attributes(eFieldForeignKey) = True
-			.IndexType = IndexTypeEnum.sitNonClustered
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
+			.IndexType = IndexTypeEnum.IndexNonUnique
 		End With
 		fields.Add(field)
 		
@@ -209,7 +209,7 @@ Public Class ERPersonVacation
 			.Name = "WRPERSON"
 			.FType = SAFDataType.sdtByRef
 			.LinkObject = "WRPERSON"
-			.LinkAttributes = LinkAttributeEnum.laRequery
+			.LinkAttributes = LinkAttributeEnum.LinkForward
 			.LinkQuery = "ID=<?>"
 			With .LinkProperty
 				.Name = "ID"
@@ -223,7 +223,7 @@ Public Class ERPersonVacation
 			.Name = "WRPAYACCOUNT"
 			.FType = SAFDataType.sdtByRef
 			.LinkObject = "WRPAYACCOUNT"
-			.LinkAttributes = LinkAttributeEnum.laRequery
+			.LinkAttributes = LinkAttributeEnum.LinkForward
 			.LinkQuery = "ID=<?>"
 			With .LinkProperty
 				.Name = "ID"
@@ -238,7 +238,7 @@ Public Class ERPersonVacation
 			.Name = "WDOCUMENTROW"
 			.FType = SAFDataType.sdtByRef
 			.LinkObject = "WDOCUMENTROW"
-			.LinkAttributes = LinkAttributeEnum.laMasterToMany
+			.LinkAttributes = LinkAttributeEnum.LinkReverse
 			.LinkQuery = "IDWRPERSONVACATION=<?>"
 			With .LinkProperty
 				.Name = "IDWRPERSONVACATION"
@@ -252,9 +252,9 @@ Public Class ERPersonVacation
 		With field
 			.Name = "ERPERSON"
 			.FType = SAFDataType.sdtByRef
-			.Attributes(eFieldForeignKey + eFieldService) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRetrieveOnly) = True
 			.LinkObject = "ERPERSON"
-			.LinkAttributes = LinkAttributeEnum.laRequery
+			.LinkAttributes = LinkAttributeEnum.LinkForward
 			.LinkQuery = "ID=<?>"
 			With .LinkProperty
 				.Name = "ID"
@@ -265,7 +265,7 @@ Public Class ERPersonVacation
 		
 		
 		'Setting attributes from save data
-		mData.Attributes(eObjectSaveData) = "SELECT * FROM WRPersonVacation"
+		mData.Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeStorageQuery) = "SELECT * FROM WRPersonVacation"
 		mData.Query = "SELECT * FROM ERPERSONVACATION"
 	End Sub
 
@@ -362,7 +362,7 @@ Public Class ERPersonVacation
 				mData.Field(pIndex) = value
 			ElseIf InStr(1, pIndex, ".", CompareMethod.Binary) Then
 				' Turned on before writing through the linked object, and left on afterwards.
-				mData.let_Attributes(eObjectRequeryByRef, True)
+				mData.let_Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeSubPropertyAccess, True)
 				Dim i As Integer = InStr(1, pIndex, ".", CompareMethod.Binary)
 				With CType(mData.Field(Left(pIndex, i - 1)), ISAFObject)
 					.Field(Mid(pIndex, i + 1)) = value
@@ -416,9 +416,9 @@ Public Class ERPersonVacation
 		Get
 			Dim ret As Boolean = mData.IsValid
 			If ret = False Then
-				' Kept so that Attributes(eObjectErrorDescription) returns the reason after
+				' Kept so that Attributes(SAFObjectAttributeErrorDescription) returns the reason after
 				' validation fails.
-				mErrorDescription = CStr(mData.Attributes(ISAFObjectAttributeEnum.eObjectErrorDescription))
+				mErrorDescription = CStr(mData.Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription))
 				Return False
 			End If
 			If mData.EOF Then
@@ -442,7 +442,7 @@ Public Class ERPersonVacation
 			' These attributes are answered here and never read from the data engine; any other
 			' index passes through.
 			Select Case index
-				Case ISAFObjectAttributeEnum.eObjectSaveDataParams
+				Case ISAFObjectAttributeEnum.SAFObjectAttributeIndexes
 					Dim params As ISAFParams
 					params = mSAFConnect.Parent.newISAFParams
 					ParamsValue(params, "Clustered") = "ID"
@@ -452,7 +452,7 @@ Public Class ERPersonVacation
 					ParamsValue(params, "I_ERPersonVacation_IDWRPERSON", "Field_1") = "IDWRPERSON"
 					ParamsValue(params, "I_ERPersonVacation_IDWRPAYACCOUNT", "Field_1") = "IDWRPAYACCOUNT"
 					Attributes = params
-				Case ISAFObjectAttributeEnum.eObjectUpdateLinks
+				Case ISAFObjectAttributeEnum.SAFObjectAttributeChildren
 					' 3x3 array, because VB bounds are inclusive. Each row holds a linked object
 					' name, its foreign key field pointing at this record's ID, and a flag.
 					Dim links(2, 2) As Object
@@ -466,13 +466,13 @@ Public Class ERPersonVacation
 					links(2, 1) = "IDWRPERSONVACATION"
 					links(2, 2) = False
 					Attributes = links
-				Case ISAFObjectAttributeEnum.eObjectErrorDescription
+				Case ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription
 					Attributes = mErrorDescription
 				Case ISAFObjectAttributeEnum.eAudit
 					Attributes = False
 				Case ISAFObjectAttributeEnum.eDelete
 					Attributes = False
-				Case ISAFObjectAttributeEnum.eSYS_FLAGS
+				Case ISAFObjectAttributeEnum.SAFObjectAttributeClassID
 					' Fixed for every instance; not read from the SYS_FLAGS field of the current
 					' record.
 					Attributes = 3096

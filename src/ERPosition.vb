@@ -31,10 +31,10 @@ Public Class ERPosition
     Private ReadOnly Property ISAFObject_IsValid() As Boolean Implements Mellaria.SAF.SAFTypeLibNET.ISAFObject.IsValid
         Get
             ' The underlying object's own checks run first. Its error text is copied because
-            ' Attributes(OBJECT_ATTR_ERRORDESCRIPTION) on this object returns mErrorDescription,
+            ' Attributes(SAFObjectAttributeErrorDescription) on this object returns mErrorDescription,
             ' not mData's.
             If Not mData.IsValid Then
-                mErrorDescription = mData.Attributes(Mellaria.SAF.SAFTypeLibNET.ISAFObjectAttributeEnum.OBJECT_ATTR_ERRORDESCRIPTION)
+                mErrorDescription = mData.Attributes(Mellaria.SAF.SAFTypeLibNET.ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription)
                 Return (False)
             End If
             ' With no current record there is no Code to check, so the object counts as valid.
@@ -45,7 +45,7 @@ Public Class ERPosition
             If IsDBNull(mData.Field("Code")) OrElse mData.Field("Code") = "" Then
                 ' The message is the translated field name followed directly by the translated
                 ' error text, with nothing added between them.
-                mErrorDescription = mSAFConnect.Parent.Translate("Code", SAFLanguageEnum.T_NAMES, SAFLanguageEnum.T_CURRENTLANGUAGE) & mSAFConnect.Parent.Translate("Err_MustHaveAValue", SAFLanguageEnum.T_NAMES, SAFLanguageEnum.T_CURRENTLANGUAGE)
+                mErrorDescription = mSAFConnect.Parent.Translate("Code", SAFLanguageEnum.SAFLanguageCurrent, SAFLanguageEnum.SAFLanguageDefault) & mSAFConnect.Parent.Translate("Err_MustHaveAValue", SAFLanguageEnum.SAFLanguageCurrent, SAFLanguageEnum.SAFLanguageDefault)
                 Return False
             End If
             
@@ -76,12 +76,12 @@ Public Class ERPosition
         
         ' Logging depends only on the audit setting, not on whether any merge succeeded. One entry
         ' is written for TargetID per call, not one per merged ID.
-        If (mSAFConnect.GetAudit(0, "REGISTER", Me.ISAFObject_SAFType, 0, 4) = 4) Then
+        If (mSAFConnect.GetAudit(0, "REGISTER", Me.ISAFObject_SAFType, 0, LogActivityEnum.LogActivityAggregate) = LogActivityEnum.LogActivityAggregate) Then
             ' Val turns TargetID into a number before it is placed in the SQL text. Text that is
             ' not numeric becomes 0, for example "12a" becomes 12 and "abc" becomes 0.
             obj = mSAFConnect.Parent.InitObject("SELECT Code FROM " & Me.ISAFObject_SAFType & " WHERE ID=" & Val(CStr(ParamsValue(pParams, "TargetID"))))
             If Not obj.EOF Then
-                mSAFConnect.WriteLog(LogActionEnum.LOG_ACTION_MODIFY, Me.ISAFObject_SAFType, ParamsValue(pParams, "TargetID"), Me.ISAFObject_SAFType & " Aggregated/Updated", obj("code"))
+                mSAFConnect.WriteLog(LogActionEnum.LogActionUpdate, Me.ISAFObject_SAFType, ParamsValue(pParams, "TargetID"), Me.ISAFObject_SAFType & " Aggregated/Updated", obj("code"))
             End If
             obj = Nothing
         End If
@@ -127,9 +127,9 @@ Public Class ERPosition
             With fld
                 .Name = "ID"
                 .FType = Mellaria.SAF.SAFTypeLibNET.SAFDataType.SAF_TYPE_INTEGER
-                .Attributes(ISAFFieldAttributeEnum.ATTR_UNIQUE) = True
-                .Attributes(ISAFFieldAttributeEnum.ATTR_STORE) = True
-                .IndexType = Mellaria.SAF.SAFTypeLibNET.IndexTypeEnum.INDEX_PRIMARY
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeAutoIncrement) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+                .IndexType = Mellaria.SAF.SAFTypeLibNET.IndexTypeEnum.IndexNonUnique
             End With
             .Add(fld)
             
@@ -137,7 +137,7 @@ Public Class ERPosition
             With fld
                 .Name = "SYS_FLAGS"
                 .FType = Mellaria.SAF.SAFTypeLibNET.SAFDataType.SAF_TYPE_BYTE
-                .Attributes(ISAFFieldAttributeEnum.ATTR_STORE) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
             End With
             .Add(fld)
 
@@ -146,7 +146,7 @@ Public Class ERPosition
                 .Name = "RECORD_STATE"
                 .FType = Mellaria.SAF.SAFTypeLibNET.SAFDataType.SAF_TYPE_STRING
                 .Size = 1
-                .Attributes(ISAFFieldAttributeEnum.ATTR_PROTECTED) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
             End With
             .Add(fld)
             
@@ -154,7 +154,7 @@ Public Class ERPosition
             With fld
                 .Name = "WORKLOAD"
                 .FType = Mellaria.SAF.SAFTypeLibNET.SAFDataType.SAF_TYPE_DOUBLE
-                .Attributes(ISAFFieldAttributeEnum.ATTR_PROTECTED) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
             End With
             .Add(fld)
 
@@ -162,7 +162,7 @@ Public Class ERPosition
             With fld
                 .Name = "TS"
                 .FType = Mellaria.SAF.SAFTypeLibNET.SAFDataType.SAF_TYPE_TIME
-                .Attributes(ISAFFieldAttributeEnum.ATTR_STORE) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
             End With
             .Add(fld)
             
@@ -171,8 +171,8 @@ Public Class ERPosition
                 .Name = "NAME"
                 .FType = Mellaria.SAF.SAFTypeLibNET.SAFDataType.SAF_TYPE_STRING
                 .Size = 127
-                .Attributes(ISAFFieldAttributeEnum.ATTR_MANDATORY) = True
-                .Attributes(ISAFFieldAttributeEnum.ATTR_PROTECTED) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRequired) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
                 
             End With
             .Add(fld)
@@ -181,11 +181,11 @@ Public Class ERPosition
                 .Name = "DXCODE"
                 .FType = Mellaria.SAF.SAFTypeLibNET.SAFDataType.SAF_TYPE_STRING
                 .Size = 127
-                .Attributes(ISAFFieldAttributeEnum.ATTR_MANDATORY) = True
-                .Attributes(ISAFFieldAttributeEnum.ATTR_PROTECTED) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRequired) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
                 ' DXCODE and CODE each carry a unique index. The matching index names are returned
-                ' from Attributes(OBJECT_ATTR_VECTOR_ORDERS).
-                .IndexType = Mellaria.SAF.SAFTypeLibNET.IndexTypeEnum.INDEX_UNIQUE
+                ' from Attributes(SAFObjectAttributeIndexes).
+                .IndexType = Mellaria.SAF.SAFTypeLibNET.IndexTypeEnum.IndexUnique
             End With
             .Add(fld)
             
@@ -194,9 +194,9 @@ Public Class ERPosition
                 .Name = "CODE"
                 .FType = Mellaria.SAF.SAFTypeLibNET.SAFDataType.SAF_TYPE_STRING
                 .Size = 127
-                .Attributes(ISAFFieldAttributeEnum.ATTR_MANDATORY) = True
-                .Attributes(ISAFFieldAttributeEnum.ATTR_PROTECTED) = True
-                .IndexType = Mellaria.SAF.SAFTypeLibNET.IndexTypeEnum.INDEX_UNIQUE
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRequired) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
+                .IndexType = Mellaria.SAF.SAFTypeLibNET.IndexTypeEnum.IndexUnique
             End With
             .Add(fld)
             
@@ -204,8 +204,8 @@ Public Class ERPosition
             With fld
                 .Name = "IDWRJOB"
                 .FType = Mellaria.SAF.SAFTypeLibNET.SAFDataType.SAF_TYPE_INTEGER
-                .Attributes(ISAFFieldAttributeEnum.ATTR_STORE) = True
-                .Attributes(ISAFFieldAttributeEnum.ATTR_ENABLED) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
             End With
             .Add(fld)
             
@@ -216,7 +216,7 @@ Public Class ERPosition
                 .FType = SAFDataType.SAF_TYPE_OBJECT
                 
                 .LinkObject = "ERDIVISIONPOS"
-                .LinkAttributes = LinkAttributeEnum.LINK_VECTOR_SORTED
+                .LinkAttributes = LinkAttributeEnum.LinkReverse
                 .LinkQuery = "IDERPOSITION=<?>"
                 With .LinkProperty
                     .Name = "IDERPOSITION"
@@ -232,7 +232,7 @@ Public Class ERPosition
                 .FType = SAFDataType.SAF_TYPE_OBJECT
                 
                 .LinkObject = "WRJOB"
-                .LinkAttributes = LinkAttributeEnum.LINK_RECORD
+                .LinkAttributes = LinkAttributeEnum.LinkForward
                 .LinkQuery = "ID=<?>"
                 With .LinkProperty
                     .Name = "ID"
@@ -247,9 +247,9 @@ Public Class ERPosition
             With fld
                 .Name = "ERJOB"
                 .FType = SAFDataType.SAF_TYPE_OBJECT
-                .Attributes(ISAFFieldAttributeEnum.ATTR_DIRECT_EDIT) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRetrieveOnly) = True
                 .LinkObject = "ERJOB"
-                .LinkAttributes = LinkAttributeEnum.LINK_RECORD
+                .LinkAttributes = LinkAttributeEnum.LinkForward
                 .LinkQuery = "ID=<?>"
                 With .LinkProperty
                     .Name = "ID"
@@ -300,8 +300,8 @@ Public Class ERPosition
         str1 = ServFunctions.CheckUniqueFields(mData)
         If str1 <> "" Then
             Me.ISAFObject_CancelUpdate()
-            mData.Attributes(Mellaria.SAF.SAFTypeLibNET.ISAFObjectAttributeEnum.OBJECT_ATTR_SHOWERROR) = False
-            mData.Attributes(Mellaria.SAF.SAFTypeLibNET.ISAFObjectAttributeEnum.OBJECT_ATTR_ERRORDESCRIPTION) = str1
+            mData.Attributes(Mellaria.SAF.SAFTypeLibNET.ISAFObjectAttributeEnum.SAFObjectAttributeValid) = False
+            mData.Attributes(Mellaria.SAF.SAFTypeLibNET.ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription) = str1
             ISAFObject_Update = False
             Exit Function
         End If
@@ -349,7 +349,7 @@ Public Class ERPosition
     End Function
 
     Private Function ISAFObject_Find(ByVal vFind As String,
-            Optional ByVal direction As SAFFindDirectionEnum = SAFFindDirectionEnum.SAF_DIRECTION_FORWARD) As Boolean Implements Mellaria.SAF.SAFTypeLibNET.ISAFObject.Find
+            Optional ByVal direction As SAFFindDirectionEnum = SAFFindDirectionEnum.SAFFindForward) As Boolean Implements Mellaria.SAF.SAFTypeLibNET.ISAFObject.Find
         ISAFObject_Find = mData.Find(vFind, direction)
     End Function
 
@@ -393,7 +393,7 @@ Public Class ERPosition
             ' "B.C" on A.
             If InStr(1, pIndex, ".", 0) > 0 Then
                 ' The user-options attribute is turned on before any dotted write.
-                mData.Attributes(Mellaria.SAF.SAFTypeLibNET.ISAFObjectAttributeEnum.OBJECT_ATTR_USEROPTIONS) = True
+                mData.Attributes(Mellaria.SAF.SAFTypeLibNET.ISAFObjectAttributeEnum.SAFObjectAttributeSubPropertyAccess) = True
                 Dim pos As Integer
                 pos = InStr(1, pIndex, ".", 0)
                 Dim obj As Mellaria.SAF.SAFTypeLibNET.ISAFObject
@@ -461,7 +461,7 @@ Public Class ERPosition
             Select Case index
                 ' These entries describe the same primary and unique indexes that InitFields
                 ' declares. They must change together with the field definitions.
-                Case ISAFObjectAttributeEnum.OBJECT_ATTR_VECTOR_ORDERS
+                Case ISAFObjectAttributeEnum.SAFObjectAttributeIndexes
                     Dim order As Mellaria.SAF.SAFParamsTypeLib.ISAFParams
                     order = mSAFConnect.Parent.newISAFParams
                     ParamsValue(order, "Clustered") = "ID"
@@ -471,7 +471,7 @@ Public Class ERPosition
                     ParamsValue(order, "U_ERPosition_CODE", "Unique") = True
                     ParamsValue(order, "U_ERPosition_CODE", "Field_1") = "CODE"
                     Return order
-                Case ISAFObjectAttributeEnum.OBJECT_ATTR_VECTORS
+                Case ISAFObjectAttributeEnum.SAFObjectAttributeChildren
                     
                     ' The bounds (4, 2) give 5 rows and 3 columns. Each row holds a table name,
                     ' its column that refers to this position, and a flag.
@@ -493,14 +493,14 @@ Public Class ERPosition
                     objIDPath(4, 2) = False
                     
                     Return objIDPath
-                Case ISAFObjectAttributeEnum.OBJECT_ATTR_ERRORDESCRIPTION
+                Case ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription
                     Return mErrorDescription
                 ' Moving content or directory is always reported as False for this type.
                 Case ISAFObjectAttributeEnum.OBJECT_ATTR_MOVECONTENT
                     Return False
                 Case ISAFObjectAttributeEnum.OBJECT_ATTR_MOVEDIRECTORY
                     Return False
-                Case ISAFObjectAttributeEnum.OBJECT_ATTR_SAFTYPE
+                Case ISAFObjectAttributeEnum.SAFObjectAttributeClassID
                     Return 3098
                 Case Else
                     Return mData.Attributes(index)

@@ -21,15 +21,15 @@ Public Class ERTraining
 	Private ReadOnly Property ISAFObject_IsValid As Boolean Implements ISAFObject.IsValid
 		Get
 			If Not mData.IsValid Then
-				' Copy the inner error so the sbjError attribute, which returns mErrorDescription,
+				' Copy the inner error so the SAFObjectAttributeErrorDescription attribute, which returns mErrorDescription,
 				' reports it.
-				mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.sbjError)
+				mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription)
 				Return False
 			ElseIf mData.EOF Then
 				' With no current record there is no Code to check, so this counts as valid.
 				Return True
 			ElseIf IsDBNull(mData.Field("Code")) OrElse mData.Field("Code") = "" Then
-				mErrorDescription = mSAFConnect.Parent.Translate("Code", SAFLanguageEnum.sfResName, SAFLanguageEnum.sfErrorMessage) & mSAFConnect.Parent.Translate("Err_MustHaveAValue", SAFLanguageEnum.sfResName, SAFLanguageEnum.sfErrorMessage)
+				mErrorDescription = mSAFConnect.Parent.Translate("Code", SAFLanguageEnum.SAFLanguageCurrent, SAFLanguageEnum.SAFLanguageDefault) & mSAFConnect.Parent.Translate("Err_MustHaveAValue", SAFLanguageEnum.SAFLanguageCurrent, SAFLanguageEnum.SAFLanguageDefault)
 				Return False
 			End If
 			Return True
@@ -52,14 +52,14 @@ Public Class ERTraining
 			End If
 		Next
 		' The audit entry depends only on the audit setting, not on whether any merge succeeded.
-		If mSAFConnect.GetAudit(0, "REGISTER", SAFType, 0, 4) = 4 Then
+		If mSAFConnect.GetAudit(0, "REGISTER", SAFType, 0, LogActivityEnum.LogActivityAggregate) = LogActivityEnum.LogActivityAggregate Then
 			Dim lTrainingRecord As ISAFObject
 			' Val and CLng force TargetID to a number before it is put into the SQL. Non-numeric
 			' text becomes 0.
-			lTrainingRecord = mSAFConnect.Parent.InitObject("SELECT Code FROM " & SAFType & " WHERE ID=" & CLng(Val(CStr(ParamsValue(pParams, "TargetID")))), "", "", "", SAFRecordSetType.sfReadOnly)
+			lTrainingRecord = mSAFConnect.Parent.InitObject("SELECT Code FROM " & SAFType & " WHERE ID=" & CLng(Val(CStr(ParamsValue(pParams, "TargetID")))), "", "", "", SAFRecordSetType.SAFRecordSetReadOnly)
 			' No matching record means no log entry.
 			If Not lTrainingRecord.EOF Then
-				mSAFConnect.WriteLog(LogActionEnum.sfChangedRecord, SAFType, ParamsValue(pParams, "TargetID"), SAFType & " Aggregated/Updated", lTrainingRecord.Field("code"), 0)
+				mSAFConnect.WriteLog(LogActionEnum.LogActionUpdate, SAFType, ParamsValue(pParams, "TargetID"), SAFType & " Aggregated/Updated", lTrainingRecord.Field("code"), 0)
 			End If
 			lTrainingRecord = Nothing
 		End If
@@ -92,9 +92,9 @@ Public Class ERTraining
 			With lField
 				.Name = "ID"
 				.FType = SAFDataType.sfInteger
-				.Attributes(ISAFFieldAttributeEnum.sbjNoUpdate) = True
-				.Attributes(ISAFFieldAttributeEnum.sbjIsSysField) = True
-				.IndexType = IndexTypeEnum.sfPrimary
+				.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeAutoIncrement) = True
+				.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+				.IndexType = IndexTypeEnum.IndexPrimary
 			End With
 			.Add(lField)
 
@@ -102,7 +102,7 @@ Public Class ERTraining
 			With lField
 				.Name = "SYS_FLAGS"
 				.FType = SAFDataType.sfLong
-				.Attributes(ISAFFieldAttributeEnum.sbjIsSysField) = True
+				.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
 			End With
 			.Add(lField)
 
@@ -111,7 +111,7 @@ Public Class ERTraining
 				.Name = "RECORD_STATE"
 				.FType = SAFDataType.sfStrings
 				.Size = 1
-				.Attributes(ISAFFieldAttributeEnum.sbjCodeField) = True
+				.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
 			End With
 			.Add(lField)
 
@@ -119,7 +119,7 @@ Public Class ERTraining
 			With lField
 				.Name = "TS"
 				.FType = SAFDataType.sfDate
-				.Attributes(ISAFFieldAttributeEnum.sbjIsSysField) = True
+				.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
 			End With
 			.Add(lField)
 
@@ -128,8 +128,8 @@ Public Class ERTraining
 				.Name = "NAME"
 				.FType = SAFDataType.sfStrings
 				.Size = 127
-				.Attributes(ISAFFieldAttributeEnum.sbjUniqueField) = True
-				.Attributes(ISAFFieldAttributeEnum.sbjCodeField) = True
+				.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRequired) = True
+				.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
 			End With
 			.Add(lField)
 
@@ -138,9 +138,9 @@ Public Class ERTraining
 				.Name = "DXCODE"
 				.FType = SAFDataType.sfStrings
 				.Size = 127
-				.Attributes(ISAFFieldAttributeEnum.sbjUniqueField) = True
-				.Attributes(ISAFFieldAttributeEnum.sbjCodeField) = True
-				.IndexType = IndexTypeEnum.sfSecondary
+				.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRequired) = True
+				.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
+				.IndexType = IndexTypeEnum.IndexUnique
 			End With
 			.Add(lField)
 
@@ -149,9 +149,9 @@ Public Class ERTraining
 				.Name = "CODE"
 				.FType = SAFDataType.sfStrings
 				.Size = 127
-				.Attributes(ISAFFieldAttributeEnum.sbjUniqueField) = True
-				.Attributes(ISAFFieldAttributeEnum.sbjCodeField) = True
-				.IndexType = IndexTypeEnum.sfSecondary
+				.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRequired) = True
+				.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
+				.IndexType = IndexTypeEnum.IndexUnique
 			End With
 			.Add(lField)
 		End With
@@ -192,8 +192,8 @@ Public Class ERTraining
 		lMsg = CheckUniqueFields(mData)
 		If lMsg <> "" Then
 			ISAFObject_CancelUpdate()
-			mData.Attributes(ISAFObjectAttributeEnum.sbjValid) = False
-			mData.Attributes(ISAFObjectAttributeEnum.sbjError) = lMsg
+			mData.Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeValid) = False
+			mData.Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription) = lMsg
 			Return False
 		End If
 		ISAFObject_Update = mData.Update
@@ -238,7 +238,7 @@ Public Class ERTraining
 		Return mData.Requery(memberQuery, deep, localQuery)
 	End Function
 
-	Private Function ISAFObject_Find(ByVal vFind As String, Optional ByVal direction As SAFFindDirectionEnum = SAFFindDirectionEnum.sfEQ) As Boolean Implements ISAFObject.Find
+	Private Function ISAFObject_Find(ByVal vFind As String, Optional ByVal direction As SAFFindDirectionEnum = SAFFindDirectionEnum.SAFFindForward) As Boolean Implements ISAFObject.Find
 		Return mData.Find(vFind, direction)
 	End Function
 
@@ -270,7 +270,7 @@ Public Class ERTraining
 			If IsReference(value) AndAlso Not (TypeOf value Is String) Then
 				mData.Field(pIndex) = value
 			ElseIf InStr(1, pIndex, ".", CompareMethod.Binary) > 0 Then
-				mData.Attributes(ISAFObjectAttributeEnum.sbjNullableNavID) = True
+				mData.Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeSubPropertyAccess) = True
 				Dim lIndex As Integer = InStr(1, pIndex, ".", CompareMethod.Binary)
 				Dim pList As ISAFObject
 				pList = mData.Field(Left(pIndex, lIndex - 1))
@@ -332,7 +332,7 @@ Public Class ERTraining
 	Private Property ISAFObject_Attributes(ByVal index As ISAFObjectAttributeEnum) As Object Implements ISAFObject.Attributes
 		Get
 			Select Case index
-				Case Mellaria.SAF.SAFTypeLibNET.ISAFObjectAttributeEnum.sbjFieldDefinitions
+				Case Mellaria.SAF.SAFTypeLibNET.ISAFObjectAttributeEnum.SAFObjectAttributeIndexes
 					'Custom defined unique fields
 					Dim lParams As SAFParamsTypeLib.ISAFParams
 					lParams = mSAFConnect.Parent.newISAFParams()
@@ -344,7 +344,7 @@ Public Class ERTraining
 					ParamsValue(lParams, "U_ERTraining_CODE", "Field_1") = "CODE"
 					Return lParams
 
-				Case Mellaria.SAF.SAFTypeLibNET.ISAFObjectAttributeEnum.sbjBindingList
+				Case Mellaria.SAF.SAFTypeLibNET.ISAFObjectAttributeEnum.SAFObjectAttributeChildren
 					' Each row holds a table name, its column that refers to this register, and a
 					' flag.
 					Dim lListList(1, 2) As Object
@@ -356,7 +356,7 @@ Public Class ERTraining
 					lListList(1, 2) = False
 					Return lListList
 
-				Case Mellaria.SAF.SAFTypeLibNET.ISAFObjectAttributeEnum.sbjError
+				Case Mellaria.SAF.SAFTypeLibNET.ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription
 					Return mErrorDescription
 
 				Case Mellaria.SAF.SAFTypeLibNET.ISAFObjectAttributeEnum.sbjIsREADONLY
@@ -365,7 +365,7 @@ Public Class ERTraining
 				Case Mellaria.SAF.SAFTypeLibNET.ISAFObjectAttributeEnum.sbjInTransaction
 					Return False
 
-				Case Mellaria.SAF.SAFTypeLibNET.ISAFObjectAttributeEnum.sbjXMLSearch
+				Case Mellaria.SAF.SAFTypeLibNET.ISAFObjectAttributeEnum.SAFObjectAttributeClassID
 					Return 3100
 
 				Case Else

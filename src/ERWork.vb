@@ -15,9 +15,9 @@ Public Class ERWork
     Private ReadOnly Property ISAFObject_IsValid() As Boolean Implements ISAFObject.IsValid
         Get
             If mData.IsValid = False Then
-                ' The text is copied into mErrorDescription because this object's own ERR_SOURCE
+                ' The text is copied into mErrorDescription because this object's own SAFObjectAttributeErrorDescription
                 ' attribute returns that field, not the data layer's value.
-                mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.ERR_SOURCE)
+                mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription)
                 ISAFObject_IsValid = False
             Else
                 ' With no current record there is nothing to check, so an empty set or a position
@@ -28,7 +28,7 @@ Public Class ERWork
                     ' IsDBNull is tested first and OrElse short-circuits, so CStr never sees a
                     ' DBNull value. Both a null and an empty Code fail validation.
                     If IsDBNull(mData.Field("Code")) OrElse CStr(mData.Field("Code")) = "" Then
-                        mErrorDescription = mSAFConnect.Parent.Translate("Code", SAFLanguageEnum.saflAutoTrans, SAFLanguageEnum.saflProfile) & mSAFConnect.Parent.Translate("Err_MustHaveAValue", SAFLanguageEnum.saflAutoTrans, SAFLanguageEnum.saflProfile)
+                        mErrorDescription = mSAFConnect.Parent.Translate("Code", SAFLanguageEnum.SAFLanguageCurrent, SAFLanguageEnum.SAFLanguageDefault) & mSAFConnect.Parent.Translate("Err_MustHaveAValue", SAFLanguageEnum.SAFLanguageCurrent, SAFLanguageEnum.SAFLanguageDefault)
                         ISAFObject_IsValid = False
                     Else
                         ISAFObject_IsValid = True
@@ -49,13 +49,13 @@ Public Class ERWork
             End If
         Next pParam
         ' The merge is logged against TargetID only when the audit level for this register is 4.
-        If mSAFConnect.GetAudit(0, "REGISTER", ISAFObject_SAFType, 0, 4) = 4 Then
+        If mSAFConnect.GetAudit(0, "REGISTER", ISAFObject_SAFType, 0, LogActivityEnum.LogActivityAggregate) = LogActivityEnum.LogActivityAggregate Then
             ' The target is found by walking the register, so no value goes into the SQL.
-            rs = mSAFConnect.Parent.InitObject(ISAFObject_SAFType, "", "", "", SAFRecordSetType.SAFForwardOnly)
+            rs = mSAFConnect.Parent.InitObject(ISAFObject_SAFType, "", "", "", SAFRecordSetType.SAFRecordSetReadOnly)
             Do While Not rs.EOF AndAlso CInt(rs.Field("ID")) <> CInt(Val(CStr(SAFServFunctions.ParamsValue(pParams, "TargetID"))))
                 rs.NextRec()
             Loop
-            If Not rs.EOF Then mSAFConnect.WriteLog(LogActionEnum.LogAction_Modify, ISAFObject_SAFType, SAFServFunctions.ParamsValue(pParams, "TargetID"), ISAFObject_SAFType & " Aggregated/Updated", rs.Field("code"), 0)
+            If Not rs.EOF Then mSAFConnect.WriteLog(LogActionEnum.LogActionUpdate, ISAFObject_SAFType, SAFServFunctions.ParamsValue(pParams, "TargetID"), ISAFObject_SAFType & " Aggregated/Updated", rs.Field("code"), 0)
             rs = Nothing
         End If
     End Function
@@ -90,9 +90,9 @@ Public Class ERWork
             With xField
                 .Name = "ID"
                 .FType = SAFDataType.saftInteger
-                .Attributes(ISAFFieldAttributeEnum.REQUIRED) = True
-                .Attributes(ISAFFieldAttributeEnum.SYSTEM) = True
-                .IndexType = IndexTypeEnum.saflIndexPrimary
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeAutoIncrement) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+                .IndexType = IndexTypeEnum.IndexPrimary
             End With
             .Add(xField)
 
@@ -101,7 +101,7 @@ Public Class ERWork
             With xField
                 .Name = "SYS_FLAGS"
                 .FType = SAFDataType.saftLong
-                .Attributes(ISAFFieldAttributeEnum.SYSTEM) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
             End With
             .Add(xField)
 
@@ -112,7 +112,7 @@ Public Class ERWork
                 .FType = SAFDataType.saftString
                 ' A single-character state field.
                 .Size = 1
-                .Attributes(ISAFFieldAttributeEnum.FRMSTATE) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
             End With
             .Add(xField)
 
@@ -121,7 +121,7 @@ Public Class ERWork
             With xField
                 .Name = "TS"
                 .FType = SAFDataType.saftDate
-                .Attributes(ISAFFieldAttributeEnum.SYSTEM) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
             End With
             .Add(xField)
 
@@ -131,8 +131,8 @@ Public Class ERWork
                 .Name = "SERIES"
                 .FType = SAFDataType.saftString
                 .Size = 127
-                .Attributes(ISAFFieldAttributeEnum.GRID) = True
-                .Attributes(ISAFFieldAttributeEnum.FRMSTATE) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRequired) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
             End With
             .Add(xField)
 
@@ -142,8 +142,8 @@ Public Class ERWork
                 .Name = "NAME"
                 .FType = SAFDataType.saftString
                 .Size = 127
-                .Attributes(ISAFFieldAttributeEnum.GRID) = True
-                .Attributes(ISAFFieldAttributeEnum.FRMSTATE) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRequired) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
             End With
             .Add(xField)
 
@@ -152,7 +152,7 @@ Public Class ERWork
             With xField
                 .Name = "ISCONTRACT"
                 .FType = SAFDataType.saftBoolean
-                .Attributes(ISAFFieldAttributeEnum.FRMSTATE) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
             End With
             .Add(xField)
 
@@ -162,11 +162,11 @@ Public Class ERWork
                 .Name = "DXCODE"
                 .FType = SAFDataType.saftString
                 .Size = 127
-                .Attributes(ISAFFieldAttributeEnum.GRID) = True
-                .Attributes(ISAFFieldAttributeEnum.FRMSTATE) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRequired) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
                 ' This unique index is what makes a filled-in DXCode collide with existing rows on
                 ' Update.
-                .IndexType = IndexTypeEnum.saflIndexUnique
+                .IndexType = IndexTypeEnum.IndexUnique
             End With
             .Add(xField)
 
@@ -176,8 +176,8 @@ Public Class ERWork
                 .Name = "DOCNO"
                 .FType = SAFDataType.saftString
                 .Size = 127
-                .Attributes(ISAFFieldAttributeEnum.GRID) = True
-                .Attributes(ISAFFieldAttributeEnum.FRMSTATE) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRequired) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
             End With
             .Add(xField)
 
@@ -187,10 +187,10 @@ Public Class ERWork
                 .Name = "CODE"
                 .FType = SAFDataType.saftString
                 .Size = 127
-                .Attributes(ISAFFieldAttributeEnum.GRID) = True
-                .Attributes(ISAFFieldAttributeEnum.FRMSTATE) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRequired) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
                 ' CODE is unique here, and IsValid also requires it to be non-empty.
-                .IndexType = IndexTypeEnum.saflIndexUnique
+                .IndexType = IndexTypeEnum.IndexUnique
             End With
             .Add(xField)
         End With
@@ -231,13 +231,13 @@ Public Class ERWork
         ' 5 Xor 256 = 261 and 5 And 261 = 5, so it is unchanged.
         mData.Field("SYS_FLAGS") = (CInt(mData.Field("SYS_FLAGS")) And (CInt(mData.Field("SYS_FLAGS")) Xor 256))
         ' On a duplicate, the pending edit is cancelled, which also discards the DXCode, TS and
-        ' SYS_FLAGS values set above. The message is left in the data layer's ERR_SOURCE attribute
+        ' SYS_FLAGS values set above. The message is left in the data layer's SAFObjectAttributeErrorDescription attribute
         ' for IsValid to pick up.
         xErr = SAFServFunctions.CheckUniqueFields(mData)
         If xErr <> "" Then
             ISAFObject_CancelUpdate()
-            mData.Attributes(ISAFObjectAttributeEnum.LASTERRORVALID) = False
-            mData.Attributes(ISAFObjectAttributeEnum.ERR_SOURCE) = xErr
+            mData.Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeValid) = False
+            mData.Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription) = xErr
             ISAFObject_Update = False
         Else
             ISAFObject_Update = mData.Update
@@ -284,7 +284,7 @@ Public Class ERWork
         ISAFObject_Requery = mData.Requery(memberQuery, deep, localQuery)
     End Function
 
-    Private Function ISAFObject_Find(ByVal vFind As String, Optional ByVal direction As SAFFindDirectionEnum = SAFFindDirectionEnum.saflDefault) As Boolean Implements ISAFObject.Find
+    Private Function ISAFObject_Find(ByVal vFind As String, Optional ByVal direction As SAFFindDirectionEnum = SAFFindDirectionEnum.SAFFindForward) As Boolean Implements ISAFObject.Find
         ISAFObject_Find = mData.Find(vFind, direction)
     End Function
 
@@ -323,7 +323,7 @@ Public Class ERWork
                 ' first dot splits the name, so "A.B.C" sets "B.C" on A. References that are not
                 ' strings skip this and are stored directly.
                 If InStr(1, pIndex, ".") > 0 Then
-                    mData.Attributes(ISAFObjectAttributeEnum.LATEBOUND) = True
+                    mData.Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeSubPropertyAccess) = True
                     Dim pos As Integer = InStr(1, pIndex, ".")
                     Dim pObj As ISAFObject = mData.Field(Left(pIndex, pos - 1))
                     pObj.Field(Mid(pIndex, pos + 1)) = value
@@ -389,7 +389,7 @@ Public Class ERWork
             Select Case index
                 ' These keys must match the index types declared in InitFields: ID is the primary
                 ' key, and DXCODE and CODE are unique.
-                Case ISAFObjectAttributeEnum.CLKEYSCHEMA
+                Case ISAFObjectAttributeEnum.SAFObjectAttributeIndexes
                     params = mSAFConnect.Parent.newISAFParams
                     SAFServFunctions.ParamsValue(params, "Clustered") = "ID"
                     SAFServFunctions.ParamsValue(params, "Primary") = "ID"
@@ -399,7 +399,7 @@ Public Class ERWork
                     SAFServFunctions.ParamsValue(params, "U_ERWork_CODE", "Field_1") = "CODE"
                     ISAFObject_Attributes = params
 
-                Case ISAFObjectAttributeEnum.RELATIONS
+                Case ISAFObjectAttributeEnum.SAFObjectAttributeChildren
                     ' The bounds (1, 2) give two rows of three columns each: related type, linking
                     ' column and a flag.
                     m = New Object(1, 2) {}
@@ -407,7 +407,7 @@ Public Class ERWork
                     m(1, 0) = "EPPersonRow" : m(1, 1) = "IDERWORK" : m(1, 2) = False
                     ISAFObject_Attributes = m
 
-                Case ISAFObjectAttributeEnum.ERR_SOURCE
+                Case ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription
                     ISAFObject_Attributes = mErrorDescription
 
                 ' Both attributes are always False here, whatever the current position.
@@ -417,7 +417,7 @@ Public Class ERWork
                 Case ISAFObjectAttributeEnum.BOF_TO_EOF
                     ISAFObject_Attributes = False
 
-                Case ISAFObjectAttributeEnum.RECORDCODEMASK
+                Case ISAFObjectAttributeEnum.SAFObjectAttributeClassID
                     ISAFObject_Attributes = 1066
 
                 Case Else

@@ -23,7 +23,7 @@ Public Class WREducation
     Private ReadOnly Property ISAFObject_IsValid() As Boolean Implements Mellaria.SAF.SAFTypeLibNET.ISAFObject.IsValid
         Get
             If Not mData.IsValid Then
-                mErrorDescription = CStr(mData.Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.sattrLastErrorDescription))
+                mErrorDescription = CStr(mData.Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription))
                 Return False
             End If
             ' With no current record there is nothing to check, so it counts as valid.
@@ -35,8 +35,8 @@ Public Class WREducation
             If IsDBNull(mData.Field("Code")) OrElse CStr(mData.Field("Code")) = "" Then
                 ' The message is the translated field label followed by the translated rule text,
                 ' falling back to English.
-                mErrorDescription = mSAFConnect.Parent.Translate("Code", SAFTypeLibNET.SAFLanguageEnum.safCurrentLanguage, SAFTypeLibNET.SAFLanguageEnum.safEnglish) & _
-                    mSAFConnect.Parent.Translate("Err_MustHaveAValue", SAFTypeLibNET.SAFLanguageEnum.safCurrentLanguage, SAFTypeLibNET.SAFLanguageEnum.safEnglish)
+                mErrorDescription = mSAFConnect.Parent.Translate("Code", SAFTypeLibNET.SAFLanguageEnum.SAFLanguageCurrent, SAFTypeLibNET.SAFLanguageEnum.SAFLanguageDefault) & _
+                    mSAFConnect.Parent.Translate("Err_MustHaveAValue", SAFTypeLibNET.SAFLanguageEnum.SAFLanguageCurrent, SAFTypeLibNET.SAFLanguageEnum.SAFLanguageDefault)
                 Return False
             End If
             Return True
@@ -65,13 +65,13 @@ Public Class WREducation
         Next pParam
         ' The merge is logged only when the audit level returned for this register is 4. It is
         ' logged against TargetID with the target's code, whether or not any merge succeeded.
-        If mSAFConnect.GetAudit(0, "REGISTER", Me.SAFType, 0, 4) = 4 Then
+        If mSAFConnect.GetAudit(0, "REGISTER", Me.SAFType, 0, SAFTypeLibNET.LogActivityEnum.LogActivityAggregate) = SAFTypeLibNET.LogActivityEnum.LogActivityAggregate Then
             ' Val turns a non-numeric TargetID into 0, so the query stays numeric.
             rs = mSAFConnect.Parent.InitObject("SELECT Code FROM " & Me.SAFType & _
-                " WHERE ID=" & CInt(Val(CStr(SAFServFunctions.ParamsValue(pParams, "TargetID")))), "", "", "", SAFTypeLibNET.SAFRecordSetType.safReadOnly)
+                " WHERE ID=" & CInt(Val(CStr(SAFServFunctions.ParamsValue(pParams, "TargetID")))), "", "", "", SAFTypeLibNET.SAFRecordSetType.SAFRecordSetReadOnly)
             ' No log line is written when the target record no longer exists.
             If Not rs.EOF Then _
-                mSAFConnect.WriteLog(SAFTypeLibNET.LogActionEnum.laLinkIn, _
+                mSAFConnect.WriteLog(SAFTypeLibNET.LogActionEnum.LogActionUpdate, _
                                     Me.SAFType, CInt(SAFServFunctions.ParamsValue(pParams, "TargetID")), Me.SAFType & " Aggregated/Updated", CStr(rs.Field("code")), 0)
             rs = Nothing
         End If
@@ -100,7 +100,7 @@ Public Class WREducation
 
     ''' <summary>
     ''' Defines the table's columns. The clustered ID and the unique DXCODE and CODE indexes must
-    ''' match the index names returned for sattrClustering.
+    ''' match the index names returned for SAFObjectAttributeIndexes.
     ''' </summary>
     Private Sub InitFields()
         Dim NewFld As SAFTypeLibNET.ISAFField
@@ -110,9 +110,9 @@ Public Class WREducation
             With NewFld
                 .Name = "ID"
                 .FType = SAFTypeLibNET.SAFDataType.safInteger
-                .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.fattrAutoIncrement) = True
-                .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.fattrNotNull) = True
-                .IndexType = SAFTypeLibNET.IndexTypeEnum.safIndexClustered
+                .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeAutoIncrement) = True
+                .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+                .IndexType = SAFTypeLibNET.IndexTypeEnum.IndexPrimary
             End With
             .Add(NewFld)
 
@@ -120,7 +120,7 @@ Public Class WREducation
             With NewFld
                 .Name = "SYS_FLAGS"
                 .FType = SAFTypeLibNET.SAFDataType.safLong
-                .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.fattrNotNull) = True
+                .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
             End With
             .Add(NewFld)
 
@@ -129,7 +129,7 @@ Public Class WREducation
                 .Name = "RECORD_STATE"
                 .FType = SAFTypeLibNET.SAFDataType.safString
                 .Size = 1
-                .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.fattrIsTranslatable) = True
+                .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
             End With
             .Add(NewFld)
 
@@ -137,7 +137,7 @@ Public Class WREducation
             With NewFld
                 .Name = "TS"
                 .FType = SAFTypeLibNET.SAFDataType.safDate
-                .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.fattrNotNull) = True
+                .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
             End With
             .Add(NewFld)
 
@@ -146,8 +146,8 @@ Public Class WREducation
                 .Name = "NAME"
                 .FType = SAFTypeLibNET.SAFDataType.safString
                 .Size = 127
-                .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.fattrOrdered) = True
-                .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.fattrIsTranslatable) = True
+                .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeRequired) = True
+                .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
             End With
             .Add(NewFld)
             NewFld = .newField
@@ -155,9 +155,9 @@ Public Class WREducation
                 .Name = "DXCODE"
                 .FType = SAFTypeLibNET.SAFDataType.safString
                 .Size = 127
-                .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.fattrOrdered) = True
-                .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.fattrIsTranslatable) = True
-                .IndexType = SAFTypeLibNET.IndexTypeEnum.safIndexUnique
+                .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeRequired) = True
+                .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
+                .IndexType = SAFTypeLibNET.IndexTypeEnum.IndexUnique
             End With
             .Add(NewFld)
             NewFld = .newField
@@ -165,9 +165,9 @@ Public Class WREducation
                 .Name = "CODE"
                 .FType = SAFTypeLibNET.SAFDataType.safString
                 .Size = 127
-                .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.fattrOrdered) = True
-                .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.fattrIsTranslatable) = True
-                .IndexType = SAFTypeLibNET.IndexTypeEnum.safIndexUnique
+                .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeRequired) = True
+                .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
+                .IndexType = SAFTypeLibNET.IndexTypeEnum.IndexUnique
             End With
             .Add(NewFld)
         End With
@@ -207,8 +207,8 @@ Public Class WREducation
         ErrDescr = SAFServFunctions.CheckUniqueFields(mData)
         If ErrDescr <> "" Then
             ISAFObject_CancelUpdate()
-            mData.Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.sattrLastErrorNumber) = False
-            mData.Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.sattrLastErrorDescription) = ErrDescr
+            mData.Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.SAFObjectAttributeValid) = False
+            mData.Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription) = ErrDescr
             Return False
         End If
         ISAFObject_Update = mData.Update
@@ -243,7 +243,7 @@ Public Class WREducation
     Private Function ISAFObject_Requery(Optional ByVal memberQuery As Boolean = True, Optional ByVal deep As Boolean = False, Optional ByVal localQuery As Boolean = False) As Boolean Implements Mellaria.SAF.SAFTypeLibNET.ISAFObject.Requery
         ISAFObject_Requery = mData.Requery(memberQuery, deep, localQuery)
     End Function
-    Private Function ISAFObject_Find(ByVal vFind As String, Optional ByVal direction As Mellaria.SAF.SAFTypeLibNET.SAFFindDirectionEnum = Mellaria.SAF.SAFTypeLibNET.SAFFindDirectionEnum.safFindFromStart) As Boolean Implements Mellaria.SAF.SAFTypeLibNET.ISAFObject.Find
+    Private Function ISAFObject_Find(ByVal vFind As String, Optional ByVal direction As Mellaria.SAF.SAFTypeLibNET.SAFFindDirectionEnum = Mellaria.SAF.SAFTypeLibNET.SAFFindDirectionEnum.SAFFindForward) As Boolean Implements Mellaria.SAF.SAFTypeLibNET.ISAFObject.Find
         ISAFObject_Find = mData.Find(vFind, direction)
     End Function
     Private Function ISAFObject_ChangeStructure(ByVal newFields As Mellaria.SAF.SAFTypeLibNET.ISAFFields) As Boolean Implements Mellaria.SAF.SAFTypeLibNET.ISAFObject.ChangeStructure
@@ -273,7 +273,7 @@ Public Class WREducation
             If IsReference(pValue) AndAlso Not TypeOf pValue Is String Then
                 mData.Field(pIndex) = pValue
             ElseIf InStr(1, pIndex, ".") > 0 Then
-                mData.let_Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.sattrSilent, True)
+                mData.let_Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.SAFObjectAttributeSubPropertyAccess, True)
                 Dim pos As Integer = InStr(1, pIndex, ".")
                 Dim x As SAFTypeLibNET.ISAFObject
                 x = CType(mData.Field(Left(pIndex, pos - 1)), SAFTypeLibNET.ISAFObject)
@@ -331,7 +331,7 @@ Public Class WREducation
             Select Case index
                 ' These index names and fields describe the same keys as the IndexType settings in
                 ' InitFields, so change both together.
-                Case Mellaria.SAF.SAFTypeLibNET.ISAFObjectAttributeEnum.sattrClustering
+                Case Mellaria.SAF.SAFTypeLibNET.ISAFObjectAttributeEnum.SAFObjectAttributeIndexes
                     Params = mSAFConnect.Parent.newISAFParams
                     SAFServFunctions.ParamsValue(Params, "Clustered") = "ID"
                     SAFServFunctions.ParamsValue(Params, "Primary") = "ID"
@@ -340,7 +340,7 @@ Public Class WREducation
                     SAFServFunctions.ParamsValue(Params, "U_WREducation_CODE", "Unique") = True
                     SAFServFunctions.ParamsValue(Params, "U_WREducation_CODE", "Field_1") = "CODE"
                     Return Params
-                Case Mellaria.SAF.SAFTypeLibNET.ISAFObjectAttributeEnum.sattrReferences
+                Case Mellaria.SAF.SAFTypeLibNET.ISAFObjectAttributeEnum.SAFObjectAttributeChildren
                     ' Each row lists a table and the column in it that points to this register,
                     ' followed by a flag. Adding a row means enlarging the array bounds.
                     Dim Refs(2, 2) As Object
@@ -357,7 +357,7 @@ Public Class WREducation
                     Refs(2, 2) = False
 
                     Return Refs
-                Case Mellaria.SAF.SAFTypeLibNET.ISAFObjectAttributeEnum.sattrLastErrorDescription
+                Case Mellaria.SAF.SAFTypeLibNET.ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription
                     Return mErrorDescription
                 ' Both deletable attributes are answered here as False and never reach the inner
                 ' object.
@@ -366,7 +366,7 @@ Public Class WREducation
                 Case Mellaria.SAF.SAFTypeLibNET.ISAFObjectAttributeEnum.sattrUndeletable
                     Return False
                 ' This table version is returned as a fixed value, not read from the inner object.
-                Case Mellaria.SAF.SAFTypeLibNET.ISAFObjectAttributeEnum.sattrTableVersion
+                Case Mellaria.SAF.SAFTypeLibNET.ISAFObjectAttributeEnum.SAFObjectAttributeClassID
                     Return 3151
                 Case Else
                     Return mData.Attributes(index)

@@ -63,8 +63,8 @@ Public Class WRPersonDependent
                 .Name = "ID"
                 .FType = SAFDataType.SAFLongInt
                 .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeAutoIncrement) = True
-                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeIDNotInDB) = True
-                .IndexType = IndexTypeEnum.SAFIndexClustered
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+                .IndexType = IndexTypeEnum.IndexPrimary
             End With
             .Add(fld)
             
@@ -72,7 +72,7 @@ Public Class WRPersonDependent
             With fld
                 .Name = "SYS_FLAGS"
                 .FType = SAFDataType.SAFInteger
-                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeIDNotInDB) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
             End With
             .Add(fld)
             
@@ -82,7 +82,7 @@ Public Class WRPersonDependent
                 .FType = SAFDataType.SAFText
                 .Size = 127
                 .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRequired) = True
-                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeIndex) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
             End With
             .Add(fld)
 
@@ -92,7 +92,7 @@ Public Class WRPersonDependent
                 .FType = SAFDataType.SAFText
                 .Size = 127
                 .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRequired) = True
-                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeIndex) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
             End With
             .Add(fld)
 
@@ -102,7 +102,7 @@ Public Class WRPersonDependent
                 .FType = SAFDataType.SAFText
                 .Size = 127
                 .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRequired) = True
-                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeIndex) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
             End With
             .Add(fld)
 
@@ -111,7 +111,7 @@ Public Class WRPersonDependent
                 .Name = "FILELINK"
                 .FType = SAFDataType.SAFText
                 .Size = 255
-                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeIndex) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
             End With
             .Add(fld)
 
@@ -119,7 +119,7 @@ Public Class WRPersonDependent
             With fld
                 .Name = "DATEBIRTH"
                 .FType = SAFDataType.SAFDateTime
-                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeIndex) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
             End With
             .Add(fld)
 
@@ -129,9 +129,9 @@ Public Class WRPersonDependent
             With fld
                 .Name = "IDWRPERSON"
                 .FType = SAFDataType.SAFLongInt
-                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeIDNotInDB) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
                 .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
-                .IndexType = IndexTypeEnum.SAFIndexPrimary
+                .IndexType = IndexTypeEnum.IndexNonUnique
             End With
             .Add(fld)
 
@@ -139,7 +139,7 @@ Public Class WRPersonDependent
             With fld
                 .Name = "IDSAFFILE"
                 .FType = SAFDataType.SAFLongInt
-                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeIDNotInDB) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
                 .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
             End With
             .Add(fld)
@@ -150,7 +150,7 @@ Public Class WRPersonDependent
                 .Name = "WRPERSON"
                 .FType = SAFDataType.SAFLinkedObject
                 .LinkObject = "WRPERSON"
-                .LinkAttributes = LinkAttributeEnum.SAFLinkPrimary
+                .LinkAttributes = LinkAttributeEnum.LinkForward
                 .LinkQuery = "ID=<?>"
                 With .LinkProperty
                     .Name = "ID"
@@ -166,7 +166,7 @@ Public Class WRPersonDependent
                 .FType = SAFDataType.SAFLinkedObject
                 .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRetrieveOnly) = True
                 .LinkObject = "ERPERSON"
-                .LinkAttributes = LinkAttributeEnum.SAFLinkPrimary
+                .LinkAttributes = LinkAttributeEnum.LinkForward
                 .LinkQuery = "ID=<?>"
                 With .LinkProperty
                     .Name = "ID"
@@ -181,7 +181,7 @@ Public Class WRPersonDependent
                 .Name = "SAFFILE"
                 .FType = SAFDataType.SAFLinkedObject
                 .LinkObject = "SAFFILE"
-                .LinkAttributes = LinkAttributeEnum.SAFLinkPrimary
+                .LinkAttributes = LinkAttributeEnum.LinkForward
                 .LinkQuery = "ID=<?>"
                 With .LinkProperty
                     .Name = "ID"
@@ -294,7 +294,7 @@ Public Class WRPersonDependent
                 mData.Field(pIndex) = value
             ElseIf InStr(1, pIndex, ".") > 0 Then
                 ' Eager loading is switched on before the child is read through its field.
-                mData.let_Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeEagerLoad, True)
+                mData.let_Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeSubPropertyAccess, True)
                 Dim pos As Integer = InStr(1, pIndex, ".")
                 Dim child As ISAFObject = mData.Field(Left(pIndex, pos - 1))
                 child.Field(Mid(pIndex, pos + 1)) = value
@@ -358,13 +358,13 @@ Public Class WRPersonDependent
             Select Case index
                 ' Each read builds a new params object. It describes the indexes: clustered and
                 ' primary on ID, and a secondary index on IDWRPERSON.
-                Case ISAFObjectAttributeEnum.SAFObjectAttributeConnect
+                Case ISAFObjectAttributeEnum.SAFObjectAttributeIndexes
                     Dim p As ISAFParams = mSAFConnect.Parent.newISAFParams
                     SAFServFunctions.ParamsValue(p, "Clustered") = "ID"
                     SAFServFunctions.ParamsValue(p, "Primary") = "ID"
                     SAFServFunctions.ParamsValue(p, "I_WRPersonDependent_IDWRPERSON", "Field_1") = "IDWRPERSON"
                     Attributes = p
-                Case ISAFObjectAttributeEnum.SAFObjectAttributeChildrenInfo
+                Case ISAFObjectAttributeEnum.SAFObjectAttributeChildren
                     ' One child type, EPPersonRow, refers to this record through its
                     ' IDWRPERSONDEPENDENT field.
                     Dim temp(,) As Object = {{"EPPersonRow", "IDWRPERSONDEPENDENT", False}}
@@ -375,7 +375,7 @@ Public Class WRPersonDependent
                     Attributes = False
                 Case ISAFObjectAttributeEnum.SAFObjectAttributeIsEnabled
                     Attributes = False
-                Case ISAFObjectAttributeEnum.SAFObjectAttributeMaxScript
+                Case ISAFObjectAttributeEnum.SAFObjectAttributeClassID
                     Attributes = 3155
                 ' Any attribute not answered here comes from the record handler.
                 Case Else

@@ -41,16 +41,16 @@ Public Class WRPersonEducation
 			.FType = Mellaria.SAF.SAFTypeLibNET.SAFDataType.saInt
 			' ID is the hidden primary key and the clustering index, and FieldsDefault declares
 			' the same.
-			.Attributes(Mellaria.SAF.SAFTypeLibNET.ISAFFieldAttributeEnum.isafFieldAttrPrimaryKey) = True
-			.Attributes(Mellaria.SAF.SAFTypeLibNET.ISAFFieldAttributeEnum.isafFieldAttrInvisible) = True
-			.IndexType = SAFTypeLibNET.IndexTypeEnum.INDEX_CLUSTERING
+			.Attributes(Mellaria.SAF.SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeAutoIncrement) = True
+			.Attributes(Mellaria.SAF.SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+			.IndexType = SAFTypeLibNET.IndexTypeEnum.IndexPrimary
 		End With
 		mFields.Add(mField)
 		mField = mFields.newField
 		With mField
 			.Name = "SYS_FLAGS"
 			.FType = Mellaria.SAF.SAFTypeLibNET.SAFDataType.saInteger
-			.Attributes(Mellaria.SAF.SAFTypeLibNET.ISAFFieldAttributeEnum.isafFieldAttrInvisible) = True
+			.Attributes(Mellaria.SAF.SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
 		End With
 		mFields.Add(mField)
 		mField = mFields.newField
@@ -60,8 +60,8 @@ Public Class WRPersonEducation
 			.Size = 127
 			' SPECIALITY, SCHOOL and DIPLOMANO are the required fields. The graduation date,
 			' diploma date and file link may be left empty.
-			.Attributes(Mellaria.SAF.SAFTypeLibNET.ISAFFieldAttributeEnum.isafFieldAttrRequired) = True
-			.Attributes(Mellaria.SAF.SAFTypeLibNET.ISAFFieldAttributeEnum.isafFieldAttrInvertedLabel) = True
+			.Attributes(Mellaria.SAF.SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeRequired) = True
+			.Attributes(Mellaria.SAF.SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
 		End With
 		mFields.Add(mField)
 		mField = mFields.newField
@@ -69,15 +69,15 @@ Public Class WRPersonEducation
 			.Name = "SCHOOL"
 			.FType = Mellaria.SAF.SAFTypeLibNET.SAFDataType.saVarchar
 			.Size = 127
-			.Attributes(Mellaria.SAF.SAFTypeLibNET.ISAFFieldAttributeEnum.isafFieldAttrRequired) = True
-			.Attributes(Mellaria.SAF.SAFTypeLibNET.ISAFFieldAttributeEnum.isafFieldAttrInvertedLabel) = True
+			.Attributes(Mellaria.SAF.SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeRequired) = True
+			.Attributes(Mellaria.SAF.SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
 		End With
 		mFields.Add(mField)
 		mField = mFields.newField
 		With mField
 			.Name = "GRADUATIONDATE"
 			.FType = Mellaria.SAF.SAFTypeLibNET.SAFDataType.saDate
-			.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.isafFieldAttrInvertedLabel) = True
+			.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
 		End With
 		mFields.Add(mField)
 		mField = mFields.newField
@@ -85,7 +85,7 @@ Public Class WRPersonEducation
 			.Name = "FILELINK"
 			.FType = Mellaria.SAF.SAFTypeLibNET.SAFDataType.saVarchar
 			.Size = 255
-			.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.isafFieldAttrInvertedLabel) = True
+			.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
 		End With
 		mFields.Add(mField)
 		mField = mFields.newField
@@ -93,42 +93,42 @@ Public Class WRPersonEducation
 			.Name = "DIPLOMANO"
 			.FType = Mellaria.SAF.SAFTypeLibNET.SAFDataType.saVarchar
 			.Size = 127
-			.Attributes(Mellaria.SAF.SAFTypeLibNET.ISAFFieldAttributeEnum.isafFieldAttrRequired) = True
-			.Attributes(Mellaria.SAF.SAFTypeLibNET.ISAFFieldAttributeEnum.isafFieldAttrInvertedLabel) = True
+			.Attributes(Mellaria.SAF.SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeRequired) = True
+			.Attributes(Mellaria.SAF.SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
 		End With
 		mFields.Add(mField)
 		mField = mFields.newField
 		With mField
 			.Name = "DIPLOMADATE"
 			.FType = Mellaria.SAF.SAFTypeLibNET.SAFDataType.saDate
-			.Attributes(Mellaria.SAF.SAFTypeLibNET.ISAFFieldAttributeEnum.isafFieldAttrInvertedLabel) = True
+			.Attributes(Mellaria.SAF.SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
 		End With
 		mFields.Add(mField)
 		mField = mFields.newField
 		With mField
 			.Name = "IDWRPERSON"
 			.FType = Mellaria.SAF.SAFTypeLibNET.SAFDataType.saInt
-			.Attributes(Mellaria.SAF.SAFTypeLibNET.ISAFFieldAttributeEnum.isafFieldAttrInvisible) = True
-			.Attributes(Mellaria.SAF.SAFTypeLibNET.ISAFFieldAttributeEnum.isafFieldAttrNoLabel) = True
+			.Attributes(Mellaria.SAF.SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+			.Attributes(Mellaria.SAF.SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
 			' This index matches I_WRPersonEducation_IDWRPERSON in FieldsDefault.
-			.IndexType = SAFTypeLibNET.IndexTypeEnum.INDEX_PRIMARY
+			.IndexType = SAFTypeLibNET.IndexTypeEnum.IndexNonUnique
 		End With
 		mFields.Add(mField)
 		mField = mFields.newField
 		With mField
 			.Name = "IDWREDUCATION"
 			.FType = Mellaria.SAF.SAFTypeLibNET.SAFDataType.saInt
-			.Attributes(Mellaria.SAF.SAFTypeLibNET.ISAFFieldAttributeEnum.isafFieldAttrInvisible) = True
-			.Attributes(Mellaria.SAF.SAFTypeLibNET.ISAFFieldAttributeEnum.isafFieldAttrNoLabel) = True
-			.IndexType = SAFTypeLibNET.IndexTypeEnum.INDEX_PRIMARY
+			.Attributes(Mellaria.SAF.SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+			.Attributes(Mellaria.SAF.SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
+			.IndexType = SAFTypeLibNET.IndexTypeEnum.IndexNonUnique
 		End With
 		mFields.Add(mField)
 		mField = mFields.newField
 		With mField
 			.Name = "IDSAFFILE"
 			.FType = Mellaria.SAF.SAFTypeLibNET.SAFDataType.saInt
-			.Attributes(Mellaria.SAF.SAFTypeLibNET.ISAFFieldAttributeEnum.isafFieldAttrInvisible) = True
-			.Attributes(Mellaria.SAF.SAFTypeLibNET.ISAFFieldAttributeEnum.isafFieldAttrNoLabel) = True
+			.Attributes(Mellaria.SAF.SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+			.Attributes(Mellaria.SAF.SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
 		End With
 		mFields.Add(mField)
 		mField = mFields.newField
@@ -163,7 +163,7 @@ Public Class WRPersonEducation
 			' Uses the same IDWRPERSON column as WRPERSON, but is marked link-hidden.
 			.Name = "ERPERSON"
 			.FType = SAFTypeLibNET.SAFDataType.saLinkObject
-			.Attributes(Mellaria.SAF.SAFTypeLibNET.ISAFFieldAttributeEnum.isafFieldAttrLinkHidden) = True
+			.Attributes(Mellaria.SAF.SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeRetrieveOnly) = True
 			.LinkObject = "ERPERSON"
 			.LinkAttributes = &H4000S
 			.LinkQuery = "ID=<?>"
@@ -235,7 +235,7 @@ Public Class WRPersonEducation
 	Private Function Requery(Optional ByVal memberQuery As Boolean = True, Optional ByVal deep As Boolean = False, Optional ByVal localQuery As Boolean = False) As Boolean Implements SAFTypeLibNET.ISAFObject.Requery
 		Requery = mData.Requery(memberQuery, deep, localQuery)
 	End Function
-	Private Function Find(ByVal vFind As String, Optional ByVal direction As SAFTypeLibNET.SAFFindDirectionEnum = SAFTypeLibNET.SAFFindDirectionEnum.saFindDirForward) As Boolean Implements SAFTypeLibNET.ISAFObject.Find
+	Private Function Find(ByVal vFind As String, Optional ByVal direction As SAFTypeLibNET.SAFFindDirectionEnum = SAFTypeLibNET.SAFFindDirectionEnum.SAFFindForward) As Boolean Implements SAFTypeLibNET.ISAFObject.Find
 		Find = mData.Find(vFind, direction)
 	End Function
 	Private Function ChangeStructure(ByVal newFields As SAFTypeLibNET.ISAFFields) As Boolean Implements SAFTypeLibNET.ISAFObject.ChangeStructure
@@ -267,7 +267,7 @@ Public Class WRPersonEducation
 			ElseIf InStr(1, pIndex, ".") > 0 Then
 				' The link-init attribute is set before the linked object is fetched, so that
 				' Field returns an ISAFObject the CType can accept.
-				mData.let_Attributes(Mellaria.SAF.SAFTypeLibNET.ISAFObjectAttributeEnum.saObjAttrInitFieldLink, True)
+				mData.let_Attributes(Mellaria.SAF.SAFTypeLibNET.ISAFObjectAttributeEnum.SAFObjectAttributeSubPropertyAccess, True)
 				Dim dotPos As Integer = InStr(1, pIndex, ".")
 				Dim mObject As Mellaria.SAF.SAFTypeLibNET.ISAFObject
 				mObject = CType(mData.Field(Left(pIndex, dotPos - 1)), Mellaria.SAF.SAFTypeLibNET.ISAFObject)
@@ -317,9 +317,9 @@ Public Class WRPersonEducation
 			ret = mData.IsValid
 			If Not ret Then
 				' The engine's error text is kept here so that
-				' Attributes(saObjAttrLastErrorDescription) can return it. It stays empty until
+				' Attributes(SAFObjectAttributeErrorDescription) can return it. It stays empty until
 				' validation fails.
-				mErrorDescription = CType(mData.Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.saObjAttrLastErrorDescription), String)
+				mErrorDescription = CType(mData.Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription), String)
 				IsValid = False
 				Exit Property
 			End If
@@ -345,14 +345,14 @@ Public Class WRPersonEducation
 				' These index names and columns must match the IndexType flags and field names set
 				' in InitFields. ID is both the clustered and the primary key, and each
 				' foreign-key column gets its own one-field index.
-				Case Mellaria.SAF.SAFTypeLibNET.ISAFObjectAttributeEnum.saObjAttrFieldsDefault
+				Case Mellaria.SAF.SAFTypeLibNET.ISAFObjectAttributeEnum.SAFObjectAttributeIndexes
 					SAFParams = mSAFConnect.Parent.newISAFParams
 					ParamsValue(SAFParams, New String() {"Clustered"}) = "ID"
 					ParamsValue(SAFParams, New String() {"Primary"}) = "ID"
 					ParamsValue(SAFParams, New String() {"I_WRPersonEducation_IDWRPERSON", "Field_1"}) = "IDWRPERSON"
 					ParamsValue(SAFParams, New String() {"I_WRPersonEducation_IDWREDUCATION", "Field_1"}) = "IDWREDUCATION"
 					Attributes = SAFParams
-				Case Mellaria.SAF.SAFTypeLibNET.ISAFObjectAttributeEnum.saObjAttrLastErrorDescription
+				Case Mellaria.SAF.SAFTypeLibNET.ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription
 					Attributes = mErrorDescription
 				' Create and delete are always reported as allowed for this object, whatever the
 				' engine would say.
@@ -360,7 +360,7 @@ Public Class WRPersonEducation
 					Attributes = False
 				Case Mellaria.SAF.SAFTypeLibNET.ISAFObjectAttributeEnum.saObjAttrNoDelete
 					Attributes = False
-				Case Mellaria.SAF.SAFTypeLibNET.ISAFObjectAttributeEnum.saObjAttrStorageType
+				Case Mellaria.SAF.SAFTypeLibNET.ISAFObjectAttributeEnum.SAFObjectAttributeClassID
 					Attributes = 3157
 				Case Else
 					Attributes = mData.Attributes(index)

@@ -78,9 +78,9 @@ Implements ISAFObject
             With aField
                 .Name = "ID"
                 .FType = SAFDataType.varInteger
-                .Attributes(flsIsPrimaryKey) = True
-                .Attributes(flsIsHidden) = True
-                .IndexType = IndexTypeEnum.indexUnique
+                .Attributes(SAFFieldAttributeAutoIncrement) = True
+                .Attributes(SAFFieldAttributeSystem) = True
+                .IndexType = IndexTypeEnum.IndexUnique
             End With
             .Add(aField)
 
@@ -88,7 +88,7 @@ Implements ISAFObject
             With aField
                 .Name = "SYS_FLAGS"
                 .FType = SAFDataType.varLong
-                .Attributes(flsIsHidden) = True
+                .Attributes(SAFFieldAttributeSystem) = True
             End With
             .Add(aField)
 
@@ -96,7 +96,7 @@ Implements ISAFObject
             With aField
                 .Name = "BEGINDATE"
                 .FType = SAFDataType.varDate
-                .Attributes(flsIsFilterable) = True
+                .Attributes(SAFFieldAttributeUserData) = True
             End With
             .Add(aField)
 
@@ -108,8 +108,8 @@ Implements ISAFObject
                 .Name = "BEGINDOC"
                 .FType = SAFDataType.varString
                 .Size = 127
-                .Attributes(flsRequired) = True
-                .Attributes(flsIsFilterable) = True
+                .Attributes(SAFFieldAttributeRequired) = True
+                .Attributes(SAFFieldAttributeUserData) = True
             End With
             .Add(aField)
 
@@ -118,8 +118,8 @@ Implements ISAFObject
                 .Name = "DIVISION"
                 .FType = SAFDataType.varString
                 .Size = 127
-                .Attributes(flsRequired) = True
-                .Attributes(flsIsFilterable) = True
+                .Attributes(SAFFieldAttributeRequired) = True
+                .Attributes(SAFFieldAttributeUserData) = True
             End With
             .Add(aField)
 
@@ -127,7 +127,7 @@ Implements ISAFObject
             With aField
                 .Name = "EMPLEXPORT"
                 .FType = SAFDataType.varBoolean
-                .Attributes(flsIsFilterable) = True
+                .Attributes(SAFFieldAttributeUserData) = True
             End With
             .Add(aField)
 
@@ -135,7 +135,7 @@ Implements ISAFObject
             With aField
                 .Name = "EMPLEXPORTEDBEGIN"
                 .FType = SAFDataType.varBoolean
-                .Attributes(flsIsFilterable) = True
+                .Attributes(SAFFieldAttributeUserData) = True
             End With
             .Add(aField)
 
@@ -143,7 +143,7 @@ Implements ISAFObject
             With aField
                 .Name = "EMPLEXPORTEDEND"
                 .FType = SAFDataType.varBoolean
-                .Attributes(flsIsFilterable) = True
+                .Attributes(SAFFieldAttributeUserData) = True
             End With
             .Add(aField)
 
@@ -151,7 +151,7 @@ Implements ISAFObject
             With aField
                 .Name = "EMPLFREEZE"
                 .FType = SAFDataType.varBoolean
-                .Attributes(flsIsFilterable) = True
+                .Attributes(SAFFieldAttributeUserData) = True
             End With
             .Add(aField)
 
@@ -160,7 +160,7 @@ Implements ISAFObject
                 .Name = "EMPLNOTE"
                 .FType = SAFDataType.varString
                 .Size = 255
-                .Attributes(flsIsFilterable) = True
+                .Attributes(SAFFieldAttributeUserData) = True
             End With
             .Add(aField)
 
@@ -168,7 +168,7 @@ Implements ISAFObject
             With aField
                 .Name = "EMPLOYMENTBEGIN"
                 .FType = SAFDataType.varDate
-                .Attributes(flsIsFilterable) = True
+                .Attributes(SAFFieldAttributeUserData) = True
             End With
             .Add(aField)
 
@@ -177,8 +177,8 @@ Implements ISAFObject
                 .Name = "EMPLREGCODE"
                 .FType = SAFDataType.varString
                 .Size = 127
-                .Attributes(flsRequired) = True
-                .Attributes(flsIsFilterable) = True
+                .Attributes(SAFFieldAttributeRequired) = True
+                .Attributes(SAFFieldAttributeUserData) = True
             End With
             .Add(aField)
 
@@ -186,7 +186,7 @@ Implements ISAFObject
             With aField
                 .Name = "ENDDATE"
                 .FType = SAFDataType.varDate
-                .Attributes(flsIsFilterable) = True
+                .Attributes(SAFFieldAttributeUserData) = True
             End With
             .Add(aField)
 
@@ -195,8 +195,8 @@ Implements ISAFObject
                 .Name = "ENDDOC"
                 .FType = SAFDataType.varString
                 .Size = 127
-                .Attributes(flsRequired) = True
-                .Attributes(flsIsFilterable) = True
+                .Attributes(SAFFieldAttributeRequired) = True
+                .Attributes(SAFFieldAttributeUserData) = True
             End With
             .Add(aField)
 
@@ -204,7 +204,7 @@ Implements ISAFObject
             With aField
                 .Name = "EXPERIENCED"
                 .FType = SAFDataType.varLong
-                .Attributes(flsIsFilterable) = True
+                .Attributes(SAFFieldAttributeUserData) = True
             End With
             .Add(aField)
 
@@ -212,7 +212,7 @@ Implements ISAFObject
             With aField
                 .Name = "EXPERIENCEM"
                 .FType = SAFDataType.varLong
-                .Attributes(flsIsFilterable) = True
+                .Attributes(SAFFieldAttributeUserData) = True
             End With
             .Add(aField)
 
@@ -220,7 +220,7 @@ Implements ISAFObject
             With aField
                 .Name = "EXPERIENCEY"
                 .FType = SAFDataType.varLong
-                .Attributes(flsIsFilterable) = True
+                .Attributes(SAFFieldAttributeUserData) = True
             End With
             .Add(aField)
 
@@ -228,7 +228,7 @@ Implements ISAFObject
             With aField
                 .Name = "EXPLANATION"
                 .FType = SAFDataType.varMemo
-                .Attributes(flsIsFilterable) = True
+                .Attributes(SAFFieldAttributeUserData) = True
             End With
             .Add(aField)
 
@@ -236,7 +236,7 @@ Implements ISAFObject
             With aField
                 .Name = "EXTRAWORK"
                 .FType = SAFDataType.varBoolean
-                .Attributes(flsIsFilterable) = True
+                .Attributes(SAFFieldAttributeUserData) = True
             End With
             .Add(aField)
 
@@ -245,7 +245,7 @@ Implements ISAFObject
                 .Name = "FILELINK"
                 .FType = SAFDataType.varString
                 .Size = 255
-                .Attributes(flsIsFilterable) = True
+                .Attributes(SAFFieldAttributeUserData) = True
             End With
             .Add(aField)
 
@@ -254,8 +254,8 @@ Implements ISAFObject
                 .Name = "OCCUPATION"
                 .FType = SAFDataType.varString
                 .Size = 127
-                .Attributes(flsRequired) = True
-                .Attributes(flsIsFilterable) = True
+                .Attributes(SAFFieldAttributeRequired) = True
+                .Attributes(SAFFieldAttributeUserData) = True
             End With
             .Add(aField)
 
@@ -263,7 +263,7 @@ Implements ISAFObject
             With aField
                 .Name = "TARIFF"
                 .FType = SAFDataType.varCurrency
-                .Attributes(flsIsFilterable) = True
+                .Attributes(SAFFieldAttributeUserData) = True
             End With
             .Add(aField)
 
@@ -271,20 +271,20 @@ Implements ISAFObject
             With aField
                 .Name = "WORKLOAD"
                 .FType = SAFDataType.varDouble
-                .Attributes(flsIsFilterable) = True
+                .Attributes(SAFFieldAttributeUserData) = True
             End With
             .Add(aField)
 
 
-            ' Foreign keys from here on are hidden integers. Those with indexMultiple must match
-            ' the index list in Attributes(propLinkProperties).
+            ' Foreign keys from here on are hidden integers. Those with IndexNonUnique must match
+            ' the index list in Attributes(SAFObjectAttributeIndexes).
             aField = .newField()
             With aField
                 .Name = "IDWRJOB"
                 .FType = SAFDataType.varInteger
-                .Attributes(flsIsHidden) = True
-                .Attributes(flsIsForeignKey) = True
-                .IndexType = IndexTypeEnum.indexMultiple
+                .Attributes(SAFFieldAttributeSystem) = True
+                .Attributes(SAFFieldAttributeForeignKey) = True
+                .IndexType = IndexTypeEnum.IndexNonUnique
             End With
             .Add(aField)
 
@@ -292,9 +292,9 @@ Implements ISAFObject
             With aField
                 .Name = "IDERPOSITION"
                 .FType = SAFDataType.varInteger
-                .Attributes(flsIsHidden) = True
-                .Attributes(flsIsForeignKey) = True
-                .IndexType = IndexTypeEnum.indexMultiple
+                .Attributes(SAFFieldAttributeSystem) = True
+                .Attributes(SAFFieldAttributeForeignKey) = True
+                .IndexType = IndexTypeEnum.IndexNonUnique
             End With
             .Add(aField)
 
@@ -302,9 +302,9 @@ Implements ISAFObject
             With aField
                 .Name = "IDWRPERSON"
                 .FType = SAFDataType.varInteger
-                .Attributes(flsIsHidden) = True
-                .Attributes(flsIsForeignKey) = True
-                .IndexType = IndexTypeEnum.indexMultiple
+                .Attributes(SAFFieldAttributeSystem) = True
+                .Attributes(SAFFieldAttributeForeignKey) = True
+                .IndexType = IndexTypeEnum.IndexNonUnique
             End With
             .Add(aField)
 
@@ -312,9 +312,9 @@ Implements ISAFObject
             With aField
                 .Name = "IDERDIVISION"
                 .FType = SAFDataType.varInteger
-                .Attributes(flsIsHidden) = True
-                .Attributes(flsIsForeignKey) = True
-                .IndexType = IndexTypeEnum.indexMultiple
+                .Attributes(SAFFieldAttributeSystem) = True
+                .Attributes(SAFFieldAttributeForeignKey) = True
+                .IndexType = IndexTypeEnum.IndexNonUnique
             End With
             .Add(aField)
 
@@ -322,9 +322,9 @@ Implements ISAFObject
             With aField
                 .Name = "IDERWORK"
                 .FType = SAFDataType.varInteger
-                .Attributes(flsIsHidden) = True
-                .Attributes(flsIsForeignKey) = True
-                .IndexType = IndexTypeEnum.indexMultiple
+                .Attributes(SAFFieldAttributeSystem) = True
+                .Attributes(SAFFieldAttributeForeignKey) = True
+                .IndexType = IndexTypeEnum.IndexNonUnique
             End With
             .Add(aField)
 
@@ -332,9 +332,9 @@ Implements ISAFObject
             With aField
                 .Name = "IDEREMPLOYMENTACT"
                 .FType = SAFDataType.varInteger
-                .Attributes(flsIsHidden) = True
-                .Attributes(flsIsForeignKey) = True
-                .IndexType = IndexTypeEnum.indexMultiple
+                .Attributes(SAFFieldAttributeSystem) = True
+                .Attributes(SAFFieldAttributeForeignKey) = True
+                .IndexType = IndexTypeEnum.IndexNonUnique
             End With
             .Add(aField)
 
@@ -342,9 +342,9 @@ Implements ISAFObject
             With aField
                 .Name = "IDFIRST"
                 .FType = SAFDataType.varInteger
-                .Attributes(flsIsHidden) = True
-                .Attributes(flsIsForeignKey) = True
-                .IndexType = IndexTypeEnum.indexMultiple
+                .Attributes(SAFFieldAttributeSystem) = True
+                .Attributes(SAFFieldAttributeForeignKey) = True
+                .IndexType = IndexTypeEnum.IndexNonUnique
             End With
             .Add(aField)
 
@@ -352,9 +352,9 @@ Implements ISAFObject
             With aField
                 .Name = "IDEREMPLPLACE"
                 .FType = SAFDataType.varInteger
-                .Attributes(flsIsHidden) = True
-                .Attributes(flsIsForeignKey) = True
-                .IndexType = IndexTypeEnum.indexMultiple
+                .Attributes(SAFFieldAttributeSystem) = True
+                .Attributes(SAFFieldAttributeForeignKey) = True
+                .IndexType = IndexTypeEnum.IndexNonUnique
             End With
             .Add(aField)
 
@@ -362,9 +362,9 @@ Implements ISAFObject
             With aField
                 .Name = "IDEREMPLTYPE"
                 .FType = SAFDataType.varInteger
-                .Attributes(flsIsHidden) = True
-                .Attributes(flsIsForeignKey) = True
-                .IndexType = IndexTypeEnum.indexMultiple
+                .Attributes(SAFFieldAttributeSystem) = True
+                .Attributes(SAFFieldAttributeForeignKey) = True
+                .IndexType = IndexTypeEnum.IndexNonUnique
             End With
             .Add(aField)
 
@@ -372,9 +372,9 @@ Implements ISAFObject
             With aField
                 .Name = "IDEREMPLFREEZE"
                 .FType = SAFDataType.varInteger
-                .Attributes(flsIsHidden) = True
-                .Attributes(flsIsForeignKey) = True
-                .IndexType = IndexTypeEnum.indexMultiple
+                .Attributes(SAFFieldAttributeSystem) = True
+                .Attributes(SAFFieldAttributeForeignKey) = True
+                .IndexType = IndexTypeEnum.IndexNonUnique
             End With
             .Add(aField)
 
@@ -384,8 +384,8 @@ Implements ISAFObject
             With aField
                 .Name = "IDEREMPLOYEE"
                 .FType = SAFDataType.varInteger
-                .Attributes(flsIsHidden) = True
-                .Attributes(flsIsForeignKey) = True
+                .Attributes(SAFFieldAttributeSystem) = True
+                .Attributes(SAFFieldAttributeForeignKey) = True
             End With
             .Add(aField)
 
@@ -393,8 +393,8 @@ Implements ISAFObject
             With aField
                 .Name = "IDSAFFILE"
                 .FType = SAFDataType.varInteger
-                .Attributes(flsIsHidden) = True
-                .Attributes(flsIsForeignKey) = True
+                .Attributes(SAFFieldAttributeSystem) = True
+                .Attributes(SAFFieldAttributeForeignKey) = True
             End With
             .Add(aField)
 
@@ -406,7 +406,7 @@ Implements ISAFObject
                 .Name = "WRJOB"
                 .FType = SAFDataType.varObject
                 .LinkObject = "WRJOB"
-                .LinkAttributes = LinkAttributeEnum.lnkAttrRelation
+                .LinkAttributes = LinkAttributeEnum.LinkForward
                 .LinkQuery = "ID=<?>"
                 With .LinkProperty
                     .Name = "ID"
@@ -420,7 +420,7 @@ Implements ISAFObject
                 .Name = "ERPOSITION"
                 .FType = SAFDataType.varObject
                 .LinkObject = "ERPOSITION"
-                .LinkAttributes = LinkAttributeEnum.lnkAttrRelation
+                .LinkAttributes = LinkAttributeEnum.LinkForward
                 .LinkQuery = "ID=<?>"
                 With .LinkProperty
                     .Name = "ID"
@@ -434,7 +434,7 @@ Implements ISAFObject
                 .Name = "WRPERSON"
                 .FType = SAFDataType.varObject
                 .LinkObject = "WRPERSON"
-                .LinkAttributes = LinkAttributeEnum.lnkAttrRelation
+                .LinkAttributes = LinkAttributeEnum.LinkForward
                 .LinkQuery = "ID=<?>"
                 With .LinkProperty
                     .Name = "ID"
@@ -448,7 +448,7 @@ Implements ISAFObject
                 .Name = "ERDIVISION"
                 .FType = SAFDataType.varObject
                 .LinkObject = "ERDIVISION"
-                .LinkAttributes = LinkAttributeEnum.lnkAttrRelation
+                .LinkAttributes = LinkAttributeEnum.LinkForward
                 .LinkQuery = "ID=<?>"
                 With .LinkProperty
                     .Name = "ID"
@@ -463,9 +463,9 @@ Implements ISAFObject
             With aField
                 .Name = "WRDIVISION"
                 .FType = SAFDataType.varObject
-                .Attributes(flsIsLookup) = True
+                .Attributes(SAFFieldAttributeRetrieveOnly) = True
                 .LinkObject = "WRDIVISION"
-                .LinkAttributes = LinkAttributeEnum.lnkAttrRelation
+                .LinkAttributes = LinkAttributeEnum.LinkForward
                 .LinkQuery = "ID=<?>"
                 With .LinkProperty
                     .Name = "ID"
@@ -479,9 +479,9 @@ Implements ISAFObject
             With aField
                 .Name = "ERPERSON"
                 .FType = SAFDataType.varObject
-                .Attributes(flsIsLookup) = True
+                .Attributes(SAFFieldAttributeRetrieveOnly) = True
                 .LinkObject = "ERPERSON"
-                .LinkAttributes = LinkAttributeEnum.lnkAttrRelation
+                .LinkAttributes = LinkAttributeEnum.LinkForward
                 .LinkQuery = "ID=<?>"
                 With .LinkProperty
                     .Name = "ID"
@@ -495,7 +495,7 @@ Implements ISAFObject
                 .Name = "ERWORK"
                 .FType = SAFDataType.varObject
                 .LinkObject = "ERWORK"
-                .LinkAttributes = LinkAttributeEnum.lnkAttrRelation
+                .LinkAttributes = LinkAttributeEnum.LinkForward
                 .LinkQuery = "ID=<?>"
                 With .LinkProperty
                     .Name = "ID"
@@ -509,7 +509,7 @@ Implements ISAFObject
                 .Name = "EREMPLOYMENTACT"
                 .FType = SAFDataType.varObject
                 .LinkObject = "EREMPLOYMENTACT"
-                .LinkAttributes = LinkAttributeEnum.lnkAttrRelation
+                .LinkAttributes = LinkAttributeEnum.LinkForward
                 .LinkQuery = "ID=<?>"
                 With .LinkProperty
                     .Name = "ID"
@@ -525,7 +525,7 @@ Implements ISAFObject
                 .Name = "NEXT"
                 .FType = SAFDataType.varObject
                 .LinkObject = "WRPERSONWORK"
-                .LinkAttributes = LinkAttributeEnum.lnkAttrIsCollection + LinkAttributeEnum.lnkAttrReverse
+                .LinkAttributes = LinkAttributeEnum.LinkReverse
                 .LinkQuery = "IDFIRST=<?>"
                 With .LinkProperty
                     .Name = "IDFIRST"
@@ -540,7 +540,7 @@ Implements ISAFObject
                 .Name = "FIRST"
                 .FType = SAFDataType.varObject
                 .LinkObject = "WRPERSONWORK"
-                .LinkAttributes = LinkAttributeEnum.lnkAttrRelation
+                .LinkAttributes = LinkAttributeEnum.LinkForward
                 .LinkQuery = "ID=<?>"
                 With .LinkProperty
                     .Name = "ID"
@@ -554,7 +554,7 @@ Implements ISAFObject
                 .Name = "EREMPLPLACE"
                 .FType = SAFDataType.varObject
                 .LinkObject = "EREMPLPLACE"
-                .LinkAttributes = LinkAttributeEnum.lnkAttrRelation
+                .LinkAttributes = LinkAttributeEnum.LinkForward
                 .LinkQuery = "ID=<?>"
                 With .LinkProperty
                     .Name = "ID"
@@ -568,7 +568,7 @@ Implements ISAFObject
                 .Name = "EREMPLTYPE"
                 .FType = SAFDataType.varObject
                 .LinkObject = "EREMPLTYPE"
-                .LinkAttributes = LinkAttributeEnum.lnkAttrRelation
+                .LinkAttributes = LinkAttributeEnum.LinkForward
                 .LinkQuery = "ID=<?>"
                 With .LinkProperty
                     .Name = "ID"
@@ -582,7 +582,7 @@ Implements ISAFObject
                 .Name = "EREMPLFREEZE"
                 .FType = SAFDataType.varObject
                 .LinkObject = "EREMPLFREEZE"
-                .LinkAttributes = LinkAttributeEnum.lnkAttrRelation
+                .LinkAttributes = LinkAttributeEnum.LinkForward
                 .LinkQuery = "ID=<?>"
                 With .LinkProperty
                     .Name = "ID"
@@ -596,9 +596,9 @@ Implements ISAFObject
             With aField
                 .Name = "WRPOSITION"
                 .FType = SAFDataType.varObject
-                .Attributes(flsIsLookup) = True
+                .Attributes(SAFFieldAttributeRetrieveOnly) = True
                 .LinkObject = "WRPOSITION"
-                .LinkAttributes = LinkAttributeEnum.lnkAttrRelation
+                .LinkAttributes = LinkAttributeEnum.LinkForward
                 .LinkQuery = "ID=<?>"
                 With .LinkProperty
                     .Name = "ID"
@@ -612,9 +612,9 @@ Implements ISAFObject
             With aField
                 .Name = "ERJOB"
                 .FType = SAFDataType.varObject
-                .Attributes(flsIsLookup) = True
+                .Attributes(SAFFieldAttributeRetrieveOnly) = True
                 .LinkObject = "ERJOB"
-                .LinkAttributes = LinkAttributeEnum.lnkAttrRelation
+                .LinkAttributes = LinkAttributeEnum.LinkForward
                 .LinkQuery = "ID=<?>"
                 With .LinkProperty
                     .Name = "ID"
@@ -628,7 +628,7 @@ Implements ISAFObject
                 .Name = "EREMPLOYEE"
                 .FType = SAFDataType.varObject
                 .LinkObject = "EREMPLOYEE"
-                .LinkAttributes = LinkAttributeEnum.lnkAttrRelation
+                .LinkAttributes = LinkAttributeEnum.LinkForward
                 .LinkQuery = "ID=<?>"
                 With .LinkProperty
                     .Name = "ID"
@@ -642,7 +642,7 @@ Implements ISAFObject
                 .Name = "SAFFILE"
                 .FType = SAFDataType.varObject
                 .LinkObject = "SAFFILE"
-                .LinkAttributes = LinkAttributeEnum.lnkAttrRelation
+                .LinkAttributes = LinkAttributeEnum.LinkForward
                 .LinkQuery = "ID=<?>"
                 With .LinkProperty
                     .Name = "ID"
@@ -717,7 +717,7 @@ Implements ISAFObject
         Return mData.Requery(memberQuery:=memberQuery, deep:=deep, localQuery:=localQuery)
     End Function
 
-    Private Function ISAFObject_Find(ByVal vFind As String, Optional ByVal direction As SAFFindDirectionEnum = SAFFindDirectionEnum.dirAll) As Boolean Implements ISAFObject.Find
+    Private Function ISAFObject_Find(ByVal vFind As String, Optional ByVal direction As SAFFindDirectionEnum = SAFFindDirectionEnum.SAFFindForward) As Boolean Implements ISAFObject.Find
         Return mData.Find(vFind, direction)
     End Function
 
@@ -762,7 +762,7 @@ Implements ISAFObject
                     ' field "WRJOB" then receives the value for "X", and any further dots are left
                     ' for that object to handle. Recursive access is switched on here and not
                     ' reset afterwards.
-                    mData.let_Attributes(propRecursiveAccess, True)
+                    mData.let_Attributes(SAFObjectAttributeSubPropertyAccess, True)
                     Dim lDot As Integer = InStr(1, pIndex, ".", CompareMethod.Binary)
                     ' The part before the dot has to name a field that holds an object, such as
                     ' one of the link fields. Otherwise this assignment fails.
@@ -817,14 +817,14 @@ Implements ISAFObject
 
     ''' <summary>
     ''' On failure, the engine's error text is copied into mErrorDescription, where
-    ''' Attributes(propErrorDescription) returns it. The text is not cleared on success, so it keeps
+    ''' Attributes(SAFObjectAttributeErrorDescription) returns it. The text is not cleared on success, so it keeps
     ''' the last failure.
     ''' </summary>
     Private ReadOnly Property ISAFObject_IsValid() As Boolean Implements ISAFObject.IsValid
         Get
             Dim lRes As Boolean = mData.IsValid
             If Not lRes Then
-                mErrorDescription = mData.Attributes(propErrorDescription)
+                mErrorDescription = mData.Attributes(SAFObjectAttributeErrorDescription)
                 Return False
             ElseIf mData.EOF Then
                 Return True
@@ -853,9 +853,9 @@ Implements ISAFObject
                 ' A new params object is built on every call. ID is both the clustered and the
                 ' primary key, and each entry I_WRPersonWork_<name> declares a one-column index on
                 ' that field. The list matches the foreign keys that InitFields marks
-                ' indexMultiple, and it must be kept in step when one is added or removed.
+                ' IndexNonUnique, and it must be kept in step when one is added or removed.
                 ' IDEREMPLOYEE and IDSAFFILE have no IndexType and no entry.
-                Case propLinkProperties
+                Case SAFObjectAttributeIndexes
                     Dim linkProps As ISAFParams
                     linkProps = mSAFConnect.Parent.newISAFParams()
                     ParamsValue(linkProps, "Clustered") = "ID"
@@ -871,7 +871,7 @@ Implements ISAFObject
                     ParamsValue(linkProps, "I_WRPersonWork_IDEREMPLTYPE", "Field_1") = "IDEREMPLTYPE"
                     ParamsValue(linkProps, "I_WRPersonWork_IDEREMPLFREEZE", "Field_1") = "IDEREMPLFREEZE"
                     Return linkProps
-                Case propRelations
+                Case SAFObjectAttributeChildren
                     ' The bounds are inclusive, so (2, 2) makes three rows of three columns. Each
                     ' row holds a related object, its column that points at this record's ID, and
                     ' a Boolean flag. Adding a row means raising the first bound.
@@ -888,7 +888,7 @@ Implements ISAFObject
                     aRels(2, 1) = "IDWRPERSONWORK"
                     aRels(2, 2) = False
                     Return aRels
-                Case propErrorDescription
+                Case SAFObjectAttributeErrorDescription
                     Return mErrorDescription
                 ' Auditing is reported as off for this object.
                 Case propAudit
@@ -896,7 +896,7 @@ Implements ISAFObject
                 Case propOnlyNewFields
                     Return False
                 ' The class ID is a fixed value and must stay as it is for this object.
-                Case propClassID
+                Case SAFObjectAttributeClassID
                     Return 3162
                 Case Else
                     Return mData.Attributes(index)

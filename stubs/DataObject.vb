@@ -420,9 +420,9 @@ Namespace Mellaria.SAF
             EnsureOpen()
             If mIsNew Then Return CancelUpdate()
             If Current Is Nothing OrElse mRawSql IsNot Nothing Then Return False
-            ' The rows that a deleting link (samDelete) selects go with this row.
+            ' The rows that a deleting link (LinkCascadeDelete) selects go with this row.
             For Each f As ISAFField In mFields
-                If f.FType = LinkType AndAlso (f.LinkAttributes And LinkAttributeEnum.samDelete) <> 0 Then
+                If f.FType = LinkType AndAlso (f.LinkAttributes And LinkAttributeEnum.LinkCascadeDelete) <> 0 Then
                     Dim rows As ISAFObject = Link(f)
                     Do While rows.FirstRec()
                         If Not rows.Delete() Then Return False

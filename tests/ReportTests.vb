@@ -84,7 +84,7 @@ Public Class ReportTests
     End Sub
 
     ''' <summary>The result tables list a definition's rows; deleting the definition deletes its rows of the
-    ''' three result kinds (links with samDelete) and leaves another definition's rows.</summary>
+    ''' three result kinds (links with LinkCascadeDelete) and leaves another definition's rows.</summary>
     <Fact>
     Public Sub DeletingADefinitionDeletesItsResultRows()
         Using conn As SAFConnect = Host.Connect()
