@@ -41,149 +41,149 @@ Public Class ERPersonDisability
       Dim f As ISAFField
       f = .newField : With f
         .Name = "ID"
-        .FType = 4
-        .Attributes(2) = True
-        .Attributes(3) = True
-        .IndexType = 2
+        .FType = SAFDataType.SAFLongInteger
+        .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeAutoIncrement) = True
+        .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+        .IndexType = IndexTypeEnum.IndexPrimary
       End With
       .Add(f)
       f = .newField : With f
         .Name = "SYS_FLAGS"
-        .FType = 3
-        .Attributes(3) = True
+        .FType = SAFDataType.SAFSmallInt
+        .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
       End With
       .Add(f)
       f = .newField : With f
         .Name = "BEGINDATE"
-        .FType = 8
-        .Attributes(5) = True
+        .FType = SAFDataType.SAFDate
+        .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
       End With
       .Add(f)
       f = .newField : With f
         .Name = "DOCDATE"
-        .FType = 8
-        .Attributes(5) = True
+        .FType = SAFDataType.SAFDate
+        .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
       End With
       .Add(f)
       f = .newField : With f
         .Name = "DOCNO"
-        .FType = 10
+        .FType = SAFDataType.SAFText
         .Size = 127
-        .Attributes(1) = True
-        .Attributes(5) = True
+        .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRequired) = True
+        .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
       End With
       .Add(f)
       f = .newField : With f
         .Name = "ENDDATE"
-        .FType = 8
-        .Attributes(5) = True
+        .FType = SAFDataType.SAFDate
+        .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
       End With
       .Add(f)
       f = .newField : With f
         .Name = "FILELINK"
-        .FType = 10
+        .FType = SAFDataType.SAFText
         .Size = 255
-        .Attributes(5) = True
+        .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
       End With
       .Add(f)
       f = .newField : With f
         .Name = "HOLIDAYSTAKEN"
-        .FType = 1
-        .Attributes(5) = True
+        .FType = SAFDataType.SAFBoolean
+        .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
       End With
       .Add(f)
       f = .newField : With f
         .Name = "REWARDEDDAYS"
-        .FType = 20
-        .Attributes(5) = True
+        .FType = SAFDataType.SAFDecimal
+        .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
       End With
       .Add(f)
       f = .newField : With f
         .Name = "REWARDEDPERCENT"
-        .FType = 20
-        .Attributes(5) = True
+        .FType = SAFDataType.SAFDecimal
+        .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
       End With
       .Add(f)
       f = .newField : With f
         .Name = "TVL_BEGINDATE"
-        .FType = 8
-        .Attributes(5) = True
+        .FType = SAFDataType.SAFDate
+        .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
       End With
       .Add(f)
       f = .newField : With f
         .Name = "TVL_ENDDATE"
-        .FType = 8
-        .Attributes(5) = True
+        .FType = SAFDataType.SAFDate
+        .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
       End With
       .Add(f)
       f = .newField : With f
         .Name = "TVL_ORDER"
-        .FType = 10
+        .FType = SAFDataType.SAFText
         .Size = 1
-        .Attributes(5) = True
+        .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
       End With
       .Add(f)
       f = .newField : With f
         .Name = "TVL_STATUS"
-        .FType = 10
+        .FType = SAFDataType.SAFText
         .Size = 20
-        .Attributes(5) = True
+        .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
       End With
       .Add(f)
       f = .newField : With f
         .Name = "TVL_TS"
-        .FType = 8
-        .Attributes(5) = True
+        .FType = SAFDataType.SAFDate
+        .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
       End With
       .Add(f)
       f = .newField : With f
         .Name = "TYPER"
-        .FType = 10
+        .FType = SAFDataType.SAFText
         .Size = 2
-        .Attributes(5) = True
+        .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
       End With
       .Add(f)
       f = .newField : With f
         .Name = "TYPES"
-        .FType = 10
+        .FType = SAFDataType.SAFText
         .Size = 2
-        .Attributes(5) = True
+        .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
       End With
       .Add(f)
       f = .newField : With f
         .Name = "TYPEU"
-        .FType = 10
+        .FType = SAFDataType.SAFText
         .Size = 2
-        .Attributes(5) = True
+        .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
       End With
       .Add(f)
       f = .newField : With f
         .Name = "UNREWARDEDDAYS"
-        .FType = 20
-        .Attributes(5) = True
+        .FType = SAFDataType.SAFDecimal
+        .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
       End With
       .Add(f)
       f = .newField : With f
         .Name = "IDWRPERSON"
-        .FType = 4
-        .Attributes(3) = True
-        .Attributes(4) = True
-        .IndexType = 1
+        .FType = SAFDataType.SAFLongInteger
+        .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+        .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
+        .IndexType = IndexTypeEnum.IndexNonUnique
       End With
       .Add(f)
       f = .newField : With f
         .Name = "IDWRDISABILITY"
-        .FType = 4
-        .Attributes(3) = True
-        .Attributes(4) = True
-        .IndexType = 1
+        .FType = SAFDataType.SAFLongInteger
+        .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+        .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
+        .IndexType = IndexTypeEnum.IndexNonUnique
       End With
       .Add(f)
       f = .newField : With f
         .Name = "IDSAFFILE"
-        .FType = 4
-        .Attributes(3) = True
-        .Attributes(4) = True
+        .FType = SAFDataType.SAFLongInteger
+        .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
+        .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
       End With
       .Add(f)
       ' Link fields: LinkProperty.Name is the field in the target and Value is the field of this
@@ -191,9 +191,9 @@ Public Class ERPersonDisability
       ' equal to this record's IDWRPERSON.
       f = .newField : With f
         .Name = "WRPERSON"
-        .FType = 1000
+        .FType = SAFDataType.SAFLinkObject
         .LinkObject = "WRPERSON"
-        .LinkAttributes = 16384
+        .LinkAttributes = LinkAttributeEnum.LinkForward
         .LinkQuery = "ID=<?>"
         With .LinkProperty
           .Name = "ID"
@@ -203,9 +203,9 @@ Public Class ERPersonDisability
       .Add(f)
       f = .newField : With f
         .Name = "WRDISABILITY"
-        .FType = 1000
+        .FType = SAFDataType.SAFLinkObject
         .LinkObject = "WRDISABILITY"
-        .LinkAttributes = 16384
+        .LinkAttributes = LinkAttributeEnum.LinkForward
         .LinkQuery = "ID=<?>"
         With .LinkProperty
           .Name = "ID"
@@ -215,9 +215,9 @@ Public Class ERPersonDisability
       .Add(f)
       f = .newField : With f
         .Name = "WDOCUMENTROW"
-        .FType = 1000
+        .FType = SAFDataType.SAFLinkObject
         .LinkObject = "WDOCUMENTROW"
-        .LinkAttributes = 8192
+        .LinkAttributes = LinkAttributeEnum.LinkReverse
         ' This link runs the other way: child rows are found by their IDWRPERSONDISABILITY
         ' matching this record's ID.
         .LinkQuery = "IDWRPERSONDISABILITY=<?>"
@@ -229,9 +229,9 @@ Public Class ERPersonDisability
       .Add(f)
       f = .newField : With f
         .Name = "SAFFILE"
-        .FType = 1000
+        .FType = SAFDataType.SAFLinkObject
         .LinkObject = "SAFFILE"
-        .LinkAttributes = 16384
+        .LinkAttributes = LinkAttributeEnum.LinkForward
         .LinkQuery = "ID=<?>"
         With .LinkProperty
           .Name = "ID"
@@ -243,10 +243,10 @@ Public Class ERPersonDisability
       ' both pairs always point at the same IDs.
       f = .newField : With f
         .Name = "ERPERSON"
-        .FType = 1000
-        .Attributes(21) = True
+        .FType = SAFDataType.SAFLinkObject
+        .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRetrieveOnly) = True
         .LinkObject = "ERPERSON"
-        .LinkAttributes = 16384
+        .LinkAttributes = LinkAttributeEnum.LinkForward
         .LinkQuery = "ID=<?>"
         With .LinkProperty
           .Name = "ID"
@@ -256,10 +256,10 @@ Public Class ERPersonDisability
       .Add(f)
       f = .newField : With f
         .Name = "ERDISABILITY"
-        .FType = 1000
-        .Attributes(21) = True
+        .FType = SAFDataType.SAFLinkObject
+        .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRetrieveOnly) = True
         .LinkObject = "ERDISABILITY"
-        .LinkAttributes = 16384
+        .LinkAttributes = LinkAttributeEnum.LinkForward
         .LinkQuery = "ID=<?>"
         With .LinkProperty
           .Name = "ID"
@@ -268,9 +268,9 @@ Public Class ERPersonDisability
       End With
       .Add(f)
     End With
-    ' Attribute 21 and Query hold different SELECT statements, and both are set after the fields
+    ' The storage query and Query hold different SELECT statements, and both are set after the fields
     ' are defined.
-    mData.Attributes(21) = "SELECT * FROM WRPersonDisability"
+    mData.Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeStorageQuery) = "SELECT * FROM WRPersonDisability"
     mData.Query = "SELECT * FROM ERPERSONDISABILITY"
   End Sub
   Private ReadOnly Property ISAFObject_SAFType As String Implements ISAFObject.SAFType
@@ -318,7 +318,7 @@ Public Class ERPersonDisability
   Private Function ISAFObject_Requery(Optional ByVal memberQuery As Boolean = True, Optional ByVal deep As Boolean = False, Optional ByVal localQuery As Boolean = False) As Boolean Implements ISAFObject.Requery
     Return mData.Requery(memberQuery, deep, localQuery)
   End Function
-  Private Function ISAFObject_Find(vFind As String, Optional ByVal direction As SAFFindDirectionEnum = 0) As Boolean Implements ISAFObject.Find
+  Private Function ISAFObject_Find(vFind As String, Optional ByVal direction As SAFFindDirectionEnum = SAFFindDirectionEnum.SAFFindForward) As Boolean Implements ISAFObject.Find
     Return mData.Find(vFind, direction)
   End Function
   Private Function ISAFObject_ChangeStructure(newFields As ISAFFields) As Boolean Implements ISAFObject.ChangeStructure
@@ -348,7 +348,7 @@ Public Class ERPersonDisability
         mData.Field(pIndex) = value
       ElseIf InStr(1, pIndex, ".", CompareMethod.Binary) > 0 Then
         ' Attribute 7 of the wrapped object is set to True before the linked object is written.
-        mData.let_Attributes(7, True)
+        mData.let_Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeSubPropertyAccess, True)
         Dim p = InStr(1, pIndex, ".", CompareMethod.Binary)
         ' If the part before the dot resolves to Nothing, the assignment on the next line
         ' throws.
@@ -396,10 +396,10 @@ Public Class ERPersonDisability
   Private ReadOnly Property ISAFObject_IsValid As Boolean Implements ISAFObject.IsValid
     Get
       Dim mValid = mData.IsValid
-      ' The wrapped object's error text is kept so that Attributes(37) can return it. It is
+      ' The wrapped object's error text is kept so that Attributes(SAFObjectAttributeErrorDescription) can return it. It is
       ' overwritten only by the next failure and is not cleared on success.
       If Not mValid Then
-        mErrorDescription = mData.Attributes(37)
+        mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription)
         Return False
       ElseIf mData.EOF Then
         Return True
@@ -420,7 +420,7 @@ Public Class ERPersonDisability
       ' These indexes are answered locally and never reach the wrapped object. All other indexes
       ' fall through to mData.
       Select Case index
-        Case 55
+        Case ISAFObjectAttributeEnum.SAFObjectAttributeIndexes
           ' Index definitions: ID is both clustered and primary, and there is one single-field
           ' index each on IDWRPERSON and IDWRDISABILITY.
           Dim p = mSAFConnect.Parent.NewISAFParams
@@ -429,7 +429,7 @@ Public Class ERPersonDisability
           ParamsValue(p, "I_ERPersonDisability_IDWRPERSON", "Field_1") = "IDWRPERSON"
           ParamsValue(p, "I_ERPersonDisability_IDWRDISABILITY", "Field_1") = "IDWRDISABILITY"
           Return p
-        Case 39 'LinkedChilds
+        Case ISAFObjectAttributeEnum.SAFObjectAttributeChildren
           ' The bounds are inclusive, so this is 4 rows by 3 columns: child type, the child's
           ' field holding this record's ID, and a flag. The flag is True only for WDocumentRow.
           Dim res(3, 2) As Object
@@ -438,20 +438,20 @@ Public Class ERPersonDisability
           res(2, 0) = "WDocumentRow" : res(2, 1) = "IDWRPERSONDISABILITY" : res(2, 2) = True
           res(3, 0) = "EPPersonRow" : res(3, 1) = "IDWRPERSONDISABILITY" : res(3, 2) = False
           Return res
-        Case 37 'Error
+        Case ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription
           Return mErrorDescription
         Case 3
           Return False
         Case 6
           Return False
-        Case 28
+        Case ISAFObjectAttributeEnum.SAFObjectAttributeClassID
           Return 3091
         End Select
       Return mData.Attributes(index)
     End Get
     Set(value As Object)
-      ' The setter has no local cases, so writing 37, 39 or 55 reaches mData while the getter
-      ' keeps returning the local values.
+      ' The setter has no local cases, so writing the error description, children or indexes
+      ' reaches mData while the getter keeps returning the local values.
       If IsReference(value) AndAlso Not TypeOf value Is String Then
         mData.Attributes(index) = value
       Else
