@@ -3,7 +3,6 @@ Imports System.Runtime.InteropServices
 Imports Mellaria.SAF.ServFunctions
 Imports Mellaria.SAF.SAFParamsTypeLib
 Imports Mellaria.SAF.SAFTypeLibNET
-Imports System.Security.Cryptography
 
 
 Partial Public Class EPPerson

@@ -54,13 +54,13 @@ Public Class ERActivity
 		AggregateRecords = Nothing
 		
 		Dim Rec As ISAFParams
-		Dim TargetID As Integer
+		Dim SourceID As Integer
 		' Each ID entry is merged separately, and zero IDs are skipped. The result is True if at
 		' least one merge succeeded and Nothing if none did.
 		For Each Rec In ParamsObject(pParams, "ID")
-			TargetID = ParamsValue(Rec, "")
-			If TargetID Then
-				If AggrRec(mData, TargetID, pParams) Then AggregateRecords = True
+			SourceID = ParamsValue(Rec, "")
+			If SourceID Then
+				If AggrRec(mData, SourceID, pParams) Then AggregateRecords = True
 			End If
 		Next Rec
 		

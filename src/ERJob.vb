@@ -99,19 +99,19 @@ Public Class ERJob : Implements ISAFObject
         ' DateTime    : 2/1/2006 10:27
         '---------------------------------------------------------------------------------------
 
-        Dim nTargetID As Integer
+        Dim nSourceID As Integer
 
-        Dim rsERPosition As ISAFObject
+        Dim rsERJob As ISAFObject
 
         Dim pERJob As ISAFParams
 
         Dim lResult As Object = Nothing
 
         For Each pERJob In ParamsObject(pParams, "ID")
-            nTargetID = ParamsValue(pERJob, "")
+            nSourceID = ParamsValue(pERJob, "")
 
-            If nTargetID <> 0 Then
-                If AggrRec(mData, nTargetID, pParams) Then
+            If nSourceID <> 0 Then
+                If AggrRec(mData, nSourceID, pParams) Then
                     lResult = True
                 End If
             End If
@@ -122,18 +122,18 @@ Public Class ERJob : Implements ISAFObject
             ' TargetID must be numeric, and CLng turns it into a number before it goes into the
             ' query text. Without a numeric TargetID no log is written.
             If IsNumeric(ParamsValue(pParams, "TargetID")) Then
-                rsERPosition = mSAFConnect.Parent.InitObject("SELECT Code FROM " & _
+                rsERJob = mSAFConnect.Parent.InitObject("SELECT Code FROM " & _
                    CType(Me, ISAFObject).SAFType & " WHERE ID=" & CLng(ParamsValue(pParams, "TargetID")), _
                    "", "", "", SAFRecordSetType.SAFRecordSetReadOnly)
 
                 ' The log records the target's code, so nothing is logged when the target row is
                 ' not found.
-                If Not rsERPosition.EOF Then
+                If Not rsERJob.EOF Then
                     mSAFConnect.WriteLog(LogActionEnum.LogActionUpdate, _
                        CType(Me, ISAFObject).SAFType, ParamsValue(pParams, "TargetID"), CType(Me, ISAFObject).SAFType & " Aggregated/Updated", _
-                       rsERPosition.Field("code"), 0)
+                       rsERJob.Field("code"), 0)
                 End If
-                rsERPosition = Nothing
+                rsERJob = Nothing
             End If
         End If
 
