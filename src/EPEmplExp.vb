@@ -546,7 +546,7 @@ ErrorCat:
 	
 	''' <summary>
 	''' Reference values other than strings are assigned as objects. A name such as "A.B" is split
-	''' at its first dot and turns on edit mode, then field B is written on the object held in field
+	''' at its first dot and turns on SAFObjectAttributeSubPropertyAccess, then field B is written on the object held in field
 	''' A, so "A.B.C" hands "B.C" to that object.
 	''' </summary>
 	Private Property mData_Field(ByVal pIndex As String) As Object Implements SAFTypeLibNET.ISAFObject.Field

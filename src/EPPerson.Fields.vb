@@ -16,10 +16,10 @@ Partial Public Class EPPerson
 			With newField
 				.Name = "ID"
 			.FType = SAFDataType.Integer
-			' ID is the only field marked Savable. The link keys below are only Updatable.
+			' ID is the only auto-increment field. The link keys below are system columns too.
 			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeAutoIncrement) = True
 			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
-			' The unique index on ID matters because the three child lists find their rows through
+			' The primary index on ID matters because the three child lists find their rows through
 			' this value.
 			.IndexType = IndexTypeEnum.IndexPrimary
 			End With
@@ -38,8 +38,7 @@ Partial Public Class EPPerson
 			With newField
 				.Name = "ACTIVITYCODES"
 			.FType = SAFDataType.SAFMemo
-			' The calculated fields from here through WRPERSONIDS carry neither the Savable nor
-			' the Updatable flag.
+			' The fields from here through WRPERSONIDS are all user data columns.
 			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
 			End With
 			.Add(newField)
@@ -353,7 +352,7 @@ Partial Public Class EPPerson
 			With newField
 				.Name = "TYPE"
 			.FType = SAFDataType.SAFText
-			' TYPE is both calculated and read-only, and is limited to 127 characters.
+			' TYPE is required user data, limited to 127 characters.
 			.Size = 127
 			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRequired) = True
 			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
@@ -497,7 +496,7 @@ Partial Public Class EPPerson
 				.Name = "CurrencyMode"
 			.FType = SAFDataType.SAFText
 			.Size = 10
-			' CurrencyMode is calculated and limited to 10 characters.
+			' CurrencyMode is user data, limited to 10 characters.
 			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
 			End With
 			.Add(newField)

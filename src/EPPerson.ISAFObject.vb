@@ -153,7 +153,7 @@ Partial Public Class EPPerson
             Dim t As Boolean
             t = mData.IsValid
             If (t = False) Then
-                ' The list is copied here so that the ValidationInvalidItemsList attribute can
+                ' The text is copied here so that the SAFObjectAttributeErrorDescription attribute can
                 ' still return it after this call.
                 mErrorDescription = CStr(mData.Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription))
                 Return (False)
@@ -209,7 +209,7 @@ Partial Public Class EPPerson
                     Return (False)
                 Case ISAFObjectAttributeEnum.safObjAttributesActiveInfo
                     Return False
-                ' The locale is fixed here and is never taken from mData.
+                ' The class ID is fixed here and is never taken from mData.
                 Case ISAFObjectAttributeEnum.SAFObjectAttributeClassID
                     Return (3081)
 

@@ -15,7 +15,7 @@ Partial Public Class EPPerson
         Dim mvYearFilter As String
         Dim mvDateFilter As String
         Dim mvPersonFilter As String
-        Dim mvVacationFilter As Date
+        Dim mvPrevPeriodEnd As Date
         Dim mvRegisterFilter As String
         Dim mvRegisterFilter2 As String
         Dim mvRegisterFilter3 As String
@@ -589,7 +589,7 @@ Partial Public Class EPPerson
 367:                    mSAFConnect.ExecuteSQL("CREATE TABLE " & mTempTableName & " (IDWRPerson int, IDWRDisability int, IDWRPersonDisability int" &
                                 ", IDERDivision int, IDERPosition int, AvgCount decimal(19,5), DayCount decimal(19,5), ExtraWork tinyint)", SQLExecuteEnum.SAFSQL_Execute_Default)
 368:                    Do While Not rstQ1.EOF
-369:                        mvVacationFilter = #12/30/1899#
+369:                        mvPrevPeriodEnd = #12/30/1899#
 370:                        SQLCreate = "select min(W.IDERDivision) as IDERDivision, min(W.IDERPosition) as IDERPosition, W.BeginDate, W.EndDate, 0 as ExtraWork" & vbCrLf &
                                                 "from WRPersonWork W with (nolock)" & vbCrLf &
                                                 "where W.IDWRPerson=" & CStr(rstQ1.Field("IDWRPerson")) & vbCrLf &
@@ -633,13 +633,13 @@ Partial Public Class EPPerson
 389:                                    mvLastBeginDate = .Field("EndDate")
 390:                                End If
 
-391:                                If mvVacationFilter < mvLastBeginDate And mvVacationFilter > mvFirstData Then
-392:                                    mvFirstData = mvVacationFilter.AddDays(1)
-393:                                    mvVacationFilter = #12/30/1899#
+391:                                If mvPrevPeriodEnd < mvLastBeginDate And mvPrevPeriodEnd > mvFirstData Then
+392:                                    mvFirstData = mvPrevPeriodEnd.AddDays(1)
+393:                                    mvPrevPeriodEnd = #12/30/1899#
 394:                                End If
 
 395:                                If CDate(rstQ2.Field("EndDate")) > #1/1/1900# And CDate(rstQ2.Field("EndDate")) < mvLastBeginDate Then
-396:                                    mvVacationFilter = rstQ2.Field("EndDate")
+396:                                    mvPrevPeriodEnd = rstQ2.Field("EndDate")
 397:                                    mvLastBeginDate = rstQ2.Field("EndDate")
 398:                                End If
 

@@ -22,11 +22,11 @@ Partial Public Class EPPerson
 		Dim tmpPVAC As String
 		Dim SQLCalcGen As String = ""
 		Dim IDWRPayAccountWhere As String = ""
-		Dim PaidPAIDs As String = ""
+		Dim ExtraPAccountWhere As String = ""
 		Dim tmpVacations As String = ""
 		Dim tmpVacalcall As String
 		Dim BeginYear As Integer
-		Dim tmp As ISAFObject
+		Dim rsEPPerson As ISAFObject
 		Dim SQLVacationBalances As String
 		Dim TempVacYear As String
 
@@ -34,9 +34,9 @@ Partial Public Class EPPerson
 		'1: Формируем условие выборки
 		whereClause = ParamsValue(pParams, "PersonFilter")
 		'2: Получение объекта данных:
-		tmp = mSAFConnect.Parent.InitObject("SELECT * FROM EPPerson WHERE ID=" & CInt(ParamsValue(pParams, "ID", "1")))
+		rsEPPerson = mSAFConnect.Parent.InitObject("SELECT * FROM EPPerson WHERE ID=" & CInt(ParamsValue(pParams, "ID", "1")))
 		'3: With..
-		With tmp
+		With rsEPPerson
 			'4: If..
 			If Trim(.Field("WRPayAccountIDs")) <> "" Then
 				'5: 
@@ -58,7 +58,7 @@ Partial Public Class EPPerson
 			'12: If..
 			If Trim(.Field("ExtraPAccountIDs")) <> "" Then
 				'13: 
-				PaidPAIDs = " when PVAC.IDWRPayAccount IN (" & Trim(.Field("ExtraPAccountIDs")) & ") then N'A'" & vbCrLf
+				ExtraPAccountWhere = " when PVAC.IDWRPayAccount IN (" & Trim(.Field("ExtraPAccountIDs")) & ") then N'A'" & vbCrLf
 				'14: Else
 			Else
 				'15: If..
@@ -68,7 +68,7 @@ Partial Public Class EPPerson
 				'16: If..
 				If ExtraPACategory <> "" Then
 					'17: 
-					PaidPAIDs = " when PVAC.IDWRPayAccount IN (select idwrpayaccount from wrpayaccountcatrel where idwrpayaccountcat=" & ExtraPACategory & ") then N'A'" & vbCrLf
+					ExtraPAccountWhere = " when PVAC.IDWRPayAccount IN (select idwrpayaccount from wrpayaccountcatrel where idwrpayaccountcat=" & ExtraPACategory & ") then N'A'" & vbCrLf
 					'18: EndIf..
 				End If
 				'19: EndIf..
@@ -84,7 +84,7 @@ Partial Public Class EPPerson
 				'24: EndIf..
 			End If
 			'25:
-			VacationDayParams = " case " & IDWRPayAccountWhere & PaidPAIDs & " when pvac.idwrperson is not null then N'U'" & vbCrLf & " else N'' end"
+			VacationDayParams = " case " & IDWRPayAccountWhere & ExtraPAccountWhere & " when pvac.idwrperson is not null then N'U'" & vbCrLf & " else N'' end"
 			'26:
 			IDEPPerson = CInt(.Field("ID"))
 			'27:
@@ -172,7 +172,7 @@ Partial Public Class EPPerson
 			'51: 
 		End With
 		'52: 
-		tmp = Nothing
+		rsEPPerson = Nothing
 		'53: 
 		tmpVacalcall = "tmpVac_" & CStr(mSAFConnect.UserID)
 		On Error Resume Next
@@ -234,7 +234,7 @@ Partial Public Class EPPerson
 		"		from " & tmpVacalcall & vbCrLf & _
 		"		where vactype = N'A'" & vbCrLf & _
 		"		group by iderperson, vacyear, vactype" & vbCrLf & _
-		 If(Not (SubType = "vacationbalance") Or ((IDWRPayAccountWhere & PaidPAIDs) = ""), "		union all select iderperson, vacyear, sum(vacdays) as vacationdays, vactype" & vbCrLf & _
+		 If(Not (SubType = "vacationbalance") Or ((IDWRPayAccountWhere & ExtraPAccountWhere) = ""), "		union all select iderperson, vacyear, sum(vacdays) as vacationdays, vactype" & vbCrLf & _
 		"		from " & tmpVacalcall & vbCrLf & _
 		"		where vactype=N'U'" & vbCrLf & _
 		"		group by iderperson, vacyear, vactype", "")

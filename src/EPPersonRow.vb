@@ -40,7 +40,6 @@ Public Class EPPersonRow
                 SAFServFunctions.ParamsValue(params, "ID", "1") = pID
             End If
         End If
-        Dim execName As String = name
         ' Only name and params go to mData.Execute; pID matters only for building default params.
         Return mData.Execute(name, params)
     End Function
@@ -167,7 +166,7 @@ Public Class EPPersonRow
                 .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
             End With
             .Add(newField)
-            ' TYPE is the only NotNull field and the only one with a size, which caps it at 127
+            ' TYPE is the only Required field and the only one with a size, which caps it at 127
             ' characters.
             newField = .newField()
             With newField
@@ -207,11 +206,11 @@ Public Class EPPersonRow
             End With
             .Add(newField)
             newField = .newField()
-            ' IDEPPERSON is one of only three fields with a standardized index. The other two are
-            ' IDWRPERSON and IDWRPAYACCOUNT, and the index names under StaticLink must list the
+            ' IDEPPERSON is one of only three fields with a non-unique index. The other two are
+            ' IDWRPERSON and IDWRPAYACCOUNT, and SAFObjectAttributeIndexes must list the
             ' same three.
             With newField
-                ' All ID* key fields below are ProhibitUpdate and MemberQuery. Each one feeds the
+                ' All ID* key fields below are system and foreign-key columns. Each one feeds the
                 ' link field of the same name without the ID prefix, and ERDISABILITY, ERPERSON
                 ' and ERPAYACCOUNT share a key with a WR link.
                 .Name = "IDEPPERSON"
@@ -394,7 +393,7 @@ Public Class EPPersonRow
             newField = .newField
             ' Each object field loads the LinkObject row whose ID matches the value of the local
             ' key field named in LinkProperty.Value. For this field that key is IDEPPERSON.
-            ' Renaming a key field means updating the Value here as well. AvoidLoop is set on
+            ' Renaming a key field means updating the Value here as well. LinkForward is set on
             ' every link in this row.
             With newField
                 .Name = "EPPERSON"
@@ -422,7 +421,7 @@ Public Class EPPersonRow
             End With
             .Add(newField)
             newField = .newField
-            ' ERDISABILITY uses the same key, IDWRDISABILITY, as WRDISABILITY. ShowDeleted is set
+            ' ERDISABILITY uses the same key, IDWRDISABILITY, as WRDISABILITY. RetrieveOnly is set
             ' on this link alone. ERPERSON and ERPAYACCOUNT follow the same pattern with
             ' IDWRPERSON and IDWRPAYACCOUNT.
             With newField
@@ -737,7 +736,7 @@ Public Class EPPersonRow
     Private ReadOnly Property ISAFObject_SAFType() As String Implements ISAFObject.SAFType
         Get
             ' This matches the "I_EPPersonRow_" prefix of the index names reported under
-            ' StaticLink.
+            ' SAFObjectAttributeIndexes.
             Return "EPPersonRow"
         End Get
     End Property
@@ -745,12 +744,10 @@ Public Class EPPersonRow
         Return mData.Init()
     End Function
     Private Function ISAFObject_AddNew() As Boolean Implements ISAFObject.AddNew
-        Dim ret As Boolean = mData.AddNew
-        Return ret
+        Return mData.AddNew
     End Function
     Private Function ISAFObject_Update() As Boolean Implements ISAFObject.Update
-        Dim ret As Boolean = mData.Update()
-        Return ret
+        Return mData.Update()
     End Function
     Private Function ISAFObject_CancelUpdate() As Boolean Implements ISAFObject.CancelUpdate
         Return mData.CancelUpdate

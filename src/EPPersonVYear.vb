@@ -32,7 +32,7 @@ Public Class EPPersonVYear
         fields = mData.Fields
         fields.Clear()
 
-        ' ID is the auto-incremented primary key that the cluster criteria in Attributes refer to.
+        ' ID is the auto-incremented primary key that the index list in Attributes refers to.
         field = fields.newField
         With field
             .Name = "ID"
@@ -133,7 +133,7 @@ Public Class EPPersonVYear
         End With
         fields.Add(field)
 
-        ' IDEPPERSON, IDWRPERSON and IDSAFUSER are the client-writable key columns that the link
+        ' IDEPPERSON, IDWRPERSON and IDSAFUSER are the foreign key columns that the link
         ' fields below resolve through.
         field = fields.newField
         With field
@@ -194,7 +194,7 @@ Public Class EPPersonVYear
         End With
         fields.Add(field)
 
-        ' ERPERSON is read-only and keys on IDWRPERSON, the same column as the WRPERSON link.
+        ' ERPERSON is retrieve-only and keys on IDWRPERSON, the same column as the WRPERSON link.
         field = fields.newField
         With field
             .Name = "ERPERSON"
@@ -286,7 +286,7 @@ Public Class EPPersonVYear
         mISAFObject_Requery = mData.Requery(memberQuery, deep, localQuery)
     End Function
 
-    Private Function mISAFObject_Find(ByVal vFind As String, Optional ByVal direction As SAFTypeLibNET.SAFFindDirectionEnum = 0) As Boolean Implements ISAFObject.Find
+    Private Function mISAFObject_Find(ByVal vFind As String, Optional ByVal direction As SAFTypeLibNET.SAFFindDirectionEnum = SAFTypeLibNET.SAFFindDirectionEnum.SAFFindForward) As Boolean Implements ISAFObject.Find
         mISAFObject_Find = mData.Find(vFind, direction)
     End Function
 

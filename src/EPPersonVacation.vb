@@ -75,7 +75,7 @@ Public Class EPPersonVacation
         .FType = SAFDataType.SAFLongDT
         .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeAutoIncrement) = True
         .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
-        ' ID is the only primary index. The column chooser entry also reports it as clustered.
+        ' ID is the only primary index. The SAFObjectAttributeIndexes entry also reports it as clustered.
         .IndexType = IndexTypeEnum.IndexPrimary
       End With
       .Add(myField)
@@ -91,8 +91,8 @@ Public Class EPPersonVacation
       '---------------------------------------------------------------------------
       'VACATIONRESERVE
       myField = .newField
-      ' The amount fields from VACATIONRESERVE to ADDVACATION are all currency typed and flagged
-      ' read-only. BEGINDATE is the only date among them.
+      ' The amount fields from VACATIONRESERVE to ADDVACATION are all SAFDecimal user data.
+      ' BEGINDATE is the only date among them.
       With myField
         .Name = "VACATIONRESERVE"
         .FType = SAFDataType.SAFDecimal
@@ -218,7 +218,7 @@ Public Class EPPersonVacation
         .Name = "IDERDIVISION"
         .FType = SAFDataType.SAFLongDT
         .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
-        ' This field is required but has no index, unlike IDEPPERSON and IDWRPERSON. Adding one
+        ' This foreign key has no index, unlike IDEPPERSON and IDWRPERSON. Adding one
         ' means adding an entry to the SAFObjectAttributeIndexes params too.
         .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
       End With
@@ -281,7 +281,7 @@ Public Class EPPersonVacation
       With myField
         .Name = "ERPERSON"
         .FType = SAFDataType.SAFObjectDT
-        ' This virtual link resolves through IDWRPERSON, the same key as WRPERSON, so both fields
+        ' This retrieve-only link resolves through IDWRPERSON, the same key as WRPERSON, so both fields
         ' read from one stored ID. ERPERSON has no ID column of its own.
         .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRetrieveOnly) = True
         .LinkObject = "ERPERSON"
@@ -446,8 +446,8 @@ Public Class EPPersonVacation
           ' Only the first dot splits the name, and the rest goes to the linked object as it
           ' stands. If the part before the dot is not an object field, the cast or the write on
           ' the next line throws.
-          Dim fld As ISAFObject = mData.Field(Left(pIndex, curpoint - 1))
-          fld.Field(Mid(pIndex, curpoint + 1)) = Value
+          Dim linkedObject As ISAFObject = mData.Field(Left(pIndex, curpoint - 1))
+          linkedObject.Field(Mid(pIndex, curpoint + 1)) = Value
         Else
           mData.Field(pIndex) = Value
         End If

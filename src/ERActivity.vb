@@ -215,7 +215,7 @@ Public Class ERActivity
 		mData.let_Field("SYS_FLAGS", CInt(mData.Field("SYS_FLAGS")) And (CInt(mData.Field("SYS_FLAGS")) Xor 256))
 		
 		Dim uniqueError As String
-		' A duplicate in a unique field cancels the edit and clears the transaction flag. The
+		' A duplicate in a unique field cancels the edit and clears the valid flag. The
 		' message is stored on mData and nothing is written.
 		uniqueError = CheckUniqueFields(mData)
 		If Not uniqueError = "" Then

@@ -69,7 +69,7 @@ Public Class ERDisability
         If mSAFConnect.GetAudit(0, "REGISTER", ISAFObject_SAFType, 0, LogActivityEnum.LogActivityAggregate) = LogActivityEnum.LogActivityAggregate Then
             ' Val keeps only the leading number of TargetID, so "12abc" gives ID=12 and "abc"
             ' gives ID=0, which finds no row and writes no log.
-            lSAFPersonel = mSAFConnect.Parent.InitObject("SELECT Code FROM " & ISAFObject_SAFType & " WHERE ID=" & Val(CStr(ParamsValue(pParams, "TargetID"))), "", "", "", 1)
+            lSAFPersonel = mSAFConnect.Parent.InitObject("SELECT Code FROM " & ISAFObject_SAFType & " WHERE ID=" & Val(CStr(ParamsValue(pParams, "TargetID"))), "", "", "", SAFRecordSetType.SAFRecordSetReadOnly)
             If Not lSAFPersonel.EOF Then mSAFConnect.WriteLog(LogActionEnum.LogActionUpdate, ISAFObject_SAFType, ParamsValue(pParams, "TargetID"), ISAFObject_SAFType + " Aggregated/Updated", lSAFPersonel("code"), 0)
             lSAFPersonel = Nothing
         End If
@@ -261,8 +261,6 @@ Public Class ERDisability
                 .Name = "UNREWARDEDPAYACC"
                 .FType = SAFDataType.saLink
                 .LinkObject = "WRPAYACCOUNT"
-                ' Shifting 1 by the enum value turns it into a single bit in the link attribute
-                ' mask.
                 .LinkAttributes = LinkAttributeEnum.LinkForward
                 ' <?> is filled from the field named in LinkProperty.Value, here
                 ' IDUNREWARDEDPAYACC, so the link selects the WRPAYACCOUNT row with that ID.
@@ -300,7 +298,7 @@ Public Class ERDisability
             End With
             .Add(lField)
         End With
-        ' Child instances read WRDisability, while this object's own query reads ERDISABILITY.
+        ' The storage query reads WRDisability, while this object's own query reads ERDISABILITY.
         mData.Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeStorageQuery) = "SELECT * FROM WRDisability"
         mData.Query = "SELECT * FROM ERDISABILITY"
     End Sub
@@ -391,7 +389,7 @@ Public Class ERDisability
             If IsReference(Value) AndAlso Not TypeOf (Value) Is String Then
                 mData.Field(pIndex) = Value
             ElseIf InStr(1, pIndex, ".") > 0 Then
-                ' Link editing is switched on here and is not switched off afterwards.
+                ' Sub-property access is switched on here and is not switched off afterwards.
                 mData.let_Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeSubPropertyAccess, True)
                 Dim x As ISAFObject
                 x = mData.Field(Left(pIndex, InStr(1, pIndex, ".") - 1))

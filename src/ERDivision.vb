@@ -117,7 +117,7 @@ Public Class ERDivision
             With nFld
                 .Name = "ID"
                 .FType = SAFTypeLibNET.SAFDataType.SAFDataType_Int
-                ' ID is the primary key. The object definition below also makes it the clustered
+                ' ID is the primary key. The index list below also makes it the clustered
                 ' key.
                 .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeAutoIncrement) = True
                 .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
@@ -168,7 +168,7 @@ Public Class ERDivision
                 .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRequired) = True
                 .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
                 ' DXCODE and CODE must each be unique. The same indexes appear under the Unique
-                ' entries of the object definition, and Update checks them with CheckUniqueFields.
+                ' entries of the index list, and Update checks them with CheckUniqueFields.
                 .IndexType = IndexTypeEnum.IndexUnique
             End With
             .Add(nFld)
@@ -189,7 +189,7 @@ Public Class ERDivision
                 .Name = "IDFIRST"
                 .FType = SAFTypeLibNET.SAFDataType.SAFDataType_Int
                 .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
-                ' IDFIRST is required and indexed as a foreign key. Both the NEXT and FIRST links
+                ' IDFIRST is flagged and indexed as a foreign key. Both the NEXT and FIRST links
                 ' join on it.
                 .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
                 .IndexType = IndexTypeEnum.IndexNonUnique
@@ -218,7 +218,7 @@ Public Class ERDivision
                 .LinkObject = "ERDIVISION"
                 .LinkAttributes = LinkAttributeEnum.LinkForward
                 ' FIRST is the single division whose ID equals the IDFIRST of this record. It is
-                ' loaded on demand.
+                ' resolved through the LinkQuery below.
                 .LinkQuery = "ID=<?>"
                 With .LinkProperty
                     .Name = "ID"
@@ -279,7 +279,7 @@ Public Class ERDivision
         ' and &H05 And &H105 = &H05, so the value is unchanged.
         mData.LET_Field("SYS_FLAGS", CInt(mData.Field("SYS_FLAGS")) And (CInt(mData.Field("SYS_FLAGS")) Xor &H100))
         ' Uniqueness is checked after DXCode, TS and SYS_FLAGS are set, so the generated or copied
-        ' DXCode is checked too. On failure the edit is cancelled, the object is made read-only
+        ' DXCode is checked too. On failure the edit is cancelled, the object is marked invalid
         ' with the error stored on mData, and mData.Update is never called.
         Dim vError As String = CheckUniqueFields(mData)
         If Not vError = "" Then
@@ -364,7 +364,7 @@ Public Class ERDivision
                 mData.Field(pIndex) = value
             Else
                 ' A dotted name such as "A.B" sets field B on the object held in field A. The
-                ' split is at the first dot, so "A.B.C" passes "B.C" down. The container flag is
+                ' split is at the first dot, so "A.B.C" passes "B.C" down. Sub-property access is
                 ' set before the nested assignment.
                 If InStr(1, pIndex, ".", CompareMethod.Binary) > 0 Then
                     mData.LET_Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeSubPropertyAccess, True)

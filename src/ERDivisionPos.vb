@@ -55,7 +55,7 @@ Public Class ERDivisionPos
 		With fd
 			.Name = "WORKLOAD"
 			.FType = SAFDataType.SAFSingle
-			' WORKLOAD is the only non-key column. It is optional and is carried over on copy.
+			' WORKLOAD is the only non-key column. It is optional.
 			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
 		End With
 		fds.Add(fd)
@@ -302,7 +302,7 @@ Public Class ERDivisionPos
 					' This is the text cached by IsValid, not the engine's current text, so it
 					' stays stale until IsValid fails again.
 					Return mErrorDescription
-				' This object always reports itself as writable and not foreign, whatever the
+				' These two attributes are always answered False, whatever the
 				' engine holds.
 				Case ISAFObjectAttributeEnum.SAFObjectReadOnly
 					Return False

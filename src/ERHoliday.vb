@@ -146,7 +146,7 @@ Imports Mellaria.SAF.ServFunctions
 
     ''' <summary>
     ''' Clears any existing definition and rebuilds the record layout. Only ID, SYS_FLAGS and TS are
-    ''' not null. CODE and DXCODE are unique here. Keep them in line with the unique keys listed
+    ''' system columns. CODE and DXCODE are unique here. Keep them in line with the unique keys listed
     ''' under SAFObjectAttributeIndexes.
     ''' </summary>
     Private Sub InitFields()

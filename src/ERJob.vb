@@ -46,8 +46,8 @@ Public Class ERJob : Implements ISAFObject
         'Check for unique fields
         sError = CheckUniqueFields(mData)
 
-        ' On a duplicate the pending edit is dropped, EOF is reset so the caller still sees a
-        ' current record, and the message goes onto the data layer's error attribute. The update
+        ' On a duplicate the pending edit is dropped, the data layer is marked not valid, and the
+        ' message goes onto the data layer's error attribute. The update
         ' returns False.
         If sError <> "" Then
             ISAFObject_CancelUpdate()
@@ -172,7 +172,7 @@ Public Class ERJob : Implements ISAFObject
 
     ''' <summary>
     ''' Rebuilds the whole field list from scratch, so any field not added here is lost. ID is the
-    ''' primary key, and DXCODE and CODE carry secondary indexes that must stay in step with the
+    ''' primary key, and DXCODE and CODE carry unique indexes that must stay in step with the
     ''' unique indexes listed under SAFObjectAttributeIndexes.
     ''' </summary>
     Private Sub InitFields()
@@ -277,7 +277,7 @@ Public Class ERJob : Implements ISAFObject
             .Add(curField)
 
 
-            ' Uses the same link and query as ERPOSITION, differing only in the underline
+            ' Uses the same link and query as ERPOSITION, differing only in the RetrieveOnly
             ' attribute.
             curField = .newField
             With curField
@@ -390,7 +390,7 @@ Public Class ERJob : Implements ISAFObject
                 Dim nDelim As Integer
                 Dim oRelated As ISAFObject
 
-                ' Aggregation is switched on before the related record is written through the link
+                ' SubPropertyAccess is switched on before the related record is written through the link
                 ' field.
                 mData.Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeSubPropertyAccess) = True
 

@@ -148,7 +148,7 @@ Public Class ERLanguage
          .Size = 127
          .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRequired) = True
          .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
-         ' DXCODE and CODE are indexed without case. This matches Option Compare Text and the
+         ' DXCODE and CODE are unique. This matches CheckUniqueFields in Update and the
          ' unique indexes declared in Attributes.
          .IndexType = IndexTypeEnum.IndexUnique
       End With
@@ -357,7 +357,6 @@ Public Class ERLanguage
       Get
          Select Case index
             Case ISAFObjectAttributeEnum.SAFObjectAttributeIndexes
-               '- Managing Link Properties
                '- Managing Clustered Index
                Dim l_Params As ISAFParams = mSAFConnect.Parent.newISAFParams
                ParamsValue(l_Params, "Clustered") = "ID"
@@ -385,7 +384,6 @@ Public Class ERLanguage
             Case ISAFObjectAttributeEnum.SAFObjectAttributeAggregate
                Return False '- NO
             Case ISAFObjectAttributeEnum.SAFObjectAttributeClassID
-               '-Table option
                Return 3088
             Case Else
                Return mData.Attributes(index)

@@ -49,7 +49,7 @@ Partial Public Class ERPayAccount
         ' Check for uniqueness
         s = CheckUniqueFields(mData)
         ' A non-empty string from CheckUniqueFields is the error text. The edit is cancelled, the
-        ' update status is set to False, and the text is stored on the inner object. mData.Update
+        ' validity flag is set to False, and the text is stored on the inner object. mData.Update
         ' is not reached.
         If s <> "" Then
             CancelUpdate()
@@ -302,7 +302,7 @@ Partial Public Class ERPayAccount
             .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
         End With
         oFields.Add(oField)
-        ' These ID columns are virtual associate fields, and the link fields below read them by
+        ' These ID columns are foreign keys, and the link fields below read them by
         ' name.
         oField = oFields.newField
         With oField
@@ -625,7 +625,7 @@ Partial Public Class ERPayAccount
             End With
         End With
         oFields.Add(oField)
-        ' The four array links below load dependent rows whose column holds this record's ID,
+        ' The four reverse links below load child rows whose column holds this record's ID,
         ' since each LinkProperty Value is "ID". WRPAYACCOUNTDEP is linked twice, through
         ' IDDEPPAYACCOUNT and through IDWRPAYACCOUNT. These links match the first four rows of
         ' SAFObjectAttributeChildren.
@@ -1049,7 +1049,7 @@ Partial Public Class ERPayAccount
                 Case ISAFObjectAttributeEnum.SAFObjectAttributeChildren
                     ' Nineteen rows, numbered 0 to 18. Each row holds a table name, a column in
                     ' that table, and a flag. The bounds in Dim must grow with every added row.
-                    ' The first four rows match the array links built in InitFields. The same
+                    ' The first four rows match the reverse links built in InitFields. The same
                     ' table can appear more than once under different columns, as WRPayAccountDep,
                     ' WRDisability and WPPersonRows do.
                     Dim info(18, 2)

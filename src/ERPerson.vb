@@ -24,7 +24,7 @@ Public Class ERPerson
 	Private mData As ISAFObject
 	Private mParent As ISAFObject
 	''' <summary>
-	''' Holds the last message set by IsValid. The ValidationDes attribute returns it.
+	''' Holds the last message set by IsValid. Attributes(SAFObjectAttributeErrorDescription) returns it.
 	''' </summary>
 	Private mErrorDescription As String = ""
 	
@@ -61,7 +61,7 @@ Public Class ERPerson
 		Get
 			
 			' The base object's checks run first. Its description is copied into mErrorDescription
-			' because the ValidationDes getter below returns that field, not mData's.
+			' because the SAFObjectAttributeErrorDescription getter below returns that field, not mData's.
 			If Not mData.IsValid Then
 				mErrorDescription = CStr(mData.Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription))
 				ISAFObject_IsValid = False
@@ -187,7 +187,7 @@ Public Class ERPerson
 
 
     ''' <summary>
-    ''' Rebuilds mData's field list and sets the search template and the load query. Plain columns
+    ''' Rebuilds mData's field list and sets the storage query and the load query. Plain columns
     ''' come first, then the id columns, then the object links. Each link reads its id from one of
     ''' the columns above through LinkProperty.Value.
     ''' </summary>
@@ -209,9 +209,9 @@ Public Class ERPerson
 		With fld
 			.Name = "ID" '- Име на полето
 			.FType = SAFDataType.saftypeLong '- Тип на полето
-			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeAutoIncrement) = True '-Показва полето в списък
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeAutoIncrement) = True
 			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
-			' ID is clustered, which matches "Clustered" = "ID" in NewRecordParams.
+			' ID is the primary key, which matches "Primary" = "ID" in SAFObjectAttributeIndexes.
 			.IndexType = IndexTypeEnum.IndexPrimary '-Индекс 0-няма,1-уникален,2-клъстер,3-уникален и клъстер
 		End With
 		olfields.Add(fld)
@@ -220,7 +220,7 @@ Public Class ERPerson
 		With fld
 			.Name = "SYS_FLAGS" '- Име на полето
 			.FType = SAFDataType.saftypeInteger '- Тип на полето
-			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True '-обновяемо
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
 		End With
 		olfields.Add(fld)
 		
@@ -351,7 +351,7 @@ Public Class ERPerson
 			.Size = 127 '- Размер
 			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRequired) = True
 			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True '- Заключено поле
-			' DXCODE is unique but not required, because IsValid checks only Code.
+			' DXCODE is unique. IsValid checks only Code, not DXCODE.
 			.IndexType = IndexTypeEnum.IndexUnique '-Индекс 0-няма,1-уникален,2-клъстер,3-уникален и клъстер
 		End With
 		olfields.Add(fld)
@@ -394,12 +394,11 @@ Public Class ERPerson
 		
 		fld = olfields.NewField()
 		With fld
-			' IsValid reads this field as "ERecord_state". It is updatable, while RECORD_STATE is
-			' locked.
+			' IsValid reads this field as "ERecord_state".
 			.Name = "ERECORD_STATE" '- Име на полето 
 			.FType = SAFDataType.saftypegString '- Тип на полето
 			.Size = 1 '- Размер
-			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True '-обновяемо
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
 		End With
 		olfields.Add(fld)
 		
@@ -618,7 +617,7 @@ Public Class ERPerson
 		With fld
 			.Name = "TS" '- Име на полето
 			.FType = SAFDataType.saftypeDate '- Тип на полето
-			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True '-обновяемо
+			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
 		End With
 		olfields.Add(fld)
 		
@@ -748,7 +747,7 @@ Public Class ERPerson
 		End With
 		olfields.Add(fld)
 		
-		' Nullable. OnUpdate treats 0 as no linked employee.
+		' OnUpdate treats a null or 0 here as no linked employee.
 		fld = olfields.NewField()
 		With fld
 			.Name = "IDEREMPLOYEE" '- Име на полето 
@@ -1328,7 +1327,7 @@ Public Class ERPerson
 		End With
 		olfields.Add(fld)
 		
-		' WDOCUMENTROW, WRSCHEDULEPERSON and WRSCHEDULEREC are the embedded links keyed on this
+		' WDOCUMENTROW, WRSCHEDULEPERSON and WRSCHEDULEREC are the reverse links keyed on this
 		' person's ID.
 		fld = olfields.NewField()
 		With fld
@@ -2047,13 +2046,13 @@ Public Class ERPerson
 		End With
 		olfields.Add(fld)
 		
-		mData.Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeStorageQuery) = "SELECT * FROM WRPerson" '- Шаблон за търсене в обикновенo търсене
+		mData.Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeStorageQuery) = "SELECT * FROM WRPerson"
 		mData.Query = "SELECT * FROM ERPERSON"
 	End Sub
 
 	Private ReadOnly Property ISAFObject_SAFType() As String Implements ISAFObject.SAFType
 		Get
-			' The same text appears as the ERPerson part of the index names in NewRecordParams.
+			' The same text appears as the ERPerson part of the index names in SAFObjectAttributeIndexes.
 			ISAFObject_SAFType = "ERPerson"
 		End Get
 	End Property
@@ -2086,7 +2085,7 @@ Public Class ERPerson
         vRs = SAFServFunctions.CheckUniqueFields(mData)
         If vRs <> "" Then
             ' On a clash the pending edit is cancelled and mData.Update never runs, so nothing is
-            ' written. The text is left in mData's validation description.
+            ' written. The text is left in mData's error description.
             ISAFObject_CancelUpdate()
             mData.Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeValid) = False
             mData.Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription) = vRs
@@ -2170,8 +2169,8 @@ Public Class ERPerson
 			If IsReference(Value) AndAlso Not TypeOf Value Is String Then
 				mData.Field(pIndex) = Value
 			ElseIf InStr(1, pIndex, ".", CompareMethod.Binary) > 0 Then
-				' Calculated fields are switched on before the linked object is read, and they
-				' stay on afterwards.
+				' Sub-property access is switched on before the linked object is read, and it
+				' stays on afterwards.
 				mData.let_Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeSubPropertyAccess, True)
 				Dim i As Integer
 				Dim mySAF As SAFTypeLibNET.ISAFObject
@@ -2240,7 +2239,7 @@ Public Class ERPerson
             Dim vIndex(,) As Object
             Select Case index
                 Case ISAFObjectAttributeEnum.SAFObjectAttributeIndexes
-                    ' Index definitions for a new table: ID is clustered and primary, CODE and
+                    ' Index definitions: ID is clustered and primary, CODE and
                     ' DXCODE are unique, and there are nine plain indexes. The nine I_ entries are
                     ' exactly the fields given IndexNonUnique in InitFields, and the two U_ entries are
                     ' the IndexUnique ones, so change both places together.
@@ -2410,7 +2409,7 @@ Public Class ERPerson
                     ' Returns the text kept by IsValid, not mData's own description.
                     ISAFObject_Attributes = mErrorDescription
                 ' ForeignKeyAutoDelete and AutoTranslate are answered False here whatever mData
-                ' holds, and SkipFields is answered with a fixed value.
+                ' holds, and SAFObjectAttributeClassID is answered with a fixed value.
                 Case ISAFObjectAttributeEnum.saObjAttrForeignKeyAutoDelete
                     ISAFObject_Attributes = False
                 Case ISAFObjectAttributeEnum.saObjAttrAutoTranslate

@@ -36,7 +36,6 @@ Public Class ERPersonActivity
                 ParamsValue(params, "ID", "1") = pID
             End If
         End If
-        Dim methodName As String = name
         Return mData.Execute(name, params)
     End Function
 
@@ -130,7 +129,7 @@ Public Class ERPersonActivity
             .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
             .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
             ' This secondary index corresponds to I_ERPersonActivity_IDWRPERSON in the
-            ' autoincrement attributes; IDERACTIVITY is paired the same way below. IDEREMPLOYEE
+            ' index list; IDERACTIVITY is paired the same way below. IDEREMPLOYEE
             ' and IDSAFFILE have no index.
             .IndexType = IndexTypeEnum.IndexNonUnique
         End With
@@ -164,7 +163,7 @@ Public Class ERPersonActivity
         End With
         fields.Add(o)
 
-        ' Each object field below pairs the linked object's ID with one of the hidden integer keys
+        ' Each object field below pairs the linked object's ID with one of the foreign key columns
         ' above, here IDWRPERSON.
         o = fields.newField
         With o
@@ -181,7 +180,7 @@ Public Class ERPersonActivity
         fields.Add(o)
 
         ' Shares the IDWRPERSON key with WRPERSON, so both links follow the same stored value.
-        ' This one is marked link-read-only.
+        ' This one is marked retrieve-only.
         o = fields.newField
         With o
             .Name = "ERPERSON"
@@ -301,7 +300,7 @@ Public Class ERPersonActivity
         Return mData.Requery(memberQuery, deep, localQuery)
     End Function
 
-    Private Function ISAFObject_Find(ByVal vFind As String, Optional ByVal direction As SAFFindDirectionEnum = 0) As Boolean Implements ISAFObject.Find
+    Private Function ISAFObject_Find(ByVal vFind As String, Optional ByVal direction As SAFFindDirectionEnum = SAFFindDirectionEnum.SAFFindForward) As Boolean Implements ISAFObject.Find
         Return mData.Find(vFind, direction)
     End Function
 
@@ -336,7 +335,7 @@ Public Class ERPersonActivity
             If IsReference(Value) AndAlso Not TypeOf Value Is String Then
                 mData.Field(pIndex) = Value
             ElseIf InStr(1, pIndex, ".", CompareMethod.Binary) > 0 Then
-                ' The condensed attribute is switched on before the linked object is resolved. It
+                ' Sub-property access is switched on before the linked object is resolved. It
                 ' is never switched back here.
                 mData.let_Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeSubPropertyAccess, True)
                 ' Splits at the first dot only. For example, "WRPERSON.A.B" gives pos 9, field

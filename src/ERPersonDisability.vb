@@ -347,7 +347,7 @@ Public Class ERPersonDisability
       If IsReference(value) AndAlso Not TypeOf value Is String Then
         mData.Field(pIndex) = value
       ElseIf InStr(1, pIndex, ".", CompareMethod.Binary) > 0 Then
-        ' Attribute 7 of the wrapped object is set to True before the linked object is written.
+        ' Sub-property access is switched on before the linked object is written.
         mData.let_Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeSubPropertyAccess, True)
         Dim p = InStr(1, pIndex, ".", CompareMethod.Binary)
         ' If the part before the dot resolves to Nothing, the assignment on the next line

@@ -58,7 +58,7 @@ Public Class ERPersonDocument
             With F
                 .Name = "ID"
                 .FType = SAFDataType.DB_INTEGER
-                ' ID is filled automatically and is never written by updates.
+                ' ID is filled automatically and is a system field.
                 .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeAutoIncrement) = True
                 .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
                 .IndexType = IndexTypeEnum.IndexPrimary
@@ -129,7 +129,7 @@ Public Class ERPersonDocument
 
             F = .newField
             With F
-                ' IDWRPERSON, IDERDOCUMENT and IDSAFFILE are marked system and no-update. They
+                ' IDWRPERSON, IDERDOCUMENT and IDSAFFILE are marked system and foreign key. They
                 ' hold the keys that the object fields below resolve.
                 .Name = "IDWRPERSON"
                 .FType = SAFDataType.DB_INTEGER
@@ -158,7 +158,7 @@ Public Class ERPersonDocument
             End With
             .Add(F)
 
-            ' Each object field loads a read-only linked record with the query "ID=<?>". The
+            ' Each object field loads its linked record with the query "ID=<?>". The
             ' placeholder takes the value of the field named in LinkProperty.Value.
             F = .newField
             With F
@@ -177,7 +177,7 @@ Public Class ERPersonDocument
             F = .newField
             With F
                 ' ERPERSON resolves through the same IDWRPERSON key as WRPERSON. It is also marked
-                ' no-insert.
+                ' retrieve-only.
                 .Name = "ERPERSON"
                 .FType = SAFDataType.DB_OBJECT
                 .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRetrieveOnly) = True
@@ -319,7 +319,7 @@ Public Class ERPersonDocument
             Else
                 ' A dotted name writes into a linked object. The split is at the first dot. For
                 ' example, "SAFFILE.X" has P = 8, so the value goes to field "X" of the object
-                ' held in field "SAFFILE". The loaded-fields attribute is set to True before the
+                ' held in field "SAFFILE". Sub-property access is set to True before the
                 ' linked object is read.
                 If InStr(1, pIndex, ".") > 0 Then
                     mData.let_Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeSubPropertyAccess, True)

@@ -131,8 +131,7 @@ Public Class ERPersonLanguage
 
 		field = fields.newField
 		With field
-			' WRPERSON and ERPERSON both resolve through IDWRPERSON. ERPERSON is read-only, so
-			' edits to the person link go through WRPERSON.
+			' WRPERSON and ERPERSON both resolve through IDWRPERSON.
 			.Name = "WRPERSON"
 			.FType = SAFDataType.SAFObjectType
 			.LinkObject = "WRPERSON"
@@ -281,8 +280,8 @@ Public Class ERPersonLanguage
 				' read as a link field and "X" is set on the linked object. With "A.B.C", the
 				' linked object receives "B.C".
 				If InStr(1, pIndex, ".") > 0 Then
-					' This makes the link field return the linked object itself, which the next
-					' read depends on. Nothing here resets the attribute afterwards.
+					' This is set before a write through a dotted name into a linked object. Nothing
+					' here resets the attribute afterwards.
 					mData.let_Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeSubPropertyAccess, True)
 					Dim Pos = InStr(1, pIndex, ".")
 					Dim dummy As ISAFObject = mData.Field(Left(pIndex, Pos - 1))

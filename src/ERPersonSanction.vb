@@ -138,7 +138,7 @@ Public Class ERPersonSanction
 			With f
 				.Name = "IDEREMPLOYEE"
 				.FType = SAFDataType.SAFInteger
-				' IDEREMPLOYEE and IDSAFFILE are key fields but get no IndexType, unlike
+				' IDEREMPLOYEE and IDSAFFILE are foreign keys but get no IndexType, unlike
 				' IDWRPERSON and IDERSANCTION.
 				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
 				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
@@ -179,7 +179,7 @@ Public Class ERPersonSanction
 			With f
 				.Name = "ERPERSON"
 				.FType = SAFDataType.SAFLinkObject
-				' ERPERSON uses the same IDWRPERSON key as WRPERSON, but it is marked multilink.
+				' ERPERSON uses the same IDWRPERSON key as WRPERSON, and it is marked RetrieveOnly.
 				.Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeRetrieveOnly) = True
 				.LinkObject = "ERPERSON"
 				.LinkAttributes = SAFTypeLibNET.LinkAttributeEnum.LinkForward
@@ -434,7 +434,7 @@ Public Class ERPersonSanction
 				Case SAFTypeLibNET.ISAFObjectAttributeEnum.SAFObjectAttributeChildren
 					Dim a(,) As Object
 
-					' One notify entry, stored as a 1x3 array holding an object name, a field name
+					' One child entry, stored as a 1x3 array holding an object name, a field name
 					' and False.
 					a = New Object(0, 2) {}
 					a(0, 0) = "EPPersonRow"

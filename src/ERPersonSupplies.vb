@@ -64,7 +64,7 @@ Public Class ERPersonSupplies
         With f
             .Name = "ID"
             .FType = SAFDataType.ATPostgreLong
-            ' ID is neither inserted nor updated from this object; its value comes from the data
+            ' ID is an auto-increment system column; its value comes from the data
             ' layer.
             .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeAutoIncrement) = True
             .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
@@ -224,10 +224,9 @@ Public Class ERPersonSupplies
             .Name = "IDWRPERSON"
             .FType = SAFDataType.ATPostgreLong
             .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
-            ' NOUPDATE and NOCOPY keep each reference column fixed after insert and leave it out
-            ' of copies. The same pair is set on every ID* column below.
+            ' Like this column, every ID* column below is marked both System and ForeignKey.
             .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
-            ' This primary index type matches the "I_ERPersonSupplies_IDWRPERSON" entry returned
+            ' This non-unique index type matches the "I_ERPersonSupplies_IDWRPERSON" entry returned
             ' for SAFObjectAttributeIndexes.
             .IndexType = SAFTypeLibNET.IndexTypeEnum.IndexNonUnique
         End With
@@ -275,7 +274,7 @@ Public Class ERPersonSupplies
             .FType = SAFDataType.ATPostgreLong
             .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
             .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
-            ' This primary index type matches the "I_ERPersonSupplies_IDGRARTICLE" entry returned
+            ' This non-unique index type matches the "I_ERPersonSupplies_IDGRARTICLE" entry returned
             ' for SAFObjectAttributeIndexes.
             .IndexType = SAFTypeLibNET.IndexTypeEnum.IndexNonUnique
         End With
@@ -395,8 +394,7 @@ Public Class ERPersonSupplies
         f = fields.newField
         With f
             ' ERPERSON reads the same IDWRPERSON column as WRPERSON, so both links always point at
-            ' the same ID. It is excluded from export, which keeps that value from being written
-            ' out twice.
+            ' the same ID. As the second link over that column it is marked RetrieveOnly.
             .Name = "ERPERSON"
             .FType = SAFDataType.ATLink
             .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeRetrieveOnly) = True
@@ -537,8 +535,8 @@ Public Class ERPersonSupplies
                 ' 9, so the link field is "RECEIVER" and the inner field is "NAME". A name like
                 ' "A.B.C" passes "B.C" on whole to the object linked as "A".
                 If InStr(1, pIndex, ".") > 0 Then
-                    ' The fill-link flag is set before the link field is read, so that the read
-                    ' returns an object that is filled in. The flag stays set after this call.
+                    ' SAFObjectAttributeSubPropertyAccess is set before the link field is read and
+                    ' stays set after this call.
                     mData.Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeSubPropertyAccess) = True
                     Dim p As Integer
                     p = InStr(1, pIndex, ".")
@@ -627,7 +625,7 @@ Public Class ERPersonSupplies
             ' through to mData.Attributes.
             Select Case index
                 ' The index names and columns here must agree with the IndexType settings in
-                ' InitFields: ID is clustered, and IDWRPERSON and IDGRARTICLE are primary.
+                ' InitFields: ID is clustered and primary, IDWRPERSON and IDGRARTICLE non-unique.
                 Case SAFTypeLibNET.ISAFObjectAttributeEnum.SAFObjectAttributeIndexes
                     Dim params As ISAFParams
                     params = mSAFConnect.Parent.newISAFParams()
@@ -641,9 +639,9 @@ Public Class ERPersonSupplies
                 Case SAFTypeLibNET.ISAFObjectAttributeEnum.SAFObjectAttributeChildren
                     ' The bounds (0, 2) give one row of three columns: table name, the column in
                     ' that table that refers to this record, and a flag.
-                    Dim params(,) As Object = New Object(0, 2) {}
-                    params(0, 0) = "EPPersonRow" : params(0, 1) = "IDERPERSONSUPPLIES" : params(0, 2) = False
-                    Return params
+                    Dim children(,) As Object = New Object(0, 2) {}
+                    children(0, 0) = "EPPersonRow" : children(0, 1) = "IDERPERSONSUPPLIES" : children(0, 2) = False
+                    Return children
 
                 Case SAFTypeLibNET.ISAFObjectAttributeEnum.SAFObjectAttributeErrorDescription
                     Return mErrorDescription

@@ -244,7 +244,7 @@ Public Class ERPersonTraining
         End With
         mFields.Add(newField)
 
-        ' Flagged virtual. It reads the same IDWRPERSON column as WRPERSON, so both links resolve
+        ' Marked RetrieveOnly. It reads the same IDWRPERSON column as WRPERSON, so both links resolve
         ' from one stored id.
         newField = mFields.newField
         With newField
@@ -396,9 +396,9 @@ Public Class ERPersonTraining
                 If InStr(1, pIndex, ".") > 0 Then
                     mData.let_Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeSubPropertyAccess, True)
                     Dim p As Integer = InStr(1, pIndex, ".")
-                    Dim t1 As ISAFObject = mData.Field(Left(pIndex, p - 1))
+                    Dim linkedObject As ISAFObject = mData.Field(Left(pIndex, p - 1))
                     ' Any further dots stay in the name passed to the linked object.
-                    t1.Field(Mid(pIndex, p + 1)) = value
+                    linkedObject.Field(Mid(pIndex, p + 1)) = value
                 Else
                     mData.let_Field(pIndex, value)
                 End If

@@ -124,7 +124,7 @@ Public Class ERPersonVBalance
                 .Name = "IDWRPERSON"
                 .FType = SAFDataType.saLong
                 .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
-                ' Each balance must reference a person and a pay holdback entry. The
+                ' IDWRPERSON and IDWRPAYHOLDBACK are foreign keys. The
                 ' duplicate-allowing index permits many balances per person or holdback.
                 .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
                 .IndexType = IndexTypeEnum.IndexNonUnique
@@ -172,8 +172,7 @@ Public Class ERPersonVBalance
             With vNewField
                 .Name = "ERPERSON"
                 .FType = SAFDataType.saLink
-                ' This second link reuses IDWRPERSON to reach ERPERSON and is read-only in SQL.
-                ' Edits to the person go through WRPERSON.
+                ' This second link reuses IDWRPERSON to reach ERPERSON and is marked retrieve-only.
                 .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeRetrieveOnly) = True
                 .LinkObject = "ERPERSON"
                 .LinkAttributes = LinkAttributeEnum.LinkForward
@@ -185,7 +184,7 @@ Public Class ERPersonVBalance
             End With
             .Add(vNewField)
         End With
-        ' The cursor table and the default query name different tables. The cursor attribute
+        ' The storage query and the default query name different tables. The storage query
         ' points at WRPersonVBalance, while reads use ERPERSONVBALANCE.
         mData.Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeStorageQuery) = "SELECT * FROM WRPersonVBalance"
         mData.Query = "SELECT * FROM ERPERSONVBALANCE"
@@ -262,8 +261,8 @@ Public Class ERPersonVBalance
             If IsReference(Value) AndAlso Not TypeOf Value Is String Then
                 mData.Field(pIndex) = Value
             ElseIf InStr(1, pIndex, ".") > 0 Then
-                ' The sub-object flag is raised before the write, so the change is tracked even
-                ' though it lands on a linked object.
+                ' The sub-property flag is raised before a write through a dotted name into a
+                ' linked object.
                 mData.let_Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeSubPropertyAccess, True)
                 ' Only the first dot splits the name. For "WRPERSON.X", vPos is 9, the sub-object
                 ' is field "WRPERSON" and field "X" is set on it. For "A.B.C", "B.C" is handed to

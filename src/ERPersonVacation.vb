@@ -264,7 +264,7 @@ Public Class ERPersonVacation
 		fields.Add(field)
 		
 		
-		'Setting attributes from save data
+		'Setting the storage query
 		mData.Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeStorageQuery) = "SELECT * FROM WRPersonVacation"
 		mData.Query = "SELECT * FROM ERPERSONVACATION"
 	End Sub
@@ -326,7 +326,7 @@ Public Class ERPersonVacation
 		Requery = mData.Requery(memberQuery, deep, localQuery)
 	End Function
 	
-	Private Function Find(ByVal vFind As String, Optional ByVal direction As SAFFindDirectionEnum = 0) As Boolean Implements ISAFObject.Find
+	Private Function Find(ByVal vFind As String, Optional ByVal direction As SAFFindDirectionEnum = SAFFindDirectionEnum.SAFFindForward) As Boolean Implements ISAFObject.Find
 		Find = mData.Find(vFind, direction)
 	End Function
 	
@@ -473,7 +473,7 @@ Public Class ERPersonVacation
 				Case ISAFObjectAttributeEnum.eDelete
 					Attributes = False
 				Case ISAFObjectAttributeEnum.SAFObjectAttributeClassID
-					' Fixed for every instance; not read from the SYS_FLAGS field of the current
+					' Fixed for every instance; not read from any field of the current
 					' record.
 					Attributes = 3096
 				Case Else
@@ -517,7 +517,7 @@ Public Class ERPersonVacation
 				mData.Parent = Me
 				mData.SAFConnect = mSAFConnect
 				
-				'Initialize fields collection and set attributes from save data command
+				'Initialize fields collection and set the storage query
 				InitFields
 			End If
 		End Set

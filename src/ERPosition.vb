@@ -295,8 +295,8 @@ Public Class ERPosition
         mData.Field("SYS_FLAGS") = mData.Field("SYS_FLAGS") And Not 256
          
         ' Uniqueness is checked after DXCode is set, so a generated or copied DXCode is checked
-        ' too. On a clash the edit is cancelled first, then the error is stored without being
-        ' shown, and False is returned without writing.
+        ' too. On a clash the edit is cancelled first, then mData is marked not valid and given
+        ' the error, and False is returned without writing.
         str1 = ServFunctions.CheckUniqueFields(mData)
         If str1 <> "" Then
             Me.ISAFObject_CancelUpdate()
@@ -392,7 +392,7 @@ Public Class ERPosition
             ' the object held in field WRJOB. Only the first dot splits the name, so "A.B.C" sets
             ' "B.C" on A.
             If InStr(1, pIndex, ".", 0) > 0 Then
-                ' The user-options attribute is turned on before any dotted write.
+                ' SAFObjectAttributeSubPropertyAccess is turned on before any dotted write.
                 mData.Attributes(Mellaria.SAF.SAFTypeLibNET.ISAFObjectAttributeEnum.SAFObjectAttributeSubPropertyAccess) = True
                 Dim pos As Integer
                 pos = InStr(1, pIndex, ".", 0)
@@ -459,7 +459,7 @@ Public Class ERPosition
     Private Property ISAFObject_Attributes(ByVal index As Mellaria.SAF.SAFTypeLibNET.ISAFObjectAttributeEnum) As Object Implements Mellaria.SAF.SAFTypeLibNET.ISAFObject.Attributes
         Get
             Select Case index
-                ' These entries describe the same primary and unique indexes that InitFields
+                ' These entries describe the same unique indexes that InitFields
                 ' declares. They must change together with the field definitions.
                 Case ISAFObjectAttributeEnum.SAFObjectAttributeIndexes
                     Dim order As Mellaria.SAF.SAFParamsTypeLib.ISAFParams

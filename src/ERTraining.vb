@@ -42,13 +42,13 @@ Public Class ERTraining
 	''' </summary>
 	Public Function AggregateRecords(ByRef pParams As ISAFParams) As Object
 		AggregateRecords = Nothing
-		Dim lTargetID As Integer
+		Dim lSourceID As Integer
 
 		Dim tryGetParameter As ISAFParams
 		For Each tryGetParameter In ParamsObject(pParams, "ID")
-			lTargetID = ParamsValue(tryGetParameter, "")
-			If lTargetID Then
-				If AggrRec(mData, lTargetID, pParams) Then AggregateRecords = True
+			lSourceID = ParamsValue(tryGetParameter, "")
+			If lSourceID Then
+				If AggrRec(mData, lSourceID, pParams) Then AggregateRecords = True
 			End If
 		Next
 		' The audit entry depends only on the audit setting, not on whether any merge succeeded.

@@ -34,7 +34,7 @@ Public Class WREducation
             ' Code made only of spaces still passes.
             If IsDBNull(mData.Field("Code")) OrElse CStr(mData.Field("Code")) = "" Then
                 ' The message is the translated field label followed by the translated rule text,
-                ' falling back to English.
+                ' both asked for in the current and the default language.
                 mErrorDescription = mSAFConnect.Parent.Translate("Code", SAFTypeLibNET.SAFLanguageEnum.SAFLanguageCurrent, SAFTypeLibNET.SAFLanguageEnum.SAFLanguageDefault) & _
                     mSAFConnect.Parent.Translate("Err_MustHaveAValue", SAFTypeLibNET.SAFLanguageEnum.SAFLanguageCurrent, SAFTypeLibNET.SAFLanguageEnum.SAFLanguageDefault)
                 Return False
@@ -365,7 +365,7 @@ Public Class WREducation
                     Return False
                 Case Mellaria.SAF.SAFTypeLibNET.ISAFObjectAttributeEnum.sattrUndeletable
                     Return False
-                ' This table version is returned as a fixed value, not read from the inner object.
+                ' The class ID is returned as a fixed value, not read from the inner object.
                 Case Mellaria.SAF.SAFTypeLibNET.ISAFObjectAttributeEnum.SAFObjectAttributeClassID
                     Return 3151
                 Case Else

@@ -124,7 +124,7 @@ Public Class WRPersonDependent
             .Add(fld)
 
             ' Foreign key to the owning employee. The secondary index on it is declared in the
-            ' connect attributes.
+            ' index list of Attributes.
             fld = .newField
             With fld
                 .Name = "IDWRPERSON"
@@ -293,7 +293,7 @@ Public Class WRPersonDependent
             If IsReference(value) AndAlso Not TypeOf value Is String Then
                 mData.Field(pIndex) = value
             ElseIf InStr(1, pIndex, ".") > 0 Then
-                ' Eager loading is switched on before the child is read through its field.
+                ' This is set before a write through a dotted name into the linked child.
                 mData.let_Attributes(ISAFObjectAttributeEnum.SAFObjectAttributeSubPropertyAccess, True)
                 Dim pos As Integer = InStr(1, pIndex, ".")
                 Dim child As ISAFObject = mData.Field(Left(pIndex, pos - 1))

@@ -21,7 +21,6 @@ Public Class WRPersonEducation
 			' is ByRef, the caller gets the created set back.
 			If pID <> 0 Then ParamsValue(params, New String() {"ID", "1"}) = pID
 		End If
-		Dim method As String = name
 		Return mData.Execute(name, params, 0)
 	End Function
 	''' <summary>
@@ -39,7 +38,7 @@ Public Class WRPersonEducation
 		With mField
 			.Name = "ID"
 			.FType = Mellaria.SAF.SAFTypeLibNET.SAFDataType.saInt
-			' ID is the hidden primary key and the clustering index, and FieldsDefault declares
+			' ID is the primary key and the clustered index, and the Attributes index list declares
 			' the same.
 			.Attributes(Mellaria.SAF.SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeAutoIncrement) = True
 			.Attributes(Mellaria.SAF.SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
@@ -110,7 +109,7 @@ Public Class WRPersonEducation
 			.FType = Mellaria.SAF.SAFTypeLibNET.SAFDataType.saInt
 			.Attributes(Mellaria.SAF.SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
 			.Attributes(Mellaria.SAF.SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeForeignKey) = True
-			' This index matches I_WRPersonEducation_IDWRPERSON in FieldsDefault.
+			' This index matches I_WRPersonEducation_IDWRPERSON in the Attributes index list.
 			.IndexType = SAFTypeLibNET.IndexTypeEnum.IndexNonUnique
 		End With
 		mFields.Add(mField)
@@ -137,7 +136,7 @@ Public Class WRPersonEducation
 			.FType = SAFTypeLibNET.SAFDataType.saLinkObject
 			' The link pairs the linked object's ID with this record's IDWRPERSON column.
 			.LinkObject = "WRPERSON"
-			.LinkAttributes = &H4000S
+			.LinkAttributes = SAFTypeLibNET.LinkAttributeEnum.LinkForward
 			.LinkQuery = "ID=<?>"
 			With .LinkProperty
 				.Name = "ID"
@@ -150,7 +149,7 @@ Public Class WRPersonEducation
 			.Name = "WREDUCATION"
 			.FType = SAFTypeLibNET.SAFDataType.saLinkObject
 			.LinkObject = "WREDUCATION"
-			.LinkAttributes = &H4000S
+			.LinkAttributes = SAFTypeLibNET.LinkAttributeEnum.LinkForward
 			.LinkQuery = "ID=<?>"
 			With .LinkProperty
 				.Name = "ID"
@@ -160,12 +159,12 @@ Public Class WRPersonEducation
 		mFields.Add(mField)
 		mField = mFields.newField
 		With mField
-			' Uses the same IDWRPERSON column as WRPERSON, but is marked link-hidden.
+			' Uses the same IDWRPERSON column as WRPERSON, but is marked retrieve-only.
 			.Name = "ERPERSON"
 			.FType = SAFTypeLibNET.SAFDataType.saLinkObject
 			.Attributes(Mellaria.SAF.SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeRetrieveOnly) = True
 			.LinkObject = "ERPERSON"
-			.LinkAttributes = &H4000S
+			.LinkAttributes = SAFTypeLibNET.LinkAttributeEnum.LinkForward
 			.LinkQuery = "ID=<?>"
 			With .LinkProperty
 				.Name = "ID"
@@ -176,11 +175,11 @@ Public Class WRPersonEducation
 		mField = mFields.newField
 		With mField
 			' Resolves the attached stored file through IDSAFFILE. That column has no index in
-			' FieldsDefault.
+			' the Attributes index list.
 			.Name = "SAFFILE"
 			.FType = SAFTypeLibNET.SAFDataType.saLinkObject
 			.LinkObject = "SAFFILE"
-			.LinkAttributes = &H4000S
+			.LinkAttributes = SAFTypeLibNET.LinkAttributeEnum.LinkForward
 			.LinkQuery = "ID=<?>"
 			With .LinkProperty
 				.Name = "ID"
@@ -265,8 +264,7 @@ Public Class WRPersonEducation
 			If IsReference(Value) AndAlso Not TypeOf Value Is String Then
 				mData.Field(pIndex) = Value
 			ElseIf InStr(1, pIndex, ".") > 0 Then
-				' The link-init attribute is set before the linked object is fetched, so that
-				' Field returns an ISAFObject the CType can accept.
+				' This is set before a write through a dotted name into a linked object.
 				mData.let_Attributes(Mellaria.SAF.SAFTypeLibNET.ISAFObjectAttributeEnum.SAFObjectAttributeSubPropertyAccess, True)
 				Dim dotPos As Integer = InStr(1, pIndex, ".")
 				Dim mObject As Mellaria.SAF.SAFTypeLibNET.ISAFObject

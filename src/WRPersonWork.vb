@@ -72,7 +72,7 @@ Implements ISAFObject
             .Clear()
 
 
-            ' ID is the hidden unique primary key. The ID-based links, NEXT, and the "Primary" and
+            ' ID is the auto-numbered system key. The ID-based links, NEXT, and the "Primary" and
             ' "Clustered" entries in Attributes all depend on it.
             aField = .newField()
             With aField
@@ -276,7 +276,7 @@ Implements ISAFObject
             .Add(aField)
 
 
-            ' Foreign keys from here on are hidden integers. Those with IndexNonUnique must match
+            ' Foreign keys from here on are system integers. Those with IndexNonUnique must match
             ' the index list in Attributes(SAFObjectAttributeIndexes).
             aField = .newField()
             With aField
@@ -760,14 +760,14 @@ Implements ISAFObject
                 If InStr(1, pIndex, ".", CompareMethod.Binary) > 0 Then
                     ' A name such as "WRJOB.X" is split only at its first dot. The object held in
                     ' field "WRJOB" then receives the value for "X", and any further dots are left
-                    ' for that object to handle. Recursive access is switched on here and not
+                    ' for that object to handle. Sub-property access is switched on here and not
                     ' reset afterwards.
                     mData.let_Attributes(SAFObjectAttributeSubPropertyAccess, True)
                     Dim lDot As Integer = InStr(1, pIndex, ".", CompareMethod.Binary)
                     ' The part before the dot has to name a field that holds an object, such as
                     ' one of the link fields. Otherwise this assignment fails.
-                    Dim aField As ISAFObject = mData.Field(Left(pIndex, lDot - 1))
-                    aField.Field(Mid(pIndex, lDot + 1)) = Value
+                    Dim lLinked As ISAFObject = mData.Field(Left(pIndex, lDot - 1))
+                    lLinked.Field(Mid(pIndex, lDot + 1)) = Value
                 Else
                     mData.let_Field(pIndex, Value)
                 End If
@@ -890,7 +890,7 @@ Implements ISAFObject
                     Return aRels
                 Case SAFObjectAttributeErrorDescription
                     Return mErrorDescription
-                ' Auditing is reported as off for this object.
+                ' These two attributes are answered False here and never passed to the engine.
                 Case propAudit
                     Return False
                 Case propOnlyNewFields
