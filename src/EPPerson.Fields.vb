@@ -28,8 +28,7 @@ Partial Public Class EPPerson
 			newField = .newField
 			With newField
 				.Name = "SYS_FLAGS"
-			' A Byte field holds 0 to 255, so flags stored here have to fit in eight bits.
-			.FType = SAFDataType.Byte
+			.FType = SAFDataType.SAFSmallInt
 			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
 			End With
 			.Add(newField)

@@ -70,7 +70,7 @@ Public Class EPPersonRow
             newField = .newField()
             With newField
                 .Name = "SYS_FLAGS"
-                .FType = SAFDataType.giSAFDataLong
+                .FType = SAFDataType.SAFSmallInt
                 .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
             End With
             .Add(newField)
@@ -85,21 +85,21 @@ Public Class EPPersonRow
             newField = .newField()
             With newField
                 .Name = "AVGAGE"
-                .FType = SAFDataType.giSAFDataLong
+                .FType = SAFDataType.SAFSmallInt
                 .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
             End With
             .Add(newField)
             newField = .newField()
             With newField
                 .Name = "AVGAGEF"
-                .FType = SAFDataType.giSAFDataLong
+                .FType = SAFDataType.SAFSmallInt
                 .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
             End With
             .Add(newField)
             newField = .newField()
             With newField
                 .Name = "AVGAGEM"
-                .FType = SAFDataType.giSAFDataLong
+                .FType = SAFDataType.SAFSmallInt
                 .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
             End With
             .Add(newField)
@@ -134,7 +134,7 @@ Public Class EPPersonRow
             newField = .newField()
             With newField
                 .Name = "DAYCOUNT"
-                .FType = SAFDataType.giSAFDataLong
+                .FType = SAFDataType.SAFSmallInt
                 .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
             End With
             .Add(newField)
@@ -155,7 +155,7 @@ Public Class EPPersonRow
             newField = .newField()
             With newField
                 .Name = "MONTHNUM"
-                .FType = SAFDataType.giSAFDataLong
+                .FType = SAFDataType.SAFSmallInt
                 .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
             End With
             .Add(newField)
@@ -201,7 +201,7 @@ Public Class EPPersonRow
             newField = .newField()
             With newField
                 .Name = "YEARNUM"
-                .FType = SAFDataType.giSAFDataLong
+                .FType = SAFDataType.SAFSmallInt
                 .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
             End With
             .Add(newField)

@@ -128,7 +128,7 @@ Public Class ERDivision
             nFld = .newField()
             With nFld
                 .Name = "SYS_FLAGS"
-                .FType = SAFTypeLibNET.SAFDataType.SAFDataType_Byte
+                .FType = SAFTypeLibNET.SAFDataType.SAFSmallInt
                 .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
             End With
             .Add(nFld)

@@ -47,7 +47,7 @@ Public Class ERDivisionPos
 		fd = fds.newField
 		With fd
 			.Name = "SYS_FLAGS"
-			.FType = SAFDataType.SAFByte
+			.FType = SAFDataType.SAFSmallInt
 			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
 		End With
 		fds.Add(fd)

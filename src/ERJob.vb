@@ -199,7 +199,7 @@ Public Class ERJob : Implements ISAFObject
 
             With curField
                 .Name = "SYS_FLAGS"
-                .FType = SAFDataType.safDTLong
+                .FType = SAFDataType.SAFSmallInt
                 .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
             End With
             .Add(curField)

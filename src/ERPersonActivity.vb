@@ -60,7 +60,7 @@ Public Class ERPersonActivity
         o = fields.newField
         With o
             .Name = "SYS_FLAGS"
-            .FType = SAFDataType.sadNumber
+            .FType = SAFDataType.SAFSmallInt
             .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
         End With
         fields.Add(o)

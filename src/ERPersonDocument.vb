@@ -68,7 +68,7 @@ Public Class ERPersonDocument
             F = .newField
             With F
                 .Name = "SYS_FLAGS"
-                .FType = SAFDataType.DB_LONG
+                .FType = SAFDataType.SAFSmallInt
                 .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
             End With
             .Add(F)

@@ -69,7 +69,7 @@ Public Class ERPersonTraining
         newField = mFields.newField
         With newField
             .Name = "SYS_FLAGS"
-            .FType = SAFDataType.saf_long
+            .FType = SAFDataType.SAFSmallInt
             .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
         End With
         mFields.Add(newField)

@@ -56,7 +56,7 @@ Public Class ERPersonVacation
 		field = fields.newField
 		With field
 			.Name = "SYS_FLAGS"
-			.FType = SAFDataType.sdtLong
+			.FType = SAFDataType.SAFSmallInt
 			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
 		End With
 		fields.Add(field)
@@ -64,7 +64,7 @@ Public Class ERPersonVacation
 		field = fields.newField
 		With field
 			.Name = "YEARNUM"
-			.FType = SAFDataType.sdtLong
+			.FType = SAFDataType.SAFSmallInt
 			.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeUserData) = True
 		End With
 		fields.Add(field)

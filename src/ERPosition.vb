@@ -136,7 +136,7 @@ Public Class ERPosition
             fld = .newField
             With fld
                 .Name = "SYS_FLAGS"
-                .FType = Mellaria.SAF.SAFTypeLibNET.SAFDataType.SAF_TYPE_BYTE
+                .FType = Mellaria.SAF.SAFTypeLibNET.SAFDataType.SAFSmallInt
                 .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
             End With
             .Add(fld)

@@ -101,7 +101,7 @@ Public Class ERTraining
 			lField = .newField
 			With lField
 				.Name = "SYS_FLAGS"
-				.FType = SAFDataType.sfLong
+				.FType = SAFDataType.SAFSmallInt
 				.Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
 			End With
 			.Add(lField)

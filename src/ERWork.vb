@@ -100,7 +100,7 @@ Public Class ERWork
             xField = .newField()
             With xField
                 .Name = "SYS_FLAGS"
-                .FType = SAFDataType.saftLong
+                .FType = SAFDataType.SAFSmallInt
                 .Attributes(ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
             End With
             .Add(xField)

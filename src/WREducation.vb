@@ -119,7 +119,7 @@ Public Class WREducation
             NewFld = .newField
             With NewFld
                 .Name = "SYS_FLAGS"
-                .FType = SAFTypeLibNET.SAFDataType.safLong
+                .FType = SAFTypeLibNET.SAFDataType.SAFSmallInt
                 .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttributeSystem) = True
             End With
             .Add(NewFld)

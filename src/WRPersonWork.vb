@@ -87,7 +87,7 @@ Implements ISAFObject
             aField = .newField()
             With aField
                 .Name = "SYS_FLAGS"
-                .FType = SAFDataType.varLong
+                .FType = SAFDataType.SAFSmallInt
                 .Attributes(SAFFieldAttributeSystem) = True
             End With
             .Add(aField)
@@ -203,7 +203,7 @@ Implements ISAFObject
             aField = .newField()
             With aField
                 .Name = "EXPERIENCED"
-                .FType = SAFDataType.varLong
+                .FType = SAFDataType.SAFSmallInt
                 .Attributes(SAFFieldAttributeUserData) = True
             End With
             .Add(aField)
@@ -211,7 +211,7 @@ Implements ISAFObject
             aField = .newField()
             With aField
                 .Name = "EXPERIENCEM"
-                .FType = SAFDataType.varLong
+                .FType = SAFDataType.SAFSmallInt
                 .Attributes(SAFFieldAttributeUserData) = True
             End With
             .Add(aField)
@@ -219,7 +219,7 @@ Implements ISAFObject
             aField = .newField()
             With aField
                 .Name = "EXPERIENCEY"
-                .FType = SAFDataType.varLong
+                .FType = SAFDataType.SAFSmallInt
                 .Attributes(SAFFieldAttributeUserData) = True
             End With
             .Add(aField)
