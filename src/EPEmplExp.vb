@@ -45,7 +45,7 @@ Imports Mellaria.SAF.ServFunctions.SAFServFunctions
 7:		pUserID = mSAFConnect.UserID
 		
 8:		If CInt(mSAFConnect.Parent.Attributes(SAFTypeLibNET.SAFServerAttributeEnum.UsersCount)) < CInt(mSAFConnect.Parent.Attributes(SAFTypeLibNET.SAFServerAttributeEnum.PersonnelUsersCount)) Then
-9:			errorStr = mSAFConnect.Parent.Translate("Err_PersonnelUsersCount", SAFLanguageEnum.SAFLanguageCurrent, SAFLanguageEnum.SAFLanguageDefault)
+9:			errorStr = mSAFConnect.Parent.Translate("Err_PersonnelUsersCount", SAFLanguageEnum.SAFLanguageDescription, SAFLanguageEnum.SAFLanguageName)
 10:			GoTo ErrorCat
 11:		End If
 		

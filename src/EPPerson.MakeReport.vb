@@ -53,7 +53,7 @@ Partial Public Class EPPerson
             Case Is >= 1
 9:              If CStr(ParamsValue(pParams, "ReportSubType")) = "" Then GoTo ExitProc
 10:             If CInt(mSAFConnect.Parent.Attributes(SAFServerAttributeEnum.SAFServer_Attributes)) < CInt(mSAFConnect.Parent.Attributes(SAFServerAttributeEnum.SAFServer_Attributes_Max)) Then
-11:                 mMsg = mSAFConnect.Parent.Translate("Err_PersonnelUsersCount", SAFLanguageEnum.SAFLanguageCurrent, SAFLanguageEnum.SAFLanguageDefault)
+11:                 mMsg = mSAFConnect.Parent.Translate("Err_PersonnelUsersCount", SAFLanguageEnum.SAFLanguage_Russian, SAFLanguageEnum.SAFLanguage_English)
 12:                 GoTo ExitProc
 13:             End If
 14:             rstQ1 = Nothing

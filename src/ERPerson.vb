@@ -87,7 +87,7 @@ Public Class ERPerson
 			
 			
 			If CStr(mData.Field("ERecord_state")) <> "A" And CInt(mSAFConnect.Parent.Attributes(SAFServerAttributeEnum.SrvAttr_PersonnelUsersCount)) < CInt(mSAFConnect.Parent.Attributes(SAFServerAttributeEnum.SrvAttr_PersonnelUsersMaxCount)) Then
-				mErrorDescription = mSAFConnect.Parent.Translate("Err_PersonnelUsersCount", SAFLanguageEnum.SAFLanguageCurrent, SAFLanguageEnum.SAFLanguageDefault)
+				mErrorDescription = mSAFConnect.Parent.Translate("Err_PersonnelUsersCount", SAFLanguageEnum.saflangBulgarian, SAFLanguageEnum.saflangEnglish)
 				ISAFObject_IsValid = False
 				Exit Property
 			End If

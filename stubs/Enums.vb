@@ -1,5 +1,6 @@
 ' Stand-in for the host framework: its type library's enums. Every enum member that the personnel classes use,
-' with the values of ../shared/enums.md; each role has one name, except where use does not show the meaning.
+' with the values of ../shared/enums.md; each role has one name, except where use does not show the meaning and in
+' the messages of the user-count licence checks, which keep theirs.
 Namespace Mellaria.SAF.SAFTypeLibNET
 
     Public Enum ISAFObjectAttributeEnum
@@ -258,7 +259,13 @@ Namespace Mellaria.SAF.SAFTypeLibNET
 
     Public Enum SAFLanguageEnum
         SAFLanguageDefault = 1
+        SAFLanguage_English = 1
+        saflangEnglish = 1
+        SAFLanguageName = 1
         SAFLanguageCurrent = 2
+        saflangBulgarian = 2
+        SAFLanguage_Russian = 2
+        SAFLanguageDescription = 2
     End Enum
 
     Public Enum SAFFindDirectionEnum
