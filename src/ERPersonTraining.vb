@@ -470,8 +470,8 @@ Public Class ERPersonTraining
     End Property
 
     ''' <summary>
-    ''' Answers SAFObjectAttributeIndexes, SAFObjectAttributeChildren, SAFObjectAttributeErrorDescription, AllowAddNew, AllowUpdate and SAFObjectAttributeClassID
-    ''' itself. Every other attribute is read from mData.
+    ''' Answers SAFObjectAttributeIndexes, SAFObjectAttributeChildren, SAFObjectAttributeErrorDescription,
+    ''' AllowAddNew, AllowUpdate and SAFObjectAttributeClassID itself. Every other attribute is read from mData.
     ''' </summary>
     Property Attributes(ByVal index As ISAFObjectAttributeEnum) As Object Implements ISAFObject.Attributes
         Get
